@@ -1,0 +1,8 @@
+Namespace SubRoutines
+''' <summary>
+''' Declares no members, so nothing here can be called.
+''' </summary>
+Public Class HZ5004
+
+End Class
+End Namespace

@@ -1,0 +1,13 @@
+Namespace SubRoutines
+    ''' <summary>
+    ''' Holds no methods.
+    ''' </summary>
+    Public Class HZ5013
+
+#Region "Methods"
+
+#End Region
+
+    End Class
+
+End Namespace

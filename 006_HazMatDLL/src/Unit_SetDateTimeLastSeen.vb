@@ -1,0 +1,6 @@
+''' <summary>
+''' Declares no members.
+''' </summary>
+Public Class Unit_SetDateTimeLastSeen
+
+End Class
