@@ -296,7 +296,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
                         using (var client1 = new HttpClient(new NativeMessageHandler()))
                         {
                             var EncryptedPass = Crypto.Encrypt(Password, ref iv);
-                            client1.BaseAddress = new Uri("https://init.example");
+                            client1.BaseAddress = new Uri(Globals.InitURL);
 
                             client1.DefaultRequestHeaders.Add("Authent", Crypto.Encrypt(User  + ":" + EncryptedPass, ref iv)); //prevent sniffing passwords - encypt both with common IV, discard iv for next use - send with headers
                             client1.DefaultRequestHeaders.Add("Customer", "");

@@ -1,4 +1,4 @@
-using HazMat.DataObjects.HelperObjects.Enums;
+using static HazMat.DataObjects.HelperObjects.Enums;
 using System;
 
 namespace HazMat.DataObjects

@@ -1,5 +1,5 @@
 using System;
-using HazMat.DataObjects.HelperObjects.Enums;
+using static HazMat.DataObjects.HelperObjects.Enums;
 
 namespace HazMat.DataObjects
 {

@@ -6,8 +6,8 @@ namespace HazMat.DataObjects.HelperObjects
     public enum eQRCodeMustContain
     {
         NotApplicable,
-        Unit,
-        Waste,
-        Zone
+        StorageUnit,
+        WasteCode,
+        ZoneID_BarcodeID
     }
 }

@@ -10,7 +10,14 @@ namespace HazMat.Utils.Helpers
 {
     public static class Globals
     {
-        public const string InitURL = "https://init.example";
+        /// <summary>
+        /// The init service's address, kept in Settings so that a run can point it at another server.
+        /// </summary>
+        public static string InitURL
+        {
+            get { return Settings.InitURL; }
+            set { Settings.InitURL = value; }
+        }
         public const string version = "2.1.920";
         public const int NumTables = 66;
 

@@ -46,6 +46,9 @@ namespace HazMat.Utils.Helpers
 
         const string PastUCustomerKey = "previous_customer";
 
+        const string InitURLKey = "init_url";
+        const string InitURLDefault = "https://init.example";
+
         #endregion
 
         private static Plugin.Settings.Abstractions.ISettings AppSettings =>
@@ -209,6 +212,13 @@ namespace HazMat.Utils.Helpers
             }
             set {
                 AppSettings.AddOrUpdateValue(PastUCustomerKey, value); }
+        }
+
+
+        //address of the init service that signs users in
+        public static string InitURL {
+            get { return AppSettings.GetValueOrDefault(InitURLKey, InitURLDefault); }
+            set { AppSettings.AddOrUpdateValue(InitURLKey, value); }
         }
 
 
