@@ -11,8 +11,8 @@ Public Class AddUnitsToShipment
                                              ByVal user As HZT_Users) As Task(Of List(Of Msg_Action))
         Dim MSG_Actions As New List(Of Msg_Action)
         ''>>>>> Create Log Object now
-        cLog.LogController = "AddUnitsToShipment"
-        cLog.ControllerMethod = "POST"
+        FENDELIOModelClass.LogController = "AddUnitsToShipment"
+        FENDELIOModelClass.ControllerMethod = "POST"
 
         For Each su In shipmentObjects.shipmentUnits
             Try

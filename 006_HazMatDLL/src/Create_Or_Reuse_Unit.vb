@@ -161,7 +161,7 @@ Public Class Create_Or_Reuse_Unit
                     ' The status is looked up by the unit id in storageUnit, not by the selected
                     ' object's HZ_Unit.
                     mRetVal.r = cUnit.Unit_WhatIsQuantifiedStatusOfWasteInUnit(newUnitObject.storageUnit, iQty)
-                    UnitChkExists = If(iQty = HelperObjects.Enums.eUnitWasteQuantifiedStatus.UnitsContainsQuantifiedWaste AndAlso newUnitObject.wasteCode IsNot Nothing, True, False)
+                    UnitChkExists = If(iQty = HelperObjects.Enums.eUnitWasteQuantifiedStatus.Quantified AndAlso newUnitObject.wasteCode IsNot Nothing, True, False)
                 Else
                     UnitChkExists = If(newUnitObject.wasteCode IsNot Nothing, True, False)
                 End If

@@ -533,28 +533,28 @@ Public Class Dispose_Units
                     })
         End If
 
-        Dim ArchiveAction As Global.HazMat.Utils.cEnums.eArchiveAction_Units
+        Dim ArchiveAction As cEnums.eArchiveAction_Units
         '' ==============================================================
         '' Move the Units and the Tracked Item(s) to Storage Unit History
         '' ==============================================================
 
         If sDisposeByMethod = eDisposalMethod.ByTrackedItem Then
-            ArchiveAction = Global.HazMat.Utils.cEnums.eArchiveAction_Units.MoveToHistoryAndClearActiveUnitsDisposalValues
+            ArchiveAction = cEnums.eArchiveAction_Units.MoveToHistoryAndClearActiveUnitsDisposalValues
         ElseIf IsDispositionByPercentage = True Then
-            ArchiveAction = Global.HazMat.Utils.cEnums.eArchiveAction_Units.MoveToHistoryAndRemoveMaster_AllUnitTypes
+            ArchiveAction = cEnums.eArchiveAction_Units.MoveToHistoryAndRemoveMaster_AllUnitTypes
         Else
             ArchiveAction = If(zone.HZ_DestroyUnit_YN = "Y", _
-                               Global.HazMat.Utils.cEnums.eArchiveAction_Units.MoveToHistoryAndRemoveMaster_NonPermUnit, _
-                               Global.HazMat.Utils.cEnums.eArchiveAction_Units.MoveToHistoryAndRemoveMaster_NoUnits)
+                               cEnums.eArchiveAction_Units.MoveToHistoryAndRemoveMaster_OnlyNonPermanentUnitTypes, _
+                               cEnums.eArchiveAction_Units.MoveToHistoryOnly)
         End If
 
         ' Archiving selects by Disposition ID, so everything that reads the active tracked items
         ' by that ID must already be done.
-        retval = Await Global.HazMat.Utils.Helpers.cUnit.MoveUnitsAndContentsToHistoryAsync( _
-            Global.HazMat.Utils.cEnums.eArchiveMethod.ByDispositionID, _
+        retval = Await cUnit.MoveUnitsAndContentsToHistoryAsync( _
+            cEnums.eArchiveMethod.ByDispositionID, _
             NewDispositionID, _
             ArchiveAction, _
-            Global.HazMat.Utils.cEnums.eArchiveAction_TrackedItems.MoveToHistoryAndRemoveMaster, _
+            cEnums.eArchiveAction_TrackedItems.MoveToHistoryAndRemoveMaster, _
             True, False, False)
 
         If retval.IsValid = False Then

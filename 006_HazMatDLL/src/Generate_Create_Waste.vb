@@ -101,7 +101,7 @@ Public Class Generate_Create_Waste
                             Dim bCanConvertLSmallUOMtoGrossWtUOM As Boolean
                             Dim dWasteQty_in_LSmallUOM As Decimal
 
-                            If UOM_Can1stUOMbeConvertedTo2ndUOM(sLSmallUOM, gsUOM, dWasteQty_in_LSmallUOM, bCanConvertLSmallUOMtoGrossWtUOM) = False Then
+                            If modCommonFuncs.UOM_Can1stUOMbeConvertedTo2ndUOM(sLSmallUOM, gsUOM, dWasteQty_in_LSmallUOM, bCanConvertLSmallUOMtoGrossWtUOM) = False Then
                                 sMsg = "Error determing if the Lab Small quantity can be converted into the Waste Qty UOM."
                                 eAction_Box = cEnums.eAction_Box.CriticalOKOnly
                                 Return False
@@ -133,7 +133,7 @@ Public Class Generate_Create_Waste
                                     Dim bCanConvertGrossWtUOMtoLSmallUOM As Boolean
                                     Dim dLSmall_in_WasteQtyUOM As Decimal
 
-                                    If UOM_Can1stUOMbeConvertedTo2ndUOM(gsUOM, sLSmallUOM, dLSmall_in_WasteQtyUOM, bCanConvertGrossWtUOMtoLSmallUOM) = False Then
+                                    If modCommonFuncs.UOM_Can1stUOMbeConvertedTo2ndUOM(gsUOM, sLSmallUOM, dLSmall_in_WasteQtyUOM, bCanConvertGrossWtUOMtoLSmallUOM) = False Then
                                         sMsg = "Error determing if the Waste Qty can be converted into the Tare Weight UOM."
                                         eAction_Box = cEnums.eAction_Box.CriticalOKOnly
                                         Return False
@@ -224,7 +224,7 @@ Public Class Generate_Create_Waste
 
                 Dim bIsCorrectLabSmallCode As Boolean
 
-                If StorageUnit_CheckIfAnyWasteAlreadyInUnitWithDifferentLabSmallCode(.HZ_Unit, wasteObject.HZ_LabSmallCode, bIsCorrectLabSmallCode) = False Then
+                If modCommonFuncs.StorageUnit_CheckIfAnyWasteAlreadyInUnitWithDifferentLabSmallCode(.HZ_Unit, wasteObject.HZ_LabSmallCode, bIsCorrectLabSmallCode) = False Then
                     sMsg = "Error determing if any Waste that may currently be in the Storage Unit has a different Lab Small Code."
                     eAction_Box = cEnums.eAction_Box.CriticalOKOnly
                     Return False

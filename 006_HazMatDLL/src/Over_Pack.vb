@@ -15,7 +15,7 @@ Public Class Over_Pack
         FENDELIOModelClass.ControllerMethod = "POST"
         Dim v As Object = Nothing
         ' v is passed to every later zone, move and parent call in both loops.
-        mRetVal.r = cUnit.GetStringField(PackUnitsObject.IntoUnit, cUnit.eHZT_Storage_Units.HZP_Storage_Units, v, SQLs.eStorageUnits.HZP_Storage_Units)
+        mRetVal.r = cUnit.GetStringField(PackUnitsObject.IntoUnit, cUnit.eHZT_Storage_Units.HZ_Zone, v, SQLs.eStorageUnits.HZP_Storage_Units)
         ' Added units are handled before removed ones, so a failure here leaves every removal
         ' unapplied.
         For Each u As DataObjects.Storage_Xref_Waste In PackUnitsObject.packedUnitsAdded

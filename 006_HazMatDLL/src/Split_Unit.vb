@@ -257,7 +257,7 @@ Public Class Split_Unit
 					msgs.Add(New Msg_Action With {.Style = guiMsgTypeStyle.MsgBox, .Type = CInt(mRetVal.r.Type), .Message = mRetVal.r.Message, .Instruction = "PrepareScreen(HAZMATSCREEN.UserConfirmAllDetails)"})
 					Return msgs
 				Else
-					If UnitWasteQuantifiedStatus = eUnitWasteQuantifiedStatus.All Then
+					If UnitWasteQuantifiedStatus = eUnitWasteQuantifiedStatus.Quantified Then
 						mRetVal.r = cWasteMaster.GetStringField(oTrackingID_Residue.HZ_Waste, cWasteMaster.eWasteMasterField.HZ_UOM, RequestedUOM)
 						If mRetVal.r.IsValid() = False Then
 							msgs.Add(New Msg_Action With {.Style = guiMsgTypeStyle.MsgBox, .Type = CInt(mRetVal.r.Type), .Message = mRetVal.r.Message, .Instruction = "PrepareScreen(HAZMATSCREEN.UserConfirmAllDetails)"})

@@ -110,6 +110,8 @@ Public Class cEnums
         Classify
         ReClassify
         DontReClassify
+        Current
+        Proposed
     End Enum
 
     ''' <summary>
@@ -222,7 +224,11 @@ Public Class cEnums
         Question
         Critical
         Unknown
-
+        Style_OK
+        Style_Log
+        TypeMessage = 0
+        TypeAlert
+        TypeError
     End Enum
 
     Public Enum eTypeOfUser
@@ -538,6 +544,36 @@ Public Class cEnums
         Edit
     End Enum
 
+    ''' <summary>
+    ''' Message styles and types that the operations put into Msg_Action; a Type of 0 is success.
+    ''' </summary>
+    Public Enum eStyle
+        MsgBox
+        Alert
+    End Enum
+
+    Public Enum ePopupType
+        Information
+        Warning
+        [Error]
+    End Enum
+
+    Public Enum eMessageTypes
+        None
+        ErrorMsg
+    End Enum
+
+    Public Enum eResponseType
+        NO_RESPONSE
+        Success_Message_Only
+        ERROR_Message_Only_No_Title
+    End Enum
+
+    Public Enum Style
+        Success
+        [Continue]
+    End Enum
+
     Public Enum eArchiveMethod
         ByDispositionID
         ByManifestLineItem
@@ -549,6 +585,7 @@ Public Class cEnums
 
     Public Enum eArchiveAction_Units
         MoveToHistoryOnly
+        MoveToHistoryAndClearActiveUnits
         MoveToHistoryAndClearActiveUnitsDisposalValues
         MoveToHistoryAndRemoveMaster_AllUnitTypes
         MoveToHistoryAndRemoveMaster_OnlyNonPermanentUnitTypes

@@ -17,7 +17,6 @@ Public Class cRetval
 
     Public Sub New(Type As eRetval, Message As String)
         MyClass.New(Type, Message, "")
-        If Type = eRetval.Error Then Me.Message = "System Error: " & Message
     End Sub
 
     Public Sub New(Type As eRetval, Message As String, DebugInfo As String)

@@ -133,7 +133,7 @@ Public Class cTrackedItem
             Dim TrackedItemType As String = ""
             ' Only the HZT table holds active items, so only that target adds "an active " to the
             ' message text.
-            If Target = SQLs.eTrackingID.HZT_TrackingID Then TrackedItemType = "an active "
+            If Target = SQLs.eTrackingID.HZP_TrackingID Then TrackedItemType = "an active "
 
             'IF VALUE WAS RETRIEVED BUT THE TRACKED ID DOES NOT EXIST
             If TrackingIDValue Is Nothing Then

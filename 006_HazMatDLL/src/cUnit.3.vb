@@ -314,7 +314,7 @@ Partial Public Class cUnit
 
         ' The internal/external choice selects which format field is read at every level, so it
         ' cannot be left unspecified.
-        If IOrE = cEnums.eIntExt.NotSpecified Then
+        If IOrE = cEnums.eIntExt.NotSet Then
             ResponseMessage.sStatusMessage = My.Resources.ResourcesNew.ERROR_Format_Type_must_be_Specified_to_Retrieve_Format
             Return ResponseMessage
         End If

@@ -338,20 +338,20 @@ Partial Public Class cUnit
         Dim dtQuan As List(Of dblDistinct) = Nothing
         If Not IMECdb.ExecuteQuery(Query.StorageUnit_SelectDistinctQuantifiedStatus(UnitID, cSysParams.HZ_PercentageUOM), dtQuan, "U") Then
             ' Unknown is set only on query failure; an empty unit yields Empty with Valid.
-            QuantifiedStatus = HelperObjects.Enums.eUnitWasteQuantifiedStatus.Unknown
+            QuantifiedStatus = HelperObjects.Enums.eUnitWasteQuantifiedStatus.Error
             errMsg = String.Format(My.Resources.ResourcesNew.ERROR_Failed_to_Check_if_Unit_Contains_Quantified_or_Unquantified_Waste, UnitID)
             Return New cRetval(eRetval.Error, errMsg)
         End If
         If dtQuan Is Nothing OrElse dtQuan.Count = 0 Then
-            QuantifiedStatus = HelperObjects.Enums.eUnitWasteQuantifiedStatus.Empty
+            QuantifiedStatus = HelperObjects.Enums.eUnitWasteQuantifiedStatus.ContainsNoTrackedItem
         ElseIf dtQuan.Count = 1 Then
             If dtQuan(0).State.ToString.Trim = "Quantified" Then
-                QuantifiedStatus = HelperObjects.Enums.eUnitWasteQuantifiedStatus.AllQuantified
+                QuantifiedStatus = HelperObjects.Enums.eUnitWasteQuantifiedStatus.Quantified
             Else
-                QuantifiedStatus = HelperObjects.Enums.eUnitWasteQuantifiedStatus.AllUnquantified
+                QuantifiedStatus = HelperObjects.Enums.eUnitWasteQuantifiedStatus.UnQuantified
             End If
         Else
-            QuantifiedStatus = HelperObjects.Enums.eUnitWasteQuantifiedStatus.SomeQuantified
+            QuantifiedStatus = HelperObjects.Enums.eUnitWasteQuantifiedStatus.ContainsBothQuantifiedAndUnquantified
         End If
         Return New cRetval(eRetval.Valid)
     End Function

@@ -3,6 +3,7 @@
 ''' </summary>
 Public Module mRetVal
     Public r As cRetval
+    Public RetVal As cRetval
 
     Public Const CrLf As String = vbCrLf
     Public Const Cr As String = vbCr

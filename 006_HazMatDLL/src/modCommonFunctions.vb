@@ -889,7 +889,7 @@ Module modCommonFunctions
                                 ' difference was supplied. Example: a 20 share with a difference
                                 ' of 200 gives 0.20 * 200 = 40. The From-unit amount keeps the
                                 ' unscaled 20.
-                                If Not AllWasteInUnitIsQuantified AndAlso SizeComparison_FromUnit_ToUnit <> cEnums.eUnitSizeComparison.Same AndAlso PercentageDifferenceInUnitSize IsNot Nothing Then
+                                If Not AllWasteInUnitIsQuantified AndAlso SizeComparison_FromUnit_ToUnit <> cEnums.eUnitSizeComparison.SameSize AndAlso PercentageDifferenceInUnitSize IsNot Nothing Then
                                     PercentageOfWasteInUnit = (QtyToTransact_ShippingUOM_PercentageOfTotalQtyIn_ToUnit_OriginalUOM / 100)
                                     QtyToTransact_ShippingUOM_PercentageOfTotalQtyIn_ToUnit_OriginalUOM = Math.Round(PercentageOfWasteInUnit * PercentageDifferenceInUnitSize.Value, 6)
                                 End If

@@ -33,5 +33,33 @@ namespace HazMat.DataObjects.HelperObjects
 
         public string TrackingIDs { get; set; }//  text         Yes           
 
+        /// <summary>
+        /// Styles and types the operations give their messages; a Type of 0 is success.
+        /// </summary>
+        public enum eStyle
+        {
+            OKOnly,
+            ShowMsg_No_Continue
+        }
+
+        public enum eType
+        {
+            Success
+        }
+
+        public enum MessageStyle
+        {
+            Critical_StandardMsg_AcknowledgeButtonOnly,
+            Warning_StandardMsg_YesNoButton
+        }
+
+        public enum MessageType
+        {
+            Information_OK,
+            InformationMessage,
+            Information_Warning,
+            ModalErrorMessage
+        }
+
     }
 }

@@ -20,7 +20,7 @@ Namespace SQLs
         ''' Delete the relevant portion of HZP_Storage_Unit_Chem_Analysis table
         ''' </summary>
         ''' <returns></returns>
-        Function StorageUnits_ChemAnalysis_DeleteActiveUnits(ArchiveMethod As HazMat.Utils.cEnums.eArchiveMethod, ArchiveMethod_WhereValue As String) As String
+        Function StorageUnits_ChemAnalysis_DeleteActiveUnits(ArchiveMethod As cEnums.eArchiveMethod, ArchiveMethod_WhereValue As String) As String
 
             'Determine where clause for archive
             Dim ArchiveWhere As String = ""
@@ -55,7 +55,7 @@ Namespace SQLs
         ''' Copy to history table the relevant portion of HZP_Storage_Unit_Chem_Analysis table
         ''' </summary>
         ''' <returns></returns>
-        Function StorageUnits_ChemAnalysis_CopyUnitsToHistory(ArchiveMethod As HazMat.Utils.cEnums.eArchiveMethod, ArchiveMethod_WhereValue As String, TransGroupID As String) As String
+        Function StorageUnits_ChemAnalysis_CopyUnitsToHistory(ArchiveMethod As cEnums.eArchiveMethod, ArchiveMethod_WhereValue As String, TransGroupID As String) As String
 
             'Determine where clause for archive
             Dim ArchiveWhere As String = ""
@@ -256,7 +256,7 @@ Namespace SQLs
         ''' Copy the relevant portion of tracking ID table to history table
         ''' </summary>
         ''' <returns></returns>
-        Public Async Function TrackedItems_CopyTrackedItemsToHistory(ArchiveMethod As HazMat.Utils.cEnums.eArchiveMethod, ArchiveMethod_WhereValue As String, TransGroupID As String) As Task(Of Boolean)
+        Public Async Function TrackedItems_CopyTrackedItemsToHistory(ArchiveMethod As cEnums.eArchiveMethod, ArchiveMethod_WhereValue As String, TransGroupID As String) As Task(Of Boolean)
 
             Dim StoreManager As IStoreManager = DependencyService.Get(Of IStoreManager)()
             Dim Trackedidstomove As New List(Of HZP_TrackingID)
@@ -311,7 +311,7 @@ Namespace SQLs
         ''' Delete the relevant portion of tracking ID table
         ''' </summary>
         ''' <returns></returns>
-        Public Async Function TrackedItems_DeleteActiveTrackedItems(ArchiveMethod As HazMat.Utils.cEnums.eArchiveMethod, ArchiveMethod_WhereValue As String) As Task(Of Boolean)
+        Public Async Function TrackedItems_DeleteActiveTrackedItems(ArchiveMethod As cEnums.eArchiveMethod, ArchiveMethod_WhereValue As String) As Task(Of Boolean)
 
             Dim Trackedidstomove As New List(Of HZP_TrackingID)
             Dim StoreManager As IStoreManager = DependencyService.Get(Of IStoreManager)()
@@ -357,7 +357,7 @@ Namespace SQLs
         ''' unit matched. An exception from a remove stops the loop and leaves earlier removals in
         ''' place.
         ''' </summary>
-        Public Async Function StorageUnits_DeleteActiveUnits(ArchiveMethod As HazMat.Utils.cEnums.eArchiveMethod, ArchiveMethod_WhereValue As String, ArchivePermanentUnitsAsWell As Boolean, Optional CheckAllSites As Boolean = False) As Task(Of Boolean)
+        Public Async Function StorageUnits_DeleteActiveUnits(ArchiveMethod As cEnums.eArchiveMethod, ArchiveMethod_WhereValue As String, ArchivePermanentUnitsAsWell As Boolean, Optional CheckAllSites As Boolean = False) As Task(Of Boolean)
 
             Dim StoreManager As IStoreManager = DependencyService.Get(Of IStoreManager)()
 
@@ -413,7 +413,7 @@ Namespace SQLs
         ''' <param name="ArchiveMethod"></param>
         ''' <param name="ArchiveMethod_WhereValue"></param>
         ''' <returns></returns>
-        Public Async Function StorageUnits_CopyUnitsToHistory(ArchiveMethod As HazMat.Utils.cEnums.eArchiveMethod, ArchiveMethod_WhereValue As String, TransGroupID As String, Optional CheckAllSites As Boolean = False) As Task(Of Boolean)
+        Public Async Function StorageUnits_CopyUnitsToHistory(ArchiveMethod As cEnums.eArchiveMethod, ArchiveMethod_WhereValue As String, TransGroupID As String, Optional CheckAllSites As Boolean = False) As Task(Of Boolean)
 
             Dim StoreManager As IStoreManager = DependencyService.Get(Of IStoreManager)()
 

@@ -1019,7 +1019,7 @@ Public Class HZ5010
                     ' percentage UOM selects the unquantified check.
                     smtReply2 = CheckLoadLimit_Unquantified(decQtyUOM, "", sStorageUnitType, True, False)
                 Else
-                    smtReply2 = CheckLoadLimit_Quantified(decQtyUOM, sunitUOM, "", sStorageUnitType, True, True, False)
+                    smtReply2 = modCommonFuncs.CheckLoadLimit_Quantified(decQtyUOM, sunitUOM, "", sStorageUnitType, True, True, False)
                 End If
 
                 If smtReply2.IsError Then
@@ -1046,7 +1046,7 @@ Public Class HZ5010
                     Else
                         ' For existing units the quantified check is given the unit ID and a blank
                         ' unit type.
-                        smtReply2 = CheckLoadLimit_Quantified(decQtyUOM, sunitUOM, m_ResponseMessage.PARAM_UnitIDs(i - 1).UnitID.ToString, "", True, True, False)
+                        smtReply2 = modCommonFuncs.CheckLoadLimit_Quantified(decQtyUOM, sunitUOM, m_ResponseMessage.PARAM_UnitIDs(i - 1).UnitID.ToString, "", True, True, False)
                     End If
 
                     If smtReply2.IsError Then

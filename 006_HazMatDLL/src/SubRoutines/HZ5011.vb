@@ -90,7 +90,7 @@ Namespace SubRoutines
                     ElseIf mRetVal.r.IsInvalid = True Then
 
                         objResultsOfCheck.Message _
-                            = String.Format(ReturnCodes.GetDescriptionForReturnCode(ReturnCodes.eReturnCodes.StorageUnit_EmptyRequiresCleaningButNotCleaned),
+                            = String.Format(ReturnCodes.GetDescriptionForReturnCode(ReturnCodes.CODES.StorageUnit_EmptyRequiresCleaningButNotCleaned),
                                             sStorageUnit)
 
                         ' When prompting is off, a dirty unit that needs cleaning is rejected

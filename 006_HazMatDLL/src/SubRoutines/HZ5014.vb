@@ -8,6 +8,10 @@ Namespace SubRoutines
     ''' </summary>
     Public Class HZ5014
 
+        Public Enum eLevelToProcess As Short
+            ProcessUnitLevel
+        End Enum
+
 #Region "Methods"
 
         ''' <summary>
@@ -41,7 +45,7 @@ Namespace SubRoutines
                 ' If sStorageUnit were still Nothing, Trim would throw, and the Catch would report
                 ' RuntimeError.
                 If sStorageUnit.Trim = "" Then
-                    objResponseToCaller.iStatusCode = ReturnCodes.eReturnCodes.StorageUnit_MustBeSpecified
+                    objResponseToCaller.iStatusCode = ReturnCodes.CODES.StorageUnit_MustBeSpecified
                     objResponseToCaller.sStatusMessage = ReturnCodes.GetDescriptionForReturnCode(objResponseToCaller.iStatusCode)
                     Return objResponseToCaller
                 End If
@@ -76,7 +80,7 @@ Namespace SubRoutines
 
                         If mRetVal.r.IsValid = False Then
                             ' Not correct - error
-                            objResponseToCaller.iStatusCode = ReturnCodes.eReturnCodes.RuntimeError
+                            objResponseToCaller.iStatusCode = ReturnCodes.CODES.RuntimeError
                             objResponseToCaller.sStatusMessage = "[HZ5014.AnalyseStorageUnitHazard(2.0)] - " & mRetVal.r.Message
                             Return objResponseToCaller
                         Else
@@ -95,7 +99,7 @@ Namespace SubRoutines
                     ' Only the first row is used, so the query's order decides which waste counts
                     ' as most hazardous. WhatIfWaste is passed to the query as well.
                     If IMECdb.ExecuteQuery(Of HZP_Waste_Master_UNNumber)(SQLs.Query.StorageUnit_RetrieveTopHazWasteCodesinStorageUnit(sStorageUnit, WhatIfWaste), objRsMostHazardousWasteHazardClass, "U") = False Then
-                        objResponseToCaller.iStatusCode = ReturnCodes.eReturnCodes.RuntimeError
+                        objResponseToCaller.iStatusCode = ReturnCodes.CODES.RuntimeError
                         objResponseToCaller.sStatusMessage = "[HZ5014.AnalyseStorageUnitHazard(8.0)] - " & My.Resources.ResourcesNew.ERROR_Retrieving_Hazard_Class_data_for_Unit
                         Return objResponseToCaller
                     Else
@@ -114,7 +118,7 @@ Namespace SubRoutines
                                                                                                sMostHazardousUNNumber)
                                 If bUpdated = False Then
                                     ' something's wrong, we couldn't update it for some reason
-                                    objResponseToCaller.iStatusCode = ReturnCodes.eReturnCodes.RuntimeError
+                                    objResponseToCaller.iStatusCode = ReturnCodes.CODES.RuntimeError
                                     objResponseToCaller.sStatusMessage = "[HZ5014.AnalyseStorageUnitHazard(9.0)] - SQL Error setting Top Hazard"
                                     Return objResponseToCaller
                                 Else
@@ -131,7 +135,7 @@ Namespace SubRoutines
                             Dim bUpdated As Boolean = Await SQLs.Update.StorageUnit_SetTopHazardNull(sStorageUnit)
                             If bUpdated = False Then
                                 ' something's wrong, we couldn't update it for some reason
-                                objResponseToCaller.iStatusCode = ReturnCodes.eReturnCodes.RuntimeError
+                                objResponseToCaller.iStatusCode = ReturnCodes.CODES.RuntimeError
                                 objResponseToCaller.sStatusMessage = "[HZ5014.AnalyseStorageUnitHazard(9.0)] - SQL Error setting Top Hazard Null"
                                 Return objResponseToCaller
                             Else
@@ -147,7 +151,7 @@ Namespace SubRoutines
                 mRetVal.r = cUnit.IsLabPack(sStorageUnit)
                 If mRetVal.r.IsError = True Then
                     ' Error occurred
-                    objResponseToCaller.iStatusCode = ReturnCodes.eReturnCodes.RuntimeError
+                    objResponseToCaller.iStatusCode = ReturnCodes.CODES.RuntimeError
                     objResponseToCaller.sStatusMessage = "[HZ5014.AnalyseStorageUnitHazard(10.0)] - " & My.Resources.ResourcesNew.ERROR_Determining_if_Unit_is_Lab_Pack
                     Return objResponseToCaller
                 ElseIf mRetVal.r.IsValid = False AndAlso mRetVal.r.IsInvalid = True Then
@@ -162,7 +166,7 @@ Namespace SubRoutines
                     Else
                         mRetVal.r = cTrackedItem.GetWasteCodeOfTrackedItemByUnit(sStorageUnit, sWasteCode)
                         If mRetVal.r.IsError = True Then
-                            objResponseToCaller.iStatusCode = ReturnCodes.eReturnCodes.RuntimeError
+                            objResponseToCaller.iStatusCode = ReturnCodes.CODES.RuntimeError
                             objResponseToCaller.sStatusMessage = "[HZ5014.AnalyseStorageUnitHazard(11.0)] - " & My.Resources.ResourcesNew.ERROR_Getting_Waste_in_Unit
                             Return objResponseToCaller
                         End If
@@ -176,7 +180,7 @@ Namespace SubRoutines
                         Dim bUpdated As Boolean = Await SQLs.Update.StorageUnit_SetLastWaste(sStorageUnit, sWasteCode)
                         If bUpdated = False Then
                             ' something's wrong, we couldn't update it for some reason
-                            objResponseToCaller.iStatusCode = ReturnCodes.eReturnCodes.RuntimeError
+                            objResponseToCaller.iStatusCode = ReturnCodes.CODES.RuntimeError
                             objResponseToCaller.sStatusMessage = "[HZ5014.AnalyseStorageUnitHazard(12.0)] - SQL Error setting setting Last Waste of Unit"
                             Return objResponseToCaller
                         Else
@@ -187,12 +191,12 @@ Namespace SubRoutines
                 End If
 
                 ' On success sStatusMessage is left unset.
-                objResponseToCaller.iStatusCode = ReturnCodes.eReturnCodes.NO_ERROR
+                objResponseToCaller.iStatusCode = ReturnCodes.CODES.SUCCESS
                 Return objResponseToCaller
 
             Catch ex As Exception
                 ' add error handling to this function - otherwise crashes nastily
-                objResponseToCaller.iStatusCode = ReturnCodes.eReturnCodes.RuntimeError
+                objResponseToCaller.iStatusCode = ReturnCodes.CODES.RuntimeError
                 objResponseToCaller.sStatusMessage = "Exception within [HZ5014.AnalyseStorageUnitHazard(13.0). Ex = " & ex.Message
                 Return objResponseToCaller
 

@@ -5,6 +5,19 @@ Imports HazMatDLL.SubRoutines.HZ5014
 Namespace SubRoutines
 Public Class HZ5024
 
+    ''' <summary>
+    ''' Values of ReclassifyUnitObject.gsWasteSelectionMode and gsClassifyMode (1 automatic and 2
+    ''' manual classification).
+    ''' </summary>
+    Public Enum eWasteSelectionMode
+        Unit = 1
+        BySearch = 2
+    End Enum
+
+    Public Enum eClassifyMode
+        FullDetails = 3
+    End Enum
+
     Private Shared r As cRetval
 
     ''' <summary>

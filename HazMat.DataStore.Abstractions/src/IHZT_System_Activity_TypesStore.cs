@@ -1,0 +1,11 @@
+using System;
+using System.Collections.Generic;
+using System.Threading.Tasks;
+using HazMat.DataObjects;
+
+namespace HazMat.DataStore.Abstractions
+{
+    public interface IHZT_System_Activity_TypesStore : IBaseStore<HZT_System_Activity_Types>
+    {
+    }
+}

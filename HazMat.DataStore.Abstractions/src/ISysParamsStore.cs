@@ -1,0 +1,11 @@
+using System;
+using System.Collections.Generic;
+using System.Threading.Tasks;
+using HazMat.DataObjects;
+
+namespace HazMat.DataStore.Abstractions
+{
+    public interface ISysParamsStore : IBaseStore<HZT_SysParams>
+    {
+    }
+}
