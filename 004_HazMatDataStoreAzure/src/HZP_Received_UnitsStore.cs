@@ -3,7 +3,6 @@ using HazMat.DataStore.Abstractions;
 using System.Net.Http;
 using Microsoft.WindowsAzure.MobileServices;
 using Microsoft.WindowsAzure.MobileServices.SQLiteStore;
-using Utils.PerformanceMetrics;
 
 namespace HazMat.DataStore.Azure
 {

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Threading.Tasks;
 using Microsoft.WindowsAzure.MobileServices;
-using Microsoft.Azure.Mobile.Client.SQLiteStore;
 using HazMat.DataObjects;
 using HazMat.DataStore.Abstractions;
 using System.Net.Http;

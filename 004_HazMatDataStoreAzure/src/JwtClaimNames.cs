@@ -1,6 +1,5 @@
 using Microsoft.WindowsAzure.MobileServices;
 using HazMat.DataObjects;
-using HazMat.Utils.Constants;
 
 namespace HazMat.DataStore.Azure
 {

@@ -5,7 +5,6 @@ using System.Threading.Tasks;
 using HazMat.DataStore.Abstractions;
 using HazMat.DataObjects;
 using HazMat.Utils;
-using HazMat.DataStore.Abstractions.DTOs;
 using System.Net.Http;
 
 namespace HazMat.DataStore.Azure

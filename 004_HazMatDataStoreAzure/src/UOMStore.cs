@@ -1,4 +1,3 @@
-using Microsoft.WindowsAzure.MobileServices.Files;
 using Microsoft.WindowsAzure.MobileServices;
 using HazMat.DataStore.Abstractions;
 using HazMat.DataObjects;

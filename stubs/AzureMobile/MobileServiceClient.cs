@@ -76,19 +76,3 @@ namespace Microsoft.WindowsAzure.MobileServices
         }
     }
 }
-
-// Some of the app's stores have a using for one of these namespaces and call nothing in it. A
-// namespace exists only with a type in it, so each holds an empty class to keep those usings valid.
-namespace Microsoft.WindowsAzure.MobileServices.Files
-{
-    internal static class NamespaceMarker
-    {
-    }
-}
-
-namespace Microsoft.Azure.Mobile.Client.SQLiteStore
-{
-    internal static class NamespaceMarker
-    {
-    }
-}
