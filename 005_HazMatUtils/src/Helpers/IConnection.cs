@@ -14,7 +14,7 @@ namespace HazMat.Utils.Helpers
         Bluetooth,   // The Bluetooth protocol.
         Dummy,       // Not used in managed code.
         Ethernet,    // An IEEE 802.3 (Ethernet) network.
-        Mobile,      // This is a mobile phone at this platform.
+        Cellular,    // This is a mobile phone at this platform.
         Vpn,         // Virtual Private Network interface.
         Wifi,        // IEEE 802.11 wireless network.
         Wimax,       // Worldwide Interoperability for Microwave Accesss (WiMax).
