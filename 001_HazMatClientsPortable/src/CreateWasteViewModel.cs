@@ -1,6 +1,6 @@
 using HazMat.DataObjects;
 using HazMat.DataObjects.HelperObjects;
-using HazMat.DataObjects.HelperObjects.Enums;
+using static HazMat.DataObjects.HelperObjects.Enums;
 using HazMatDLL;
 using MvvmHelpers;
 using System;
@@ -94,9 +94,9 @@ namespace HazMat.Clients.Portable
             {
                 // Only a status of UnitEmpty is read again from the unit. Any other status is kept
                 // as it was.
-                if (QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.UnitEmpty)
+                if (QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.ContainsNoTrackedItem)
                 {
-                    eUnitWasteQuantifiedStatus val = eUnitWasteQuantifiedStatus.UnitEmpty;
+                    eUnitWasteQuantifiedStatus val = eUnitWasteQuantifiedStatus.ContainsNoTrackedItem;
                     cUnit.Unit_WhatIsQuantifiedStatusOfWasteInUnit(newWaste.storageUnitObject.HZ_Unit, ref val);
                     QuantifiedStatusOfWasteInUnit = val;
                 }
@@ -480,14 +480,14 @@ namespace HazMat.Clients.Portable
                     // unit from a clean state.
                     if (value == null)
                     {
-                        QuantifiedStatusOfWasteInUnit = eUnitWasteQuantifiedStatus.UnitEmpty;
+                        QuantifiedStatusOfWasteInUnit = eUnitWasteQuantifiedStatus.ContainsNoTrackedItem;
                         calculateCurrentWeightInUnit();
                     }
                     else
                     {
                         // The status is read from the unit's stored waste before the weight is
                         // worked out, because the calculation branches on it.
-                        eUnitWasteQuantifiedStatus val = eUnitWasteQuantifiedStatus.UnitEmpty;
+                        eUnitWasteQuantifiedStatus val = eUnitWasteQuantifiedStatus.ContainsNoTrackedItem;
                         cUnit.Unit_WhatIsQuantifiedStatusOfWasteInUnit(newWaste.storageUnitObject.HZ_Unit, ref val);
                         QuantifiedStatusOfWasteInUnit = val;
                         calculateCurrentWeightInUnit();
@@ -680,7 +680,7 @@ namespace HazMat.Clients.Portable
         /// </summary>
         public bool AllowCreateQuantified()
         {
-            if (QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.QuantifiedOnly)
+            if (QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.Quantified)
             {
                 return true;
             }
@@ -695,7 +695,7 @@ namespace HazMat.Clients.Portable
                 }
             }
 
-            if (QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.UnitEmpty)
+            if (QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.ContainsNoTrackedItem)
             {
                 return true;
             }
@@ -709,11 +709,11 @@ namespace HazMat.Clients.Portable
         /// </summary>
         public bool AllowPercentageEstimateOfUnitOrUnitTypesMaxCapacity()
         {
-            if (QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.UnquantifiedOnly)
+            if (QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.UnQuantified)
             {
                 return false;
             }
-            if (UnitOrUnitTypeHasMaxCapacity && QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.QuantifiedOnly)
+            if (UnitOrUnitTypeHasMaxCapacity && QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.Quantified)
             {
                 return true;
             }
@@ -727,7 +727,7 @@ namespace HazMat.Clients.Portable
                 }
             }
 
-            if (UnitOrUnitTypeHasMaxCapacity && QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.UnitEmpty)
+            if (UnitOrUnitTypeHasMaxCapacity && QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.ContainsNoTrackedItem)
             {
                 return true;
             }
@@ -1085,7 +1085,7 @@ namespace HazMat.Clients.Portable
                 {
                     if (StorageUnitObject != null)
                     {
-                        if (QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.UnitEmpty || QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.UnquantifiedOnly)
+                        if (QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.ContainsNoTrackedItem || QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.UnQuantified)
                         {
                             if (UnitOrUnitTypeHasPercentageLoadLimit == true)
                             {
@@ -1113,8 +1113,8 @@ namespace HazMat.Clients.Portable
                 {
                     if (StorageUnitObject != null)
                     {
-                        if ((QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.UnitEmpty
-                            || QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.QuantifiedOnly)
+                        if ((QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.ContainsNoTrackedItem
+                            || QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.Quantified)
                             && UnitOrUnitTypeHasMaxCapacity == true)
                         {
                             if (CreateWasteUOMisTareUOM() == true) // (create waste uom is same as the tare uom).
@@ -1366,7 +1366,7 @@ namespace HazMat.Clients.Portable
                     // away from UnquantifiedOnly leaves them hidden.
                     newWaste.QuantifiedStatusOfWasteInUnit = value;
                     // when the unit holds unquantified waste, then we "hide" the requirement to quantify the weight.
-                    if (newWaste.QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.UnquantifiedOnly)
+                    if (newWaste.QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.UnQuantified)
                     {
                         ExactWeightOrEstimate_Visible = false; // can only estimate.
                         OnPropertyChanged("ExactWeightOrEstimate_Visible");
@@ -2118,12 +2118,12 @@ namespace HazMat.Clients.Portable
                 switch (QuantifiedStatusOfWasteInUnit)
                 {
                     // A unit holding both kinds of waste cannot be given as one number.
-                    case eUnitWasteQuantifiedStatus.QuantifiedAndUnquantified:
+                    case eUnitWasteQuantifiedStatus.ContainsBothQuantifiedAndUnquantified:
                         _ErrorCalculatingCurrentWeightInUnit = "BOTH QUANTIFIED & UNQUANTIFIED";
                         CurrentWeightInUnit = null;
                         break;
 
-                    case eUnitWasteQuantifiedStatus.QuantifiedOnly:
+                    case eUnitWasteQuantifiedStatus.Quantified:
                         {
                             // With no UOM chosen, the HZ_Qty values are summed as recorded, with
                             // no conversion between their units.
@@ -2159,19 +2159,19 @@ namespace HazMat.Clients.Portable
                             }
                             break;
                         }
-                    case eUnitWasteQuantifiedStatus.UnitEmpty:
+                    case eUnitWasteQuantifiedStatus.ContainsNoTrackedItem:
                         // An empty unit counts as 0, not null, so the projection arithmetic still
                         // runs.
                         CurrentWeightInUnit = 0;
                         break;
 
-                    case eUnitWasteQuantifiedStatus.QuantifiedUnknown:
+                    case eUnitWasteQuantifiedStatus.Error:
                         _ErrorCalculatingCurrentWeightInUnit = "ERROR DETERMINING QUANTIFIED STATUS";
                         CurrentWeightInUnit = null;
                         break;
 
 
-                    case eUnitWasteQuantifiedStatus.UnquantifiedOnly:
+                    case eUnitWasteQuantifiedStatus.UnQuantified:
                         {
                             // Unquantified contents have no weight, so only a percentage entry can
                             // build on them.
@@ -3199,13 +3199,13 @@ namespace HazMat.Clients.Portable
         {
             if (StorageUnitObject != null) // existing unit
             {
-                if (QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.QuantifiedOnly)
+                if (QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.Quantified)
                 {
                     // basically force the uom to be the same as what is in the unit.
                     HZP_TrackingID tmpHold = TrackingIDs.Where(t => t.HZ_Unit.ToUpper().Trim() == StorageUnitObject.HZ_Unit.ToUpper()).FirstOrDefault();
                     await setUOMByString(tmpHold.HZ_OriginalUOM.ToUpper());
                 }
-                else if (QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.UnquantifiedOnly)
+                else if (QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.UnQuantified)
                 {
                     // basically force the uom to be a % (as this is all that is supported for unquantifed waste) (hence forcing the percent form).
                     await setUOMByString(Globals.PercentageUom.ToUpper().Trim());

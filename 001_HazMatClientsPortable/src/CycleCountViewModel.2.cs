@@ -12,7 +12,6 @@ using HazMat.DataObjects;
 using HazMat.DataObjects.HelperObjects;
 using Plugin.Geolocator;
 using Plugin.DeviceInfo;
-using HazMatDLL.PalletWrapByPass;
 using Microsoft.AppCenter.Crashes;
 
 namespace HazMat.Clients.Portable

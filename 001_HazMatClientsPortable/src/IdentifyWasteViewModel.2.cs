@@ -3,7 +3,6 @@ using System.Linq;
 using MvvmHelpers;
 using HazMat.DataObjects;
 using HazMat.DataStore.Abstractions;
-using HazMat.Interfaces;
 using Xamarin.Forms;
 using System.Threading.Tasks;
 

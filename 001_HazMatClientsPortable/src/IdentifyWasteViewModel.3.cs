@@ -9,10 +9,7 @@ namespace HazMat.Clients.Portable
     using HazMat.DataObjects;
     using HazMat.DataStore.Abstractions;
     using System.Threading.Tasks;
-    using Utilities;
     using Helpers;
-    using SageSql;
-    using HazMat.Controllers;
 
     public partial class IdentifyWasteViewModel : ViewModelBase
     {

@@ -50,7 +50,7 @@ namespace HazMat.Clients.Portable
                         // zero.
                         switch (_QuantifiedStatusOfWasteInUnit)
                         {
-                            case Enums.eUnitWasteQuantifiedStatus.Containers_Quantified:
+                            case Enums.eUnitWasteQuantifiedStatus.Quantified:
                                 Result = HazMatDLL.cUnit.GetUOMOfFirstQuantifiedNonComponent(TargetFilter,  out iUOM);
                                 if (!Result.IsError())
                                 {
@@ -87,10 +87,8 @@ namespace HazMat.Clients.Portable
                                 }
                                 break;
 
-                            case Enums.eUnitWasteQuantifiedStatus.UnQuantifiedWaste_PresentWithQuantifiedWaste:
-                            case Enums.eUnitWasteQuantifiedStatus.QuantifiedWaste_PresentWithUnquantifiedWaste:
-                            case Enums.eUnitWasteQuantifiedStatus.UnQuantifiedPlus_PresentWithQuantifiedWaste:
-                            case Enums.eUnitWasteQuantifiedStatus.Empty:
+                            case Enums.eUnitWasteQuantifiedStatus.ContainsBothQuantifiedAndUnquantified:
+                            case Enums.eUnitWasteQuantifiedStatus.ContainsNoTrackedItem:
                             default:
                                 break;
                         }

@@ -286,7 +286,7 @@ namespace HazMat.Clients.Portable
         /// <summary>
         /// Starts as Empty, so Value_TotalQty reads "EMPTY" until a status is assigned.
         /// </summary>
-        private eUnitWasteQuantifiedStatus _QuantifiedStatusOfWasteInUnit = eUnitWasteQuantifiedStatus.Empty;
+        private eUnitWasteQuantifiedStatus _QuantifiedStatusOfWasteInUnit = eUnitWasteQuantifiedStatus.ContainsNoTrackedItem;
         public decimal TotalQty { get; set; }
         private string UOM { get; set; }
         public string Caption_TotalQty => StorageUnitObject == null ? "" : Localize.GetString("Quantity_In_Unit", "") + ": ";
@@ -301,11 +301,11 @@ namespace HazMat.Clients.Portable
 
                 switch (_QuantifiedStatusOfWasteInUnit)
                 {
-                    case eUnitWasteQuantifiedStatus.Both:
+                    case eUnitWasteQuantifiedStatus.ContainsBothQuantifiedAndUnquantified:
                         return "Contains both [Quantified] & [Unquantified] Waste Items.";
-                    case eUnitWasteQuantifiedStatus.Empty:
+                    case eUnitWasteQuantifiedStatus.ContainsNoTrackedItem:
                         return "EMPTY";
-                    case eUnitWasteQuantifiedStatus.ErrorEvaluating:
+                    case eUnitWasteQuantifiedStatus.Error:
                         return "Error Evaluating Quantified Status of Waste in Unit";
                     case eUnitWasteQuantifiedStatus.Quantified:
                         // Quantified totals show the unit of measure in lower case, while
@@ -314,10 +314,9 @@ namespace HazMat.Clients.Portable
                         // the current culture. UOM must be set before either status is shown, or
                         // ToLower throws.
                         return TotalQty.ToString("N2") + " " + UOM.ToLower();
-                    case eUnitWasteQuantifiedStatus.Unquantified:
+                    case eUnitWasteQuantifiedStatus.UnQuantified:
                         return TotalQty.ToString("N2") + " " + UOM;
-                    // ErrorNA and any unlisted status fall through to an empty value.
-                    case eUnitWasteQuantifiedStatus.ErrorNA:
+                    // Any unlisted status falls through to an empty value.
                     default:
                         return "";
                 }

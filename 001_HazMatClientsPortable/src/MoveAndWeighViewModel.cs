@@ -12,7 +12,7 @@ using System.Net.Http;
 using System.Runtime.CompilerServices;
 using System.Threading.Tasks;
 using Xamarin.Forms;
-using HazMat.DataObjects.HelperObjects.Enums;
+using static HazMat.DataObjects.HelperObjects.Enums;
 using HazMatDLL;
 
 namespace HazMat.Clients.Portable
@@ -311,7 +311,7 @@ namespace HazMat.Clients.Portable
                 if (oMoveAndWeigh.QuantifiedStatusOfWasteInUnit==null)
                     return false;
 
-                if (oMoveAndWeigh.QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.Quantified | oMoveAndWeigh.QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.Unquantified)
+                if (oMoveAndWeigh.QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.Quantified | oMoveAndWeigh.QuantifiedStatusOfWasteInUnit == eUnitWasteQuantifiedStatus.UnQuantified)
                     return true;
                 else
                     return false;
@@ -434,7 +434,7 @@ namespace HazMat.Clients.Portable
                     unitContainsWasteAndIsQuantifiedOrUnquantified = false;
 
                 else
-                    unitContainsWasteAndIsQuantifiedOrUnquantified = value == eUnitWasteQuantifiedStatus.Quantified | value == eUnitWasteQuantifiedStatus.Unquantified;
+                    unitContainsWasteAndIsQuantifiedOrUnquantified = value == eUnitWasteQuantifiedStatus.Quantified | value == eUnitWasteQuantifiedStatus.UnQuantified;
 
             }
         }
@@ -802,13 +802,13 @@ namespace HazMat.Clients.Portable
 
                 switch (oMoveAndWeigh.QuantifiedStatusOfWasteInUnit)
                 {
-                    case eUnitWasteQuantifiedStatus.Quantified_And_Unquantified:
+                    case eUnitWasteQuantifiedStatus.ContainsBothQuantifiedAndUnquantified:
                         txt = "Container contains both Quantified & Unquantified";
                         break;
-                    case eUnitWasteQuantifiedStatus.Empty:
+                    case eUnitWasteQuantifiedStatus.ContainsNoTrackedItem:
                         txt = "No Waste Item in Container";
                         break;
-                    case eUnitWasteQuantifiedStatus.NULL:
+                    case eUnitWasteQuantifiedStatus.Error:
                         txt = "Error determining the quantified status of the Container";
                         break;
                     case eUnitWasteQuantifiedStatus.Quantified:
@@ -845,7 +845,7 @@ namespace HazMat.Clients.Portable
                             }
                         }
                         break;
-                    case eUnitWasteQuantifiedStatus.Unquantified:
+                    case eUnitWasteQuantifiedStatus.UnQuantified:
                         if (_currentWeightVolumeInNewUOM.HasValue)
                         {
                             txt = Math.Round((decimal)_currentWeightVolumeInNewUOM, 2, MidpointRounding.AwayFromZero).ToString("N").Trim() + " %";
@@ -1248,7 +1248,7 @@ namespace HazMat.Clients.Portable
         /// </summary>
         private async void calculateCurrentWeightVolumeInContainer()
         {
-            eUnitWasteQuantifiedStatus quantifiedStatus = eUnitWasteQuantifiedStatus.Empty;
+            eUnitWasteQuantifiedStatus quantifiedStatus = eUnitWasteQuantifiedStatus.ContainsNoTrackedItem;
             // The status starts as Empty, so if the call fails without setting it, the unit reads
             // as Empty rather than keeping an older status.
             cRV = cUnit.Unit_WhatIsQuantifiedStatusOfWasteInUnit(oMoveAndWeigh.unitObject.HZ_Unit, ref quantifiedStatus);

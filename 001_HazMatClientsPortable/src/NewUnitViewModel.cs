@@ -12,12 +12,10 @@ using HazMat.DataStore.Abstractions;
 using HazMat.DataStore.Azure;
 using HazMat.DataObjects;
 using HazMat.DataObjects.HelperObjects;
-using HazMat.DataObjects.DataObjectHelperClasses;
 using HazMat.Utils.Helpers;
 
 using Plugin.Geolocator.Abstractions;
 using Plugin.Geolocator;
-using HazMatDLL.Common;
 
 namespace HazMat.Clients.Portable
 {
@@ -89,9 +87,9 @@ namespace HazMat.Clients.Portable
 						// A unit that still holds waste can only be reused when its contents match
 						// this menu's TreatAsQuantified setting; a unit holding both kinds is
 						// always refused.
-						if (enumUnitWasteQuantifiedStatus != eUnitWasteQuantifiedStatus.Empty)
+						if (enumUnitWasteQuantifiedStatus != eUnitWasteQuantifiedStatus.ContainsNoTrackedItem)
 						{
-							if (enumUnitWasteQuantifiedStatus == eUnitWasteQuantifiedStatus.Both)
+							if (enumUnitWasteQuantifiedStatus == eUnitWasteQuantifiedStatus.ContainsBothQuantifiedAndUnquantified)
 							{
 								msg = string.Format("The Unit ({0}) exists in the system already but cannot be re-used becacuse it contains both Quantified & Unquantified Waste.",
 										(string)StorageUnitObject.HZ_Unit);
@@ -107,7 +105,7 @@ namespace HazMat.Clients.Portable
 								ret.Add(new Msg_Action() { Style = (int)AlertStyle.Error, Type = (int)MessageType.Client, Message = msg });
 								return ret;
 							}
-							if ((enumUnitWasteQuantifiedStatus == eUnitWasteQuantifiedStatus.Unquantified) && (newUnit.gbTreatAsQuantified == true))
+							if ((enumUnitWasteQuantifiedStatus == eUnitWasteQuantifiedStatus.UnQuantified) && (newUnit.gbTreatAsQuantified == true))
 							{
 								msg = string.Format("The Unit ({0}) exists in the system already but cannot be re-used becacuse it contains Unquantified Waste whereas this Menu Option is creating Quantified Waste.",
 										(string)StorageUnitObject.HZ_Unit);

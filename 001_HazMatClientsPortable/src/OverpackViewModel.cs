@@ -1,7 +1,6 @@
 using HazMat.DataObjects;
-using HazMat.DataObjects.BaselSynonyms;
 using HazMat.DataObjects.HelperObjects;
-using HazMat.DataObjects.HelperObjects.Enums;
+using static HazMat.DataObjects.HelperObjects.Enums;
 using HazMat.Utils.Helpers;
 using MvvmHelpers;
 using System;
@@ -66,7 +65,7 @@ namespace HazMat.Clients.Portable
                 {
                     return "";
                 }
-                return HazMat.Utils.Helpers.Localize.GetString("Site", "") + ": ";
+                return Localize.GetString("Site", "") + ": ";
             }
         }
         public string Value_Site
@@ -105,7 +104,7 @@ namespace HazMat.Clients.Portable
                 {
                     return "";
                 }
-                return HazMat.Utils.Helpers.Localize.GetString("Zone", "") + ": ";
+                return Localize.GetString("Zone", "") + ": ";
             }
         }
         public string Value_Zone
@@ -143,7 +142,7 @@ namespace HazMat.Clients.Portable
                 {
                     return "";
                 }
-                return HazMat.Utils.Helpers.Localize.GetString("Location", "") + ": ";
+                return Localize.GetString("Location", "") + ": ";
             }
         }
         public string Value_Location
@@ -168,7 +167,7 @@ namespace HazMat.Clients.Portable
                 {
                     return "";
                 }
-                return HazMat.Utils.Helpers.Localize.GetString("UnitID", "") + ": ";
+                return Localize.GetString("UnitID", "") + ": ";
             }
         }
         public string Value_UnitID
@@ -194,7 +193,7 @@ namespace HazMat.Clients.Portable
                 {
                     return "";
                 }
-                return HazMat.Utils.Helpers.Localize.GetString("Unit_Type", "") + ": ";
+                return Localize.GetString("Unit_Type", "") + ": ";
             }
         }
         public string Value_UnitType
@@ -219,7 +218,7 @@ namespace HazMat.Clients.Portable
                 {
                     return "";
                 }
-                return HazMat.Utils.Helpers.Localize.GetString("Top_Hazard", "") + ": ";
+                return Localize.GetString("Top_Hazard", "") + ": ";
             }
         }
         public string Value_TopHazard
@@ -244,7 +243,7 @@ namespace HazMat.Clients.Portable
                 {
                     return "";
                 }
-                return HazMat.Utils.Helpers.Localize.GetString("Last_Waste", "") + ": ";
+                return Localize.GetString("Last_Waste", "") + ": ";
             }
         }
         public string Value_LastWaste
@@ -297,7 +296,7 @@ namespace HazMat.Clients.Portable
                 }
                 // This key already includes the colon, so only a space is appended, unlike the
                 // other captions that add ": ".
-                return HazMat.Utils.Helpers.Localize.GetString("Clean:", "") + " ";
+                return Localize.GetString("Clean:", "") + " ";
             }
         }
         public string Value_CleanYN
@@ -313,15 +312,15 @@ namespace HazMat.Clients.Portable
                 // maps to Yes or No, and anything else, including null or lower case, shows NA.
                 if (this.IntoUnitObject.HZ_Clean == "Y")
                 {
-                    return HazMat.Utils.Helpers.Localize.GetString("Yes", "");
+                    return Localize.GetString("Yes", "");
                 }
                 else if (this.IntoUnitObject.HZ_Clean == "N")
                 {
-                    return HazMat.Utils.Helpers.Localize.GetString("No", "");
+                    return Localize.GetString("No", "");
                 }
                 else
                 {
-                    return HazMat.Utils.Helpers.Localize.GetString("NA", "");
+                    return Localize.GetString("NA", "");
                 }
 
             }
@@ -334,7 +333,7 @@ namespace HazMat.Clients.Portable
                 {
                     return "";
                 }
-                return HazMat.Utils.Helpers.Localize.GetString("Disposal_Route", "") + ": ";
+                return Localize.GetString("Disposal_Route", "") + ": ";
             }
         }
         public string Value_DisposalRoute
@@ -356,7 +355,7 @@ namespace HazMat.Clients.Portable
                 {
                     return "";
                 }
-                return HazMat.Utils.Helpers.Localize.GetString("Date_Created", "") + ": ";
+                return Localize.GetString("Date_Created", "") + ": ";
             }
         }
         public string Value_DateTimeCreated
@@ -377,7 +376,7 @@ namespace HazMat.Clients.Portable
                 }
                 else
                 {
-                    return HazMat.Utils.Helpers.Localize.GetString("NA", "");
+                    return Localize.GetString("NA", "");
                 }
             }
         }
@@ -389,7 +388,7 @@ namespace HazMat.Clients.Portable
                 {
                     return "";
                 }
-                return HazMat.Utils.Helpers.Localize.GetString("Oldest_Item", "") + ": ";
+                return Localize.GetString("Oldest_Item", "") + ": ";
             }
         }
         public string Value_DateTimeOldest
@@ -407,7 +406,7 @@ namespace HazMat.Clients.Portable
                 }
                 else
                 {
-                    return HazMat.Utils.Helpers.Localize.GetString("NA", "");
+                    return Localize.GetString("NA", "");
                 }
             }
         }
@@ -419,7 +418,7 @@ namespace HazMat.Clients.Portable
                 {
                     return "";
                 }
-                return HazMat.Utils.Helpers.Localize.GetString("Last_Cleaned", "") + ": ";
+                return Localize.GetString("Last_Cleaned", "") + ": ";
             }
         }
         public string Value_DateTimeCleaned
@@ -437,7 +436,7 @@ namespace HazMat.Clients.Portable
                 }
                 else
                 {
-                    return HazMat.Utils.Helpers.Localize.GetString("NA", "");
+                    return Localize.GetString("NA", "");
                 }
             }
         }
@@ -449,7 +448,7 @@ namespace HazMat.Clients.Portable
                 {
                     return "";
                 }
-                return HazMat.Utils.Helpers.Localize.GetString("Date_Active", "") + ": ";
+                return Localize.GetString("Date_Active", "") + ": ";
             }
         }
         public string Value_DateTimeActive
@@ -467,7 +466,7 @@ namespace HazMat.Clients.Portable
                 }
                 else
                 {
-                    return HazMat.Utils.Helpers.Localize.GetString("NA", "");
+                    return Localize.GetString("NA", "");
                 }
             }
         }
@@ -479,7 +478,7 @@ namespace HazMat.Clients.Portable
                 {
                     return "";
                 }
-                return HazMat.Utils.Helpers.Localize.GetString("Date_Last_Seen", "") + ": ";
+                return Localize.GetString("Date_Last_Seen", "") + ": ";
             }
         }
         public string Value_DateTimeLastSeen
@@ -497,7 +496,7 @@ namespace HazMat.Clients.Portable
                 }
                 else
                 {
-                    return HazMat.Utils.Helpers.Localize.GetString("NA", "");
+                    return Localize.GetString("NA", "");
                 }
             }
         }
@@ -509,7 +508,7 @@ namespace HazMat.Clients.Portable
                 {
                     return "";
                 }
-                return HazMat.Utils.Helpers.Localize.GetString("Compliance_Date", "") + ": ";
+                return Localize.GetString("Compliance_Date", "") + ": ";
             }
         }
         public string Value_DateTimeCompliance
@@ -527,7 +526,7 @@ namespace HazMat.Clients.Portable
                 }
                 else
                 {
-                    return HazMat.Utils.Helpers.Localize.GetString("NA", "");
+                    return Localize.GetString("NA", "");
                 }
             }
         }
@@ -538,7 +537,7 @@ namespace HazMat.Clients.Portable
         /// The waste in the target unit starts out counted as Empty until something sets a
         /// different status.
         /// </summary>
-        private HazMat.DataObjects.HelperObjects.Enums.eUnitWasteQuantifiedStatus _QuantifiedStatusOfWasteInUnit = eUnitWasteQuantifiedStatus.Empty;
+        private HazMat.DataObjects.HelperObjects.Enums.eUnitWasteQuantifiedStatus _QuantifiedStatusOfWasteInUnit = eUnitWasteQuantifiedStatus.ContainsNoTrackedItem;
 
         private string _ErrorMsgTotalQtyInUnit = "";
 
@@ -550,7 +549,7 @@ namespace HazMat.Clients.Portable
                 {
                     return "";
                 }
-                return HazMat.Utils.Helpers.Localize.GetString("Quantity_In_Unit", "") + ": ";
+                return Localize.GetString("Quantity_In_Unit", "") + ": ";
             }
         }
         public string Value_TotalQty
@@ -581,7 +580,7 @@ namespace HazMat.Clients.Portable
                 {
                     return "";
                 }
-                return HazMat.Utils.Helpers.Localize.GetString("Number_Of_Unit", "") + ": ";
+                return Localize.GetString("Number_Of_Unit", "") + ": ";
             }
         }
         public string Value_TotalUnits
