@@ -1,6 +1,5 @@
 using System;
 using Xamarin.Forms;
-using Syncfusion.XForms.ComboBox;
 using ZXing.Net.Mobile.Forms;
 using HazMat.DataObjects;
 using HazMat.DataObjects.HelperObjects;
