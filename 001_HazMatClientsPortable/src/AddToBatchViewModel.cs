@@ -63,7 +63,7 @@ namespace HazMat.Clients.Portable
             // batches.
             if (BatchesForSiteNotCompleted.Count <= 0)
             {
-                BatchesForSiteNotCompleted.ReplaceRange(await StoreManager.Batch_InfoStore.GetBatchesForSite(Globals.user.HZ_Site, incorporateContainerCount: false, completedBatches: false));
+                BatchesForSiteNotCompleted.ReplaceRange(await StoreManager.Batch_InfoStore.GetBatchesForSite(Globals.user.HZ_Site, includeCompleted: false));
             }
         }
 
@@ -74,7 +74,7 @@ namespace HazMat.Clients.Portable
             {
                 // Unlike the list above, this includes completed batches, so a scanned container's
                 // current batch can be found even when that batch is finished.
-                AllBatchesForSite.ReplaceRange(await StoreManager.Batch_InfoStore.GetBatchesForSite(Globals.user.HZ_Site, incorporateContainerCount: false));
+                AllBatchesForSite.ReplaceRange(await StoreManager.Batch_InfoStore.GetBatchesForSite(Globals.user.HZ_Site, includeCompleted: true));
             }
         }
 

@@ -126,7 +126,7 @@ namespace HazMat.Clients.Portable
                 receiveObject.zoneToReceiveTo = this.MoveZone;
                 // A fixed reason with an empty code is sent with every receive from this screen.
                 receiveObject.ReasonCode = new HZP_Received_Unit_Reasons() { HZ_ReasonCode = "", HZ_Description = "Ok" };
-                return await receive_Unit.Receive_Units(receiveObject, Globals.user, soh);
+                return await receive_Unit.Receive_Back(receiveObject, Globals.user, soh);
             }
             catch (Exception Ex)
             {
@@ -2137,11 +2137,11 @@ namespace HazMat.Clients.Portable
                                 // All waste in the unit must convert into the chosen UOM before it
                                 // is summed, or the sum would mix units.
                                 retval = cUnit.AllWasteInUnitCanBeConvertedIntoSpecifiedUOM(newWaste.storageUnitObject.HZ_Unit, UOM.HZ_UOM);
-                                if (retval.Type == eRetval.RETVAL_OK)
+                                if (retval.Type == eRetval.Valid)
                                 {
                                     decimal tmpSumOfWasteInUnitInSpecifiedUOM = 0;
                                     retval = cUnit.SumTheWasteInUnitInSpecifiedUOM(newWaste.storageUnitObject.HZ_Unit, UOM.HZ_UOM, ref tmpSumOfWasteInUnitInSpecifiedUOM);
-                                    if (retval.Type == eRetval.RETVAL_OK)
+                                    if (retval.Type == eRetval.Valid)
                                     {
                                         CurrentWeightInUnit = tmpSumOfWasteInUnitInSpecifiedUOM;
                                     }
@@ -2185,7 +2185,7 @@ namespace HazMat.Clients.Portable
                             {
                                 decimal tmpSumOfWasteInUnitInSpecifiedUOM = 0;
                                 retval = cUnit.SumUnquantified(newWaste.storageUnitObject.HZ_Unit, ref tmpSumOfWasteInUnitInSpecifiedUOM);
-                                if (retval.Type == eRetval.RETVAL_OK)
+                                if (retval.Type == eRetval.Valid)
                                 {
                                     CurrentWeightInUnit = tmpSumOfWasteInUnitInSpecifiedUOM;
                                 }

@@ -42,7 +42,7 @@ namespace HazMat.Clients.Portable
                     StorageUnitHistory.ReplaceRange(HistoryItems);
 
                     // -- START calculate total qty in unit
-                    Result = HazMatDLL.cUnit.Unit_WhatIsQuantifiedStatusOfWasteInUnit(TargetFilter, out _QuantifiedStatusOfWasteInUnit);
+                    Result = HazMatDLL.cUnit.Unit_WhatIsQuantifiedStatusOfWasteInUnit(TargetFilter, ref _QuantifiedStatusOfWasteInUnit);
                     if (!Result.IsError())
                     {
                         // Only purely quantified or purely unquantified units get a total; mixed
@@ -51,7 +51,7 @@ namespace HazMat.Clients.Portable
                         switch (_QuantifiedStatusOfWasteInUnit)
                         {
                             case Enums.eUnitWasteQuantifiedStatus.Quantified:
-                                Result = HazMatDLL.cUnit.GetUOMOfFirstQuantifiedNonComponent(TargetFilter,  out iUOM);
+                                Result = HazMatDLL.cUnit.GetUOMOfFirstQuantifiedNonComponent(TargetFilter,  ref iUOM);
                                 if (!Result.IsError())
                                 {
                                     // The unit of the first quantified non-component item becomes
@@ -61,7 +61,7 @@ namespace HazMat.Clients.Portable
                                     if ( Result.IsValid() )
                                     {
                                         // SUM the Quantities
-                                        Result = HazMatDLL.cUnit.SumTheWasteInUnitInSpecifiedUOM(TargetFilter, iUOM, out iTotalQty);
+                                        Result = HazMatDLL.cUnit.SumTheWasteInUnitInSpecifiedUOM(TargetFilter, iUOM, ref iTotalQty);
                                         if (!Result.IsValid() )
                                         {
                                             // The error text is set only on the failed branch; it
@@ -80,7 +80,7 @@ namespace HazMat.Clients.Portable
                             case Enums.eUnitWasteQuantifiedStatus.UnQuantified:
                                 // sum UnQuantNum
                                 iUOM = "%";
-                                Result = HazMatDLL.cUnit.SumUnquantified(StorageUnitObject.HZ_Unit, out iTotalQty);
+                                Result = HazMatDLL.cUnit.SumUnquantified(StorageUnitObject.HZ_Unit, ref iTotalQty);
                                 if (!Result.IsValid())
                                 {
                                     _ErrorMsgTotalQtyInUnit = "CANNOT SUM CURRENT UNQUANTIFIED";

@@ -654,7 +654,7 @@ namespace HazMat.Clients.Portable
                 HZP_System_History trans = new HZP_System_History
                 {
                     HZ_InstallationCode = Globals.user.HZ_InstallationCode,
-                    HZ_ActivityCode = ((int)cEnums_Voyager.eActivityCode.RejectClientContainer).ToString(),
+                    HZ_ActivityCode = ((int)cEnums.eActivityCode.Container_Rejected).ToString(),
                     HZ_Comment = msg,
                     HZ_InUnit = unit.HZ_Unit,
                     HZ_Site = Globals.user.HZ_Site
@@ -871,7 +871,7 @@ namespace HazMat.Clients.Portable
                 HZP_System_History trans = new HZP_System_History
                 {
                     HZ_InstallationCode = Globals.user.HZ_InstallationCode,
-                    HZ_ActivityCode = ((int)cEnums_Voyager.eActivityCode.AcceptClientContainer).ToString(),
+                    HZ_ActivityCode = ((int)cEnums.eActivityCode.Container_Accepted).ToString(),
                     HZ_Comment = msg,
                     HZ_InUnit = unit.HZ_Unit,
                     HZ_Site = Globals.user.HZ_Site

@@ -1385,7 +1385,7 @@ namespace HazMat.Clients.Portable
                     HZP_System_History HistoryEvent = new HZP_System_History
                     {
                         HZ_InstallationCode = Globals.user.HZ_InstallationCode,
-                        HZ_ActivityCode = ((int)cAH.eHazMatActivity.UnitTransferred).ToString(),
+                        HZ_ActivityCode = ((int)cEnums.eActivityCode.Storage_Unit_Moved_Between_Zones).ToString(),
                         HZ_SourceObject = currentZone,
                         HZ_TargetObject = targetZoneObject.HZ_Zone,
                         HZ_Comment = msg,
@@ -1428,7 +1428,7 @@ namespace HazMat.Clients.Portable
                             HZP_System_History HistoryEvent2 = new HZP_System_History
                             {
                                 HZ_InstallationCode = Globals.user.HZ_InstallationCode,
-                                HZ_ActivityCode = ((int)cAH.eHazMatActivity.AdjustedUnitWeightOrVol).ToString(),
+                                HZ_ActivityCode = ((int)cEnums.eActivityCode.Storage_Unit_Quantified).ToString(),
                                 HZ_TargetObject = oMNW.newUOMObject.HZ_UOM,
                                 HZ_TargetQty = (decimal)oMNW.qtyToTransact,
                                 HZ_Comment = msg,

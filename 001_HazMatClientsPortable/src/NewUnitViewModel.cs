@@ -12,6 +12,7 @@ using HazMat.DataStore.Abstractions;
 using HazMat.DataStore.Azure;
 using HazMat.DataObjects;
 using HazMat.DataObjects.HelperObjects;
+using static HazMat.DataObjects.HelperObjects.Enums;
 using HazMat.Utils.Helpers;
 
 using Plugin.Geolocator.Abstractions;
@@ -69,16 +70,16 @@ namespace HazMat.Clients.Portable
 						// not inspected, and the quantified-status check below decides whether the
 						// contents block reuse.
 						retval = cUnit.IsEmpty((string)StorageUnitObject.HZ_Unit);
-						if (retval.Type == cEnums.eRetval.unknownError)
+						if (retval.Type == eRetval.Error)
 						{
 							ret.Add(new Msg_Action() { Style = (int)AlertStyle.Error, Type = (int)MessageType.Client, Message = retval.Message });
 							return ret;
 						}
 
-						eUnitWasteQuantifiedStatus enumUnitWasteQuantifiedStatus = eUnitWasteQuantifiedStatus.Unknown;
+						eUnitWasteQuantifiedStatus enumUnitWasteQuantifiedStatus = eUnitWasteQuantifiedStatus.Error;
 						retval = cUnit.Unit_WhatIsQuantifiedStatusOfWasteInUnit((string)StorageUnitObject.HZ_Unit, ref enumUnitWasteQuantifiedStatus);
 
-						if (retval.Type == cEnums.eRetval.unknownError)
+						if (retval.Type == eRetval.Error)
 						{
 							ret.Add(new Msg_Action() { Style = (int)AlertStyle.Error, Type = (int)MessageType.Client, Message = retval.Message });
 							return ret;
@@ -483,7 +484,7 @@ namespace HazMat.Clients.Portable
 
 			if (FromUom != ToUom)
 			{
-				cUOM.Convert(value, FromUom, ToUom, out retVal);
+				cUOM.Convert(value, FromUom, ToUom, ref retVal);
 			}
 
 			return retVal;

@@ -423,7 +423,7 @@ namespace HazMat.Clients.Portable
                             var historyRecord = new HZP_System_History
                             {
                                 HZ_InstallationCode = Globals.user.HZ_InstallationCode,
-                                HZ_ActivityCode = ((Int32)eActivityCodes.ContainerRejected).ToString(),
+                                HZ_ActivityCode = ((Int32)cEnums.eActivityCode.Container_Rejected).ToString(),
                                 HZ_Comment = msg,
                                 HZ_InUnit = pendingUnit.HZ_Unit,
                                 HZ_Site = Globals.user.HZ_Site
@@ -593,7 +593,7 @@ namespace HazMat.Clients.Portable
                         var historyRecord = new HZP_System_History
                         {
                             HZ_InstallationCode = Globals.user.HZ_InstallationCode,
-                            HZ_ActivityCode = ((Int32)eActivityCodes.ContainerAccepted).ToString(),
+                            HZ_ActivityCode = ((Int32)cEnums.eActivityCode.Container_Accepted).ToString(),
                             HZ_Comment = msg,
                             HZ_InUnit = pendingUnit.HZ_Unit,
                             HZ_Site = Globals.user.HZ_Site

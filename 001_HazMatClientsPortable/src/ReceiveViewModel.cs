@@ -43,7 +43,7 @@ namespace HazMat.Clients.Portable
 
                 // The DLL's message/action list is returned as it is. On an exception the list is
                 // empty and the exception text is kept in msg.
-                return await dll.Receive_Units(receiveUnit, Globals.user, true);
+                return await dll.Receive_Back(receiveUnit, Globals.user, true);
 
             }
             catch (Exception ex)
@@ -405,7 +405,7 @@ namespace HazMat.Clients.Portable
 
         async Task<IEnumerable<HZP_Received_Unit_Reasons>> GetReaonsAsync()
         {
-            List<HZP_Received_Unit_Reasons> m = await StoreManager.Received_Unit_ReasonsStore.GetItemsAsync(false);
+            List<HZP_Received_Unit_Reasons> m = (await StoreManager.Received_Unit_ReasonsStore.GetItemsAsync(false)).ToList();
             // A placeholder reason with an empty code and the description "Ok" is appended after
             // the stored reasons. It serves as the "no problem" choice.
             var tmpItem = new HZP_Received_Unit_Reasons { HZ_ReasonCode = "", HZ_Description = "Ok" };

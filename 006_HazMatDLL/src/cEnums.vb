@@ -112,6 +112,10 @@ Public Class cEnums
         DontReClassify
         Current
         Proposed
+        BATCH
+        Print_Receive_Labels
+        Trans
+        HighestHaz
     End Enum
 
     ''' <summary>

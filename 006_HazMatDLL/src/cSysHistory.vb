@@ -6,7 +6,7 @@ Imports SQLite
 ''' </summary>
 Public Class cSysHistory
 
-    Public Shared Function GetSystemHistroy(Unit As String, ByRef Items As List(Of System_History_Records)) As cRetval
+    Public Shared Function GetSystemHistroy(Unit As String, <Runtime.InteropServices.Out> ByRef Items As List(Of System_History_Records)) As cRetval
         Items = New List(Of System_History_Records)
         Try
             Using conn As SQLiteConnection = DependencyService.Get(Of ISQLite).GetConnection(True)
