@@ -89,6 +89,12 @@ namespace HazMat.Clients.UI
             set { SetValue(SelectedItemProperty, value); }
         }
 
+        public int SelectedIndex
+        {
+            get { return (int)GetValue(SelectedIndexProperty); }
+            set { SetValue(SelectedIndexProperty, value); }
+        }
+
         public string ScanType
         {
             get { return (string)GetValue(ScanTypeProperty); }

@@ -10,8 +10,6 @@ using System.Collections;
 using HazMat.Utils.Helpers;
 using HazMat.Clients.Portable;
 using static HazMat.Utils.Helpers.Globals;
-using HazMat.DataObjects.StringConstants;
-using static HazMat.DataObjects.StringConstants.StringConstants;
 namespace HazMat.Clients.UI
 {
 	public partial class BindablePickerWithScan
@@ -30,7 +28,7 @@ namespace HazMat.Clients.UI
 		public static readonly BindableProperty SelectedIndexProperty = BindableProperty.Create("SelectedIndex", typeof(int), typeof(int), -1, BindingMode.TwoWay);
 		public static readonly BindableProperty AlertTextProperty = BindableProperty.Create("AlertText", typeof(string), typeof(string), Localize.GetString("No_item_found_for_ID_X"), BindingMode.TwoWay);
 		public static readonly BindableProperty ItemsSourceProperty = BindableProperty.Create("ItemsSource", typeof(IEnumerable), typeof(IEnumerable), null, BindingMode.TwoWay);
-		public static readonly BindableProperty ScanTypeProperty = BindableProperty.Create("ScanType", typeof(eQRCodeMustContain), typeof(eQRCodeMustContain), eQRCodeMustContain.none, BindingMode.TwoWay);
+		public static readonly BindableProperty ScanTypeProperty = BindableProperty.Create("ScanType", typeof(eQRCodeMustContain), typeof(eQRCodeMustContain), eQRCodeMustContain.NotApplicable, BindingMode.TwoWay);
 		public static readonly BindableProperty HideButtonProperty = BindableProperty.Create("HideButton", typeof(bool), typeof(bool), true, BindingMode.TwoWay);
 		public static readonly BindableProperty DisplayStyleProperty = BindableProperty.Create("DisplayStyle", typeof(int), typeof(int), 0, BindingMode.TwoWay); //0 for DescriptionValue, 1 for ValueDescription, otherwise Description
 
@@ -353,7 +351,7 @@ namespace HazMat.Clients.UI
 		{
 			// An invalid QR code returns without a search. A valid QR code is searched by its
 			// primary value, and any other input by its original text.
-			QRCodeData data = Globals.extractBarCodeData(inputText, this.ScanType, false);
+			QRCodeData data = Globals.extractBarCodeData(inputText, this.ScanType, false, "");
 
 			string searchVal = data.OriginalInputValue;
 			if (data.IsQRCode && !data.QRCodeIsValid)

@@ -12,8 +12,7 @@ using HazMat.Clients.Portable;
 
 namespace HazMat.Clients.UI
 {
-	[XamlFilePath( "Controls/EntryWithScan.xaml" )]
-	public class EntryWithScan : ContentView
+	public partial class EntryWithScan : ContentView
 	{
 
 		/// <summary>
@@ -22,7 +21,7 @@ namespace HazMat.Clients.UI
 		public static readonly BindableProperty PlaceHolderProperty = BindableProperty.Create( "PlaceHolder", typeof( string ), typeof( string ), "" );
 		public static readonly BindableProperty IconProperty = BindableProperty.Create( "Icon", typeof( string ), typeof( string ), "" );
 		public static readonly BindableProperty TextProperty = BindableProperty.Create( "Text", typeof( string ), typeof( string ), "" );
-		public static readonly BindableProperty ScanTypeProperty = BindableProperty.Create( "ScanType", typeof( eQRCodeMustContain ), typeof( eQRCodeMustContain ), eQRCodeMustContain.Nothing );
+		public static readonly BindableProperty ScanTypeProperty = BindableProperty.Create( "ScanType", typeof( eQRCodeMustContain ), typeof( eQRCodeMustContain ), eQRCodeMustContain.NotApplicable );
 		public static readonly BindableProperty HideButtonProperty = BindableProperty.Create("HideButton", typeof(bool), typeof(bool), true);
 
 		private ZXingScannerPage scanPage;
@@ -31,15 +30,6 @@ namespace HazMat.Clients.UI
 		public event EventHandler TextChanged;
 		public event ZXingScannerPage.ScanResultDelegate ScanCallback;
 		private bool ResultFound;
-
-		[GeneratedCode( "Xamarin.Forms.Build.Tasks.XamlG", "0.0.0.0" )]
-		private Grid grd;
-
-		[GeneratedCode( "Xamarin.Forms.Build.Tasks.XamlG", "0.0.0.0" )]
-		private Entry input;
-
-		[GeneratedCode( "Xamarin.Forms.Build.Tasks.XamlG", "0.0.0.0" )]
-		private Image btn;
 
 		public EntryWithScan()
 		{
@@ -257,16 +247,5 @@ namespace HazMat.Clients.UI
 			}
 		}
 #endregion
-#pragma warning disable 169, 414
-		[GeneratedCode( "Xamarin.Forms.Build.Tasks.XamlG", "0.0.0.0" )]
-		private void InitializeComponent()
-		{
-			this.LoadFromXaml( typeof(EntryWithScan ) );
-
-			this.grd = this.FindByName<Grid>("grd");
-			this.input = this.FindByName<Entry>("input");
-			this.btn = this.FindByName<Image>("btn");
-		}
-#pragma warning restore 169, 414
 	}
 }
