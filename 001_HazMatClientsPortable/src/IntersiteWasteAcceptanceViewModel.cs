@@ -715,10 +715,10 @@ namespace HazMat.Clients.Portable
                 // The unit and its tracked items are archived before any field is changed, so the
                 // archived copy holds the values as shipped. If this fails, nothing for this unit
                 // has been written yet.
-                cRV = await cUnit.MoveUnitsAndContentsToHistoryAsync(cEnums.eArchiveMethod.InstantiateNewIDForArchiveRecords, 
+                cRV = await cUnit.MoveUnitsAndContentsToHistoryAsync(cEnums.eArchiveMethod.ByUnitID, 
                     unit.HZ_Unit, 
-                    cEnums.eArchiveAction_Units.LeaveRecordInPlace, 
-                    cEnums.eArchiveAction_TrackedItems.LeaveRecordInPlace, 
+                    cEnums.eArchiveAction_Units.MoveToHistoryOnly, 
+                    cEnums.eArchiveAction_TrackedItems.MoveToHistoryOnly, 
                     false, 
                     false, 
                     false);

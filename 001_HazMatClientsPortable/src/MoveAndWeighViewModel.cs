@@ -1408,7 +1408,7 @@ namespace HazMat.Clients.Portable
                         }
                         else
                         {
-                            cRV = await cUnit.AdjustUnitsWeightVolume_Quantified_Overwrite_Proportionally(oMNW.unitObject.HZ_Unit, (decimal)oMNW.qtyToTransact, oMNW.newUOMObject.HZ_UOM);
+                            cRV = await cUnit.AdjustUnitsWeightVolume_Quantified_Overwrite_Proportionally(oMNW.unitObject.HZ_Unit, (decimal)oMNW.qtyToTransact, oMNW.newUOMObject.HZ_UOM, false);
                         }
 
                         if (!cRV.IsValid())
@@ -1445,7 +1445,7 @@ namespace HazMat.Clients.Portable
                     }
 
                     /* Recalculate Unit Age */
-                    cRV = await HazMatDLL.SubRoutines.HZ5024.SetAgeForUnit(oMNW.unitObject.HZ_Unit, targetZoneObject.HZ_Site, targetZoneObject.HZ_Zone);
+                    cRV = await HazMatDLL.SubRoutines.HZ5024.SetAgeForUnit(oMNW.unitObject.HZ_Unit, targetZoneObject.HZ_Site, targetZoneObject.HZ_Zone, null, null, true, null);
 
                     if (!cRV.IsValid())
                     {
