@@ -203,5 +203,68 @@ namespace HazMat.Clients.Portable
                          IsVisible = true
                      });
         }
+
+        /// <summary>
+        /// The containers found for a count: the one with the given ID (method 1) or the ones of
+        /// the given batch (method 0), as display rows with their waste, type, zone, hazard image
+        /// and quantity per unit of measure, like the counted ones.
+        /// </summary>
+        async Task<IEnumerable<Storage_Xref_Waste>> getContainers_XRef_Waste_ByContainer_ByZone_Or_ByBatch(bool force, int byBatchOrByUnit, string unitIDOrBatchID)
+        {
+            List<HZP_Storage_Units> units = (byBatchOrByUnit == 1
+                ? await StoreManager.StorageUnitStore.GetStorageUnitsByUnit(force, unitIDOrBatchID)
+                : await StoreManager.StorageUnitStore.GetStorageUnitsByBatch(force, unitIDOrBatchID)).ToList();
+            if (units.Count == 0)
+                return new List<Storage_Xref_Waste>();
+
+            wasteMasters = (List<HZP_Waste_Master>)await StoreManager.WasteMasterStore.GetWasteProfilesForContainersLastWasteIDs(units);
+            if (storageUnitTypes.Count <= 0)
+                storageUnitTypes = (List<HZP_Storage_Unit_Types>)await StoreManager.StorageUnitTypeStore.GetItemsAsync(force);
+            if (zones.Count <= 0)
+                zones = (List<HZP_Zone>)await StoreManager.ZoneStore.GetItemsAsync(force);
+            if (UN_Hazard_Classes.Count <= 0)
+                UN_Hazard_Classes = (List<HZP_UN_Hazard_Classes>)await StoreManager.UN_Hazard_ClassesStore.GetItemsAsync(force);
+            if (UN_Images.Count <= 0)
+                UN_Images = (List<HZT_UN_Images>)await StoreManager.UN_ImagesStore.GetItemsAsync(force);
+
+            var quantities = (await StoreManager.TrackingidStore.GetTrackingidsForStorageUnits(units, force))
+                .GroupBy(t => new { t.HZ_Unit, UOM = t.HZ_OriginalUOM == null ? string.Empty : t.HZ_OriginalUOM.ToLower() })
+                .Select(g => new { g.Key.HZ_Unit, g.Key.UOM, Qty = g.Sum(t => t.HZ_Qty) })
+                .ToList();
+
+            return (from unit in units
+                    join w in wasteMasters on unit.HZ_LastWaste equals w.HZ_Waste into gw
+                    from waste in gw.DefaultIfEmpty()
+                    join t in storageUnitTypes on unit.HZ_UnitType equals t.HZ_UnitType into gt
+                    from type in gt.DefaultIfEmpty()
+                    join z in zones on unit.HZ_Zone equals z.HZ_Zone into gz
+                    from zone in gz.DefaultIfEmpty()
+                    join h in UN_Hazard_Classes on (waste == null ? string.Empty : waste.HZ_HazardClass) equals h.HZ_HazardClass into gh
+                    from hazard in gh.DefaultIfEmpty()
+                    join i in UN_Images on (hazard == null ? string.Empty : hazard.HZ_Imageid) equals i.HZ_Imageid into gi
+                    from image in gi.DefaultIfEmpty()
+                    join q in quantities on unit.HZ_Unit equals q.HZ_Unit into gq
+                    from qty in gq.DefaultIfEmpty()
+                    select new Storage_Xref_Waste()
+                    {
+                        HZ_InstallationCode = unit.HZ_InstallationCode,
+                        HZ_Waste = unit.HZ_LastWaste,
+                        HZ_Description = waste == null ? string.Empty : waste.HZ_Description,
+                        HZ_HazardClass = waste == null ? string.Empty : waste.HZ_HazardClass,
+                        HZ_Location = unit.HZ_Location,
+                        HZ_Site = unit.HZ_Site,
+                        HZ_Zone = unit.HZ_Zone,
+                        HZ_ZoneDescription = zone == null ? string.Empty : zone.HZ_Description,
+                        HZ_TopHazard = unit.HZ_TopHazard,
+                        HZ_Unit = unit.HZ_Unit,
+                        HZ_UnitType = unit.HZ_UnitType,
+                        HZ_DateTimeCompliance = unit.HZ_DateTimeCompliance,
+                        HZ_UnitDescription = type == null ? string.Empty : type.HZ_Description,
+                        HZ_UNImage = image == null ? null : image.HZ_UNImage,
+                        HZ_Qty = qty == null ? "0" : qty.Qty + " " + qty.UOM,
+                        HZ_LotNumber = unit.HZ_LotNumber,
+                        IsVisible = true
+                    }).ToList();
+        }
     }
 }

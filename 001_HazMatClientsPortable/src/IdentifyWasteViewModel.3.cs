@@ -153,6 +153,53 @@ namespace HazMat.Clients.Portable
 
         #region -- Private helpers --
 
+        /// <summary>
+        /// The tracked items in the unit, a row each with its waste's description, hazard class
+        /// and image, and its quantity with its unit of measure.
+        /// </summary>
+        async Task<IEnumerable<Storage_Xref_Waste>> getTrackingidsByStorageUnit(bool force, Storage_Xref_Waste unit)
+        {
+            if (unit == null)
+                return new List<Storage_Xref_Waste>();
+
+            var trackingids = await StoreManager.TrackingidStore.GetTrackingidsForStorageUnit(unit.HZ_Unit, force);
+            var wastes = new List<HZP_Waste_Master>();
+            foreach (string wasteCode in trackingids.Select(t => t.HZ_Waste).Where(w => !string.IsNullOrEmpty(w)).Distinct())
+            {
+                var profile = await StoreManager.WasteMasterStore.GetItemByWasteCode(wasteCode);
+                if (profile != null)
+                    wastes.Add(profile);
+            }
+
+            return (from t in trackingids
+                    join w in wastes on t.HZ_Waste equals w.HZ_Waste into gw
+                    from waste in gw.DefaultIfEmpty()
+                    join h in UN_Hazard_Classes on (waste == null ? string.Empty : waste.HZ_HazardClass) equals h.HZ_HazardClass into gh
+                    from hazard in gh.DefaultIfEmpty()
+                    join i in UN_Images on (hazard == null ? string.Empty : hazard.HZ_Imageid) equals i.HZ_Imageid into gi
+                    from image in gi.DefaultIfEmpty()
+                    select new Storage_Xref_Waste()
+                    {
+                        HZ_InstallationCode = t.HZ_InstallationCode,
+                        HZ_Trackingid = t.HZ_Trackingid,
+                        HZ_Waste = t.HZ_Waste,
+                        HZ_Description = waste == null ? string.Empty : waste.HZ_Description,
+                        HZ_HazardClass = waste == null ? string.Empty : waste.HZ_HazardClass,
+                        HZ_IsHazardous = waste == null ? null : waste.HZ_IsHazardous,
+                        HZ_Unit = unit.HZ_Unit,
+                        HZ_Site = unit.HZ_Site,
+                        HZ_Zone = unit.HZ_Zone,
+                        HZ_Location = unit.HZ_Location,
+                        HZ_ShippingID = t.HZ_Shippingid,
+                        HZ_OriginalDate = t.HZ_OriginalDate,
+                        HZ_UNImage = image == null ? null : image.HZ_UNImage,
+                        HZ_Qty = t.HZ_Qty + " " + t.HZ_UOM,
+                        HZ_QtyFigure = t.HZ_Qty,
+                        HZ_UOM = t.HZ_UOM,
+                        IsVisible = true
+                    }).ToList();
+        }
+
         async Task<IEnumerable<HZP_System_History>> getSystemHistory(string Unit)
         {
             var SystemHistory = await StoreManager.SystemHistoryStore.GetStorageUnitHistory(Unit);

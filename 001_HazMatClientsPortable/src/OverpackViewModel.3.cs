@@ -81,5 +81,35 @@ namespace HazMat.Clients.Portable
 
 
         }
+
+        /// <summary>
+        /// The unit whose code is the Filter, as the only candidate, or none; a forced load pulls
+        /// the units from the server first.
+        /// </summary>
+        async System.Threading.Tasks.Task<IEnumerable<Storage_Xref_Waste>> getStorageUnitsByUnit(bool force)
+        {
+            if (force)
+                await StoreManager.StorageUnitStore.GetStorageUnitsByUnit(true, Filter);
+
+            var unit = await getStorageUnitByString(Filter);
+            return unit == null ? new List<Storage_Xref_Waste>() : new List<Storage_Xref_Waste> { unit };
+        }
+
+        async System.Threading.Tasks.Task ExecuteLoadStorageUntisAsync(bool force)
+        {
+            IsBusy = true;
+            StorageUnits.ReplaceRange(await getStorageUnitsByUnit(force));
+            SortUnits();
+            IsBusy = false;
+        }
+
+        /// <summary>
+        /// Groups the candidate units by waste for the list and its copy.
+        /// </summary>
+        public void SortUnits()
+        {
+            StorageUnitsGrouped.ReplaceRange(StorageUnits.FilterAndGroupByWaste());
+            StorageUnitsGroupedCopy.ReplaceRange(StorageUnits.FilterAndGroupByWaste());
+        }
     }
 }
