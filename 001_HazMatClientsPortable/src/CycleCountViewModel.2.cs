@@ -48,25 +48,7 @@ namespace HazMat.Clients.Portable
             // of this zone's containers. The lookup lists below are loaded once and reused.
             wasteMasters = (List<HZP_Waste_Master>)await StoreManager.WasteMasterStore.GetWasteProfilesForContainersLastWasteIDs(storageUnits);
 
-            // The lookup lists are kept between calls and fetched only while empty, so force
-            // affects them only on the first load.
-            if (storageUnitTypes.Count <= 0)
-            {
-                storageUnitTypes = (List<HZP_Storage_Unit_Types>)await StoreManager.StorageUnitTypeStore.GetItemsAsync(force);
-            }
-            
-            if (zones.Count <= 0)
-            {
-                zones = (List<HZP_Zone>)await StoreManager.ZoneStore.GetItemsAsync(force);
-            }
-            if (UN_Hazard_Classes.Count <= 0)
-            {
-                UN_Hazard_Classes = (List<HZP_UN_Hazard_Classes>)await StoreManager.UN_Hazard_ClassesStore.GetItemsAsync(force);
-            }
-            if (UN_Images.Count <= 0)
-            {
-                UN_Images = (List<HZT_UN_Images>)await StoreManager.UN_ImagesStore.GetItemsAsync(force);
-            }
+            await LoadLookupListsAsync(force);
             // get zone types if empty
             if (ZoneTypes.Count <= 0)
             {
@@ -204,6 +186,29 @@ namespace HazMat.Clients.Portable
                      });
         }
 
+        async Task LoadLookupListsAsync(bool force)
+        {
+            // The lookup lists are kept between calls and fetched only while empty, so force
+            // affects them only on the first load.
+            if (storageUnitTypes.Count <= 0)
+            {
+                storageUnitTypes = (List<HZP_Storage_Unit_Types>)await StoreManager.StorageUnitTypeStore.GetItemsAsync(force);
+            }
+            
+            if (zones.Count <= 0)
+            {
+                zones = (List<HZP_Zone>)await StoreManager.ZoneStore.GetItemsAsync(force);
+            }
+            if (UN_Hazard_Classes.Count <= 0)
+            {
+                UN_Hazard_Classes = (List<HZP_UN_Hazard_Classes>)await StoreManager.UN_Hazard_ClassesStore.GetItemsAsync(force);
+            }
+            if (UN_Images.Count <= 0)
+            {
+                UN_Images = (List<HZT_UN_Images>)await StoreManager.UN_ImagesStore.GetItemsAsync(force);
+            }
+        }
+
         /// <summary>
         /// The containers found for a count: the one with the given ID (method 1) or the ones of
         /// the given batch (method 0), as display rows with their waste, type, zone, hazard image
@@ -218,14 +223,7 @@ namespace HazMat.Clients.Portable
                 return new List<Storage_Xref_Waste>();
 
             wasteMasters = (List<HZP_Waste_Master>)await StoreManager.WasteMasterStore.GetWasteProfilesForContainersLastWasteIDs(units);
-            if (storageUnitTypes.Count <= 0)
-                storageUnitTypes = (List<HZP_Storage_Unit_Types>)await StoreManager.StorageUnitTypeStore.GetItemsAsync(force);
-            if (zones.Count <= 0)
-                zones = (List<HZP_Zone>)await StoreManager.ZoneStore.GetItemsAsync(force);
-            if (UN_Hazard_Classes.Count <= 0)
-                UN_Hazard_Classes = (List<HZP_UN_Hazard_Classes>)await StoreManager.UN_Hazard_ClassesStore.GetItemsAsync(force);
-            if (UN_Images.Count <= 0)
-                UN_Images = (List<HZT_UN_Images>)await StoreManager.UN_ImagesStore.GetItemsAsync(force);
+            await LoadLookupListsAsync(force);
 
             var quantities = (await StoreManager.TrackingidStore.GetTrackingidsForStorageUnits(units, force))
                 .GroupBy(t => new { t.HZ_Unit, UOM = t.HZ_OriginalUOM == null ? string.Empty : t.HZ_OriginalUOM.ToLower() })
