@@ -23,6 +23,11 @@ namespace HazMat.Clients.Portable
 			return ci;
 		}
 
+		public static CultureInfo CurrentCultureInfo => ci;
+
+		/// <summary>The pages pass the current culture, the one that GetString reads in.</summary>
+		public static string GetString(string key, CultureInfo culture) => GetString(key);
+
 		public static string GetString(string key, string comment = "")
 		{
 			var temp = new ResourceManager("HazMat.Clients.Portable.AppResources.Resources", typeof(Localize).GetTypeInfo().Assembly);

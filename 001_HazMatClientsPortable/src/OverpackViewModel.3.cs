@@ -103,6 +103,60 @@ namespace HazMat.Clients.Portable
             IsBusy = false;
         }
 
+        public System.Windows.Input.ICommand LoadStorageUntisCommand =>
+            loadStorageUntisCommand ?? (loadStorageUntisCommand = new Xamarin.Forms.Command<bool>(async (bool force) => await ExecuteLoadStorageUntisAsync(force)));
+
+        /// <summary>
+        /// Adds the unit with the given code to the overpack's list (taking it off the removals if
+        /// it was there); an unknown code sets NoSourceFound instead.
+        /// </summary>
+        public System.Windows.Input.ICommand AddStorageUnitCommand =>
+            addStorageUnitCommand ?? (addStorageUnitCommand = new Xamarin.Forms.Command<string>(async (string unitID) =>
+            {
+                NoSourceFound = false;
+                var unit = await getStorageUnitByString(unitID);
+                if (unit == null)
+                {
+                    NoSourceFoundMessage = Localize.GetString("Storage_Unit_does_not_exist");
+                    NoSourceFound = true;
+                    return;
+                }
+                var removed = RemoveStorageUnits.FirstOrDefault(u => u.HZ_Unit == unit.HZ_Unit);
+                if (removed != null)
+                    RemoveStorageUnits.Remove(removed);
+                else if (!AddedStorageUnits.Any(u => u.HZ_Unit == unit.HZ_Unit))
+                    AddedStorageUnits.Add(unit);
+                if (!StorageUnits.Any(u => u.HZ_Unit == unit.HZ_Unit))
+                    StorageUnits.Add(unit);
+                SortUnits();
+            }));
+
+        /// <summary>
+        /// Takes the unit off the list: a unit added in this session is just dropped, any other is
+        /// listed for removal from the overpack.
+        /// </summary>
+        public System.Windows.Input.ICommand RemoveStorageUnitCommand =>
+            removeStorageUnitCommand ?? (removeStorageUnitCommand = new Xamarin.Forms.Command<Storage_Xref_Waste>((Storage_Xref_Waste unit) =>
+            {
+                var added = AddedStorageUnits.FirstOrDefault(u => u.HZ_Unit == unit.HZ_Unit);
+                if (added != null)
+                    AddedStorageUnits.Remove(added);
+                else if (!RemoveStorageUnits.Any(u => u.HZ_Unit == unit.HZ_Unit))
+                    RemoveStorageUnits.Add(unit);
+                StorageUnits.Remove(StorageUnits.FirstOrDefault(u => u.HZ_Unit == unit.HZ_Unit));
+                SortUnits();
+            }));
+
+        /// <summary>
+        /// Pushes what the overpack changed: the units, their tracked items and the history.
+        /// </summary>
+        public async void SyncCreated()
+        {
+            await StoreManager.StorageUnitStore.SyncAsync();
+            await StoreManager.TrackingidStore.SyncAsync();
+            await StoreManager.SystemHistoryStore.SyncAsync();
+        }
+
         /// <summary>
         /// Groups the candidate units by waste for the list and its copy.
         /// </summary>

@@ -93,7 +93,7 @@ namespace HazMat.Clients.Portable
             }
         }
 
-        public async Task<bool> PopulateBatches(bool refresh)
+        public async Task<bool> PopulateBatches(bool refresh = false)
         {
             // Reloads when asked or when nothing is loaded yet; the store call uses the field
             // forceRefresh, not the refresh argument.

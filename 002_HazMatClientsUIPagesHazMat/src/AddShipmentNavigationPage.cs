@@ -14,7 +14,7 @@ using MvvmHelpers;
 
 namespace HazMat.Clients.UI.Pages.HazMat
 {
-	class AddShipmentNavigationPage : TabbedPage
+	class AddShipmentNavigationPage : Xamarin.Forms.TabbedPage
 	{
 		AddShipmentViewModel vm;
 

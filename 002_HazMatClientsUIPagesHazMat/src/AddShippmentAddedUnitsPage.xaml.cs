@@ -9,7 +9,6 @@ using HazMat.Utils.Helpers;
 using HazMat.DataObjects;
 using HazMatDLL;
 using HazMat.Utils;
-using System.Diagnostics;
 using MvvmHelpers;
 
 namespace HazMat.Clients.UI.Pages.HazMat

@@ -8,7 +8,6 @@ using HazMat.Utils.Helpers;
 using HazMat.DataObjects;
 using HazMat.DataObjects.HelperObjects;
 using System.Threading.Tasks;
-using HazMat.UI.Controls;
 using MvvmHelpers;
 using Syncfusion.SfAutoComplete.XForms;
 using Syncfusion.SfComboBox.XForms;

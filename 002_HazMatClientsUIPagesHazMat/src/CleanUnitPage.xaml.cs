@@ -8,7 +8,6 @@ using Xamarin.Forms;
 using Xamarin.Forms.Xaml;
 
 using HazMat.Clients.Portable;
-using HazMat.Utils.Handlers;
 using HazMat.Utils.Helpers;
 using HazMat.DataObjects;
 using HazMat.DataObjects.HelperObjects;
@@ -462,7 +461,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
 					foreach (var t in result)
 					{
 
-						if (t.Type == (int)MsgTypes.Success)
+						if (t.Type == (int)Msg_Action_Types.OK)
 						{
 							successful = true;
 						}

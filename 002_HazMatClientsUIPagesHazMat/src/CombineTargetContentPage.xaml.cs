@@ -1,13 +1,10 @@
 using HazMat.Clients.Portable;
 using HazMat.DataObjects;
-using HazMat.Clients.UI.Alerts;
 using HazMat.Utils.Helpers;
 using Xamarin.Forms;
 using Xamarin.Forms.Xaml;
-using HazMat.Clients.UI.Styles;
 using Application = Xamarin.Forms.Application;
 using Xamarin.Forms.Internals;
-using HazMat.DataObjects.StoreData;
 using HazMat.DataStore;
 
 namespace HazMat.Clients.UI.Pages.HazMat

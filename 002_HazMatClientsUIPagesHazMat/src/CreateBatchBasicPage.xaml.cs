@@ -9,15 +9,12 @@ using Xamarin.Forms.PlatformConfiguration.AndroidSpecific;
 using Xamarin.Forms.Xaml;
 
 using HazMat.Utils.Helpers;
-using HazMat.Clients.UI.Alerts;
-using HazMat.Clients.UI.Pages.Cancel_Batch;
 
 using System.Net.Http;
 using System.Net.Http.Headers;
 using HazMat.DataObjects.HelperObjects;
 using Plugin.Geolocator;
 using Plugin.Geolocator.Abstractions;
-using HazMat.Clients.UI.Pages.New_Functionality.Combine;
 using Application = Xamarin.Forms.Application;
 
 namespace HazMat.Clients.UI.Pages.HazMat
@@ -114,7 +111,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
 		/// </summary>
 		private void changed_NoOfBatchesToCreate(object sender, EventArgs e)
 		{
-			var entry = (Entry)sender;
+			var entry = (Xamarin.Forms.Entry)sender;
 			int result = 1;
 			if (!int.TryParse(entry.Text, out result))
 			{

@@ -1,8 +1,5 @@
 using HazMat.Clients.Portable;
-using HazMat.Clients.UI.Alerts;
-using HazMat.Clients.UI.Pages.Create_Batch;
 using HazMat.DataObjects;
-using HazMat.DataObjects.StoreData;
 using HazMat.DataStore;
 using HazMat.Utils.Helpers;
 using System.Collections.Generic;

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using HazMat.DataObjects;
 using HazMat.Clients.Portable;
 using Xamarin.Forms;
-using HazMat.Clients.Portable.Resources;
 using HazMat.Utils.Helpers;
 using HazMat.DataObjects.HelperObjects;
 
@@ -218,7 +217,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
                                     // type.
                                     foreach (var msgAction in msgActions)
                                     {
-                                        if (msgAction.Type != null && msgAction.Type == (int)Enums.eValidationMessageType.SUCCESS)
+                                        if (msgAction.Type != null && msgAction.Type == (int)Msg_Action_Types.OK)
                                         {
                                             successful = true;
                                         }
@@ -349,14 +348,14 @@ namespace HazMat.Clients.UI.Pages.HazMat
                 }
                 // For an unquantified known list, the UOM is forced to the percentage UOM unless
                 // unquantified waste is being created.
-                if (vm.newWaste.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.UnquantifiedKnownList)
+                if (vm.newWaste.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.UnQuantified)
                 {
                     if (!vm.IsCreatingUnquantifiedWaste())
                     {
                         await vm.setUOMByString(Globals.PercentageUom.ToUpper().Trim());
                     }
                 }
-                else if (vm.newWaste.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.Content)
+                else if (vm.newWaste.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.Quantified)
                 {
                     // For content waste, a missing or percentage UOM is replaced. A locked
                     // non-percentage waste UOM wins; otherwise the profile's UOM is used.

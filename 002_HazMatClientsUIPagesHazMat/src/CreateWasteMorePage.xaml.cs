@@ -4,7 +4,6 @@ using Xamarin.Forms;
 using Xamarin.Forms.Xaml;
 using HazMat.Clients.Portable;
 using HazMat.DataObjects;
-using HazMat.Clients.UI.Effects;
 using Syncfusion.SfAutoComplete.XForms;
 using HazMat.DataObjects.HelperObjects;
 using static HazMat.DataObjects.HelperObjects.Msg_Action;

@@ -7,7 +7,6 @@ using Xamarin.Forms.PlatformConfiguration;
 using Xamarin.Forms.PlatformConfiguration.AndroidSpecific;
 using HazMat.Clients.Portable;
 using HazMat.DataObjects;
-using HazMat.Clients.UI.Effects;
 using HazMat.DataObjects.HelperObjects;
 using static HazMat.DataObjects.HelperObjects.Msg_Action;
 using HazMat.Utils.Helpers;
@@ -19,7 +18,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
     /// Tabbed host for the waste-creation pages. All tabs share one view model, and the Done
     /// toolbar item validates and saves through it.
     /// </summary>
-    class CreateWasteNavigationPage : TabbedPage
+    class CreateWasteNavigationPage : Xamarin.Forms.TabbedPage
     {
 
         CreateWasteViewModel vm;
@@ -186,7 +185,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
                 // match the unit's existing status.
                 if (vm.newWaste.storageUnitObject != null)
                 {
-                    if ((vm.newWaste.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.UnitWasteIsQuantified) &&
+                    if ((vm.newWaste.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.Quantified) &&
                         vm.IsCreatingUnquantifiedWaste())
                     {
                         vm.IsBusy = false;
@@ -196,7 +195,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
                         return;
                     }
 
-                    if ((vm.newWaste.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.UnitWasteIsUnquantified) &&
+                    if ((vm.newWaste.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.UnQuantified) &&
                         !vm.IsCreatingUnquantifiedWaste())
                     {
                         vm.IsBusy = false;

@@ -202,12 +202,12 @@ namespace HazMat.Clients.UI.Pages.HazMat
             // The unit is captured before the visibility rules run, and the later checks use it.
             // The "%AGE" path hides scales, tare and the estimate choice.
             HZT_UOM_Types last = vm.UOM;
-            if (vm.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.Non_quantified)
+            if (vm.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.UnQuantified)
             {
                 uomGroup.IsVisible = false;
             }
 
-            else if (vm.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.N_A &&
+            else if (vm.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.ContainsNoTrackedItem &&
                 vm.IsCreatingUnquantifiedWaste())
                 uomGroup.IsVisible = true;
             else if (vm.newWaste.gbWasteUOMMayNotChange && !string.IsNullOrWhiteSpace(vm.newWaste.gsWasteUOM) &&
@@ -235,7 +235,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
                                             btngrpExactWeightOrEstimate.SelectedIndex != 1 &&
                                             (vm.newWaste.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.Quantified
                                             || vm.newWaste.QuantifiedStatusOfWasteInUnit ==
-                                                               Enums.eUnitWasteQuantifiedStatus.N_A);
+                                                               Enums.eUnitWasteQuantifiedStatus.ContainsNoTrackedItem);
                     // Tare only matters for an exact weight.
                     TareGroup.IsVisible = btngrpExactWeightOrEstimate.SelectedIndex == 0;
 
@@ -250,7 +250,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
                                         btngrpExactWeightOrEstimate.SelectedIndex != 1 &&
                                         (vm.newWaste.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.Quantified
                                         || vm.newWaste.QuantifiedStatusOfWasteInUnit ==
-                                                               Enums.eUnitWasteQuantifiedStatus.N_A);
+                                                               Enums.eUnitWasteQuantifiedStatus.ContainsNoTrackedItem);
                 TareGroup.IsVisible = btngrpExactWeightOrEstimate.SelectedIndex == 0;
             }
             

@@ -1,5 +1,4 @@
 using HazMat.Clients.Portable;
-using HazMat.Clients.Portable.Constants;
 using HazMat.DataObjects;
 using MvvmHelpers;
 using System;

@@ -1,8 +1,5 @@
 using System.Collections.Generic;
 using HazMat.Clients.Portable;
-using HazMat.Clients.Portable.Datasources;
-using HazMat.Clients.Portable.Services;
-using HazMat.Clients.Portable.Utilities;
 using HazMat.DataObjects;
 using HazMat.Utils.Helpers;
 using MvvmHelpers;
@@ -13,7 +10,7 @@ using AndroidSpecific = Xamarin.Forms.PlatformConfiguration.AndroidSpecific;
 
 namespace HazMat.Clients.UI.Pages.HazMat
 {
-    class CycleCountNavigationPage : TabbedPage
+    class CycleCountNavigationPage : Xamarin.Forms.TabbedPage
     {
         CycleCountViewModel vm;
         private CycleCountViewModel ViewModel => vm ?? (vm = BindingContext as CycleCountViewModel);

@@ -6,8 +6,6 @@ using System.Collections.Generic;
 using System.Linq;
 using HazMat.DataObjects;
 using MvvmHelpers;
-using HazMat.Utils.Extensions;
-using System.Diagnostics;
 using System.Windows.Input;
 
 namespace HazMat.Clients.UI.Pages.HazMat

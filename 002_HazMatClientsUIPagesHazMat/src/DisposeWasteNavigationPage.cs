@@ -15,7 +15,7 @@ using Application = Xamarin.Forms.Application;
 
 namespace HazMat.Clients.UI.Pages.HazMat
 {
-    class DisposeWasteNavigationPage : TabbedPage
+    class DisposeWasteNavigationPage : Xamarin.Forms.TabbedPage
     {
         DisposeWasteViewModel vm;
         DisposeWasteViewModel ViewModel => vm ?? (vm = BindingContext as DisposeWasteViewModel);

@@ -1,5 +1,4 @@
 using HazMat.Clients.Portable;
-using HazMat.Clients.UI.Controls;
 using HazMat.DataObjects;
 using System;
 using System.Collections.Generic;

@@ -10,7 +10,6 @@ using Xamarin.Forms.Xaml;
 using HazMat.DataObjects;
 using Newtonsoft.Json;
 using HazMat.Utils.Helpers;
-using Microsoft.AppCenter.Analytics;
 using System.IO;
 using Plugin.Media;
 using System.Threading;

@@ -6,8 +6,6 @@ using Xamarin.Forms;
 
 using HazMat.Clients.Portable;
 using HazMat.DataObjects;
-using HazMat.Clients.UI.Pages.Common;
-using HazMat.Clients.UI.Pages.SDS;
 using HazMat.Utils.Helpers;
 using System.Windows.Input;
 

@@ -3,7 +3,6 @@ using System.Linq;
 using System.Collections.Generic;
 using System.Text;
 using Xamarin.Forms;
-using System.Diagnostics;
 using MvvmHelpers;
 using HazMat.DataObjects;
 using HazMat.Clients.Portable;

@@ -1,5 +1,4 @@
 using HazMat.Clients.Portable;
-using HazMat.Clients.UI.Pages.SVC;
 using HazMat.DataObjects;
 using HazMat.DataObjects.HelperObjects;
 using System;

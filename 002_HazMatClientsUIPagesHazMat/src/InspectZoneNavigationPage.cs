@@ -6,7 +6,6 @@ using HazMat.DataObjects;
 using HazMat.DataObjects.HelperObjects;
 using HazMat.Clients.Portable;
 using System.Threading.Tasks;
-using HazMat.Mapping.CustomRenderers;
 
 namespace HazMat.Clients.UI.Pages.HazMat
 {

@@ -4,7 +4,6 @@ using System.Collections.Generic;
 using Xamarin.Forms;
 using HazMat.DataObjects;
 using HazMat.Clients.Portable;
-using HazMat.Mapping.CustomRenderers;
 
 namespace HazMat.Clients.UI.Pages.HazMat
 {

@@ -292,7 +292,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
 
             Msg_Action msgAction = await DependencyService.Get<IWeigh>().Weigh(vm.scalesObject);
 
-            if (msgAction.Type == HazMat_Action.DataReturned_NoErrors)
+            if (msgAction.Type == (int)Msg_Action_Types.OK)
             {
                 // => SCALE OUTPUT WAS RETURNED    
 

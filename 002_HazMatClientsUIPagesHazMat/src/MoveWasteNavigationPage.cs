@@ -8,7 +8,6 @@ using Xamarin.Forms.PlatformConfiguration.AndroidSpecific;
 
 using HazMat.Clients.Portable;
 using HazMat.Utils.Helpers;
-using HazMat.Clients.UI.Controls;
 using HazMat.DataObjects;
 using HazMat.DataObjects.HelperObjects;
 
@@ -20,7 +19,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
 	/// Tabbed host for the move screen; both child tabs are built around the one MoveWasteViewModel
 	/// this page creates.
 	/// </summary>
-	class MoveWasteNavigationPage : TabbedPage
+	class MoveWasteNavigationPage : Xamarin.Forms.TabbedPage
 	{
 		MoveWasteViewModel vm;
 		MoveWasteViewModel ViewModel

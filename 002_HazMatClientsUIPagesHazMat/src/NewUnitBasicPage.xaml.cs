@@ -199,7 +199,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
 
         private void WasteFilterChange(object s, EventArgs e)
         {
-            var btnGroup = (Helpers.ButtonGroup)s;
+            var btnGroup = (ButtonGroup)s;
 
             // Index 2 is beyond the two options set in the constructor. It loads the same list as
             // index 0 but shows the picker button.

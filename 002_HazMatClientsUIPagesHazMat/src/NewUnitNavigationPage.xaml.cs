@@ -16,7 +16,7 @@ using MvvmHelpers;
 
 namespace HazMat.Clients.UI.Pages.HazMat
 {
-    class NewUnitNavigationPage : TabbedPage
+    class NewUnitNavigationPage : Xamarin.Forms.TabbedPage
     {
         NewUnitViewModel vm;
         string msg = "";

@@ -4,7 +4,6 @@ using HazMat.DataStore.Abstractions;
 using Xamarin.Forms;
 using HazMat.Clients.Portable;
 using HazMat.DataObjects.HelperObjects;
-using HazMat.Utils.DataStore;
 using ZXing.Net.Mobile.Forms;
 
 namespace HazMat.Clients.UI.Pages.HazMat

@@ -4,7 +4,7 @@ using Plugin.Permissions;
 using Plugin.Permissions.Abstractions;
 using Xamarin.Forms;
 using Xamarin.Forms.Xaml;
-using EntryWithScan = HazMat.Clients.UI.Helpers.EntryWithScan;
+using EntryWithScan = HazMat.Clients.UI.EntryWithScan;
 
 namespace HazMat.Clients.UI.Pages.HazMat
 {

@@ -8,7 +8,7 @@ using HazMat.DataObjects;
 using MvvmHelpers;
 using Xamarin.Forms;
 using Xamarin.Forms.Xaml;
-using EntryWithScan = HazMat.Clients.UI.Helpers.EntryWithScan;
+using EntryWithScan = HazMat.Clients.UI.EntryWithScan;
 
 namespace HazMat.Clients.UI.Pages.HazMat
 {

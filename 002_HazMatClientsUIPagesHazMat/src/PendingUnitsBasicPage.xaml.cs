@@ -4,12 +4,10 @@ using System.Linq;
 using System.Threading.Tasks;
 
 using Xamarin.Forms;
-using Microsoft.AppCenter.Analytics;
 using Microsoft.AppCenter.Crashes;
 using HazMat.Clients.Portable;
 using HazMat.Utils.Helpers;
 using HazMat.DataObjects;
-using HazMat.DataObjects.CustomAppletObjects;
 using HazMat.DataObjects.HelperObjects;
 
 namespace HazMat.Clients.UI.Pages.HazMat
@@ -377,7 +375,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
 
       // The batch list is reloaded before selecting the new batch number, so the new batch is in
       // the list when it is looked up.
-      await vm.PopulateBatches(newBatch: true);
+      await vm.PopulateBatches(refresh: true);
       await vm.setBatchInfoByBatchNo(newBatchValue);
       
     }

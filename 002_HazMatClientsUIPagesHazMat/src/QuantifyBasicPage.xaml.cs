@@ -7,7 +7,6 @@ using Xamarin.Forms;
 
 using HazMat.Clients.Portable;
 using HazMat.Utils.Helpers;
-using HazMat.Clients.UI.Controls;
 using HazMat.DataObjects;
 using HazMat.DataObjects.HelperObjects;
 

@@ -17,7 +17,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
     /// Tabbed host for the quantify flow; one QuantifyViewModel is passed by ref to every child tab
     /// so all tabs edit the same quantifyWaste state.
     /// </summary>
-    class QuantifyNavigationPage : TabbedPage
+    class QuantifyNavigationPage : Xamarin.Forms.TabbedPage
     {
         QuantifyViewModel vm;
 
@@ -132,7 +132,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
                 return;
             }
 
-            if (vm.quantifyWaste.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.ePartiallyQuantifiedInUnit)
+            if (vm.quantifyWaste.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.ContainsBothQuantifiedAndUnquantified)
             {
                 vm.IsBusy = false;
                 string tmpString =  Localize.GetString("Operation_Cannot_Be_Performed") + Environment.NewLine + Environment.NewLine
@@ -141,7 +141,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
                 return;
             }
 
-            if (vm.quantifyWaste.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.eNoWasteInUnit)
+            if (vm.quantifyWaste.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.ContainsNoTrackedItem)
             {
                 vm.IsBusy = false;
                 string tmpString = Localize.GetString("Operation_Cannot_Be_Performed") + Environment.NewLine + Environment.NewLine
@@ -150,7 +150,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
                 return;
             }
 
-            if (vm.quantifyWaste.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.eUnquantifiedInUnit)
+            if (vm.quantifyWaste.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.UnQuantified)
             {
                 vm.IsBusy = false;
                 string tmpString = Localize.GetString("Operation_Cannot_Be_Performed") + Environment.NewLine + Environment.NewLine
@@ -169,7 +169,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
 
             // A quantified unit cannot take a percentage estimate; the comparison ignores case and
             // surrounding spaces.
-            if (vm.quantifyWaste.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.eQuantifiedInUnit &&
+            if (vm.quantifyWaste.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.Quantified &&
                 vm.quantifyWaste.UOM.HZ_UOM.ToUpper().Trim() == "%AGE")
             {
                 vm.IsBusy = false;

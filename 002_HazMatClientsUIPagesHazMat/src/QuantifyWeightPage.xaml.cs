@@ -3,11 +3,9 @@ using System.Collections.Generic;
 using HazMat.Clients.Portable;
 using HazMat.DataObjects;
 using HazMat.DataObjects.HelperObjects;
-using HazMat.DataStore.Abstractions.Loading;
 using HazMat.Utils.Helpers;
 using MvvmHelpers;
 using Xamarin.Forms;
-using HazMat.Clients.UI.Connectivity;
 
 namespace HazMat.Clients.UI.Pages.HazMat
 {
@@ -73,7 +71,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
             vm.IsBusy = true;
             var getScaleValue = await DependencyService.Get<IWeigh>().Weigh(vm.SelectedScale);
 
-            if (getScaleValue.Type == (int)GlobalDefines.MsgActionTypes.Success)
+            if (getScaleValue.Type == (int)Msg_Action_Types.OK)
             {
                 lblScaleWeight.Text = getScaleValue.UnitIDs + vm.SelectedScale.HZ_UOM;
                 // The scale reading is converted from the scale's unit into the selected unit.

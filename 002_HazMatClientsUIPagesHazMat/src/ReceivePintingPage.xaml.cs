@@ -5,7 +5,6 @@ using Xamarin.Forms.Xaml;
 
 namespace HazMat.Clients.UI.Pages.HazMat
 {
-    [XamlFilePath("Pages/Receive Storage Unit/ReceivePintingPage.xaml")]
     public partial class ReceivePrintingPage : ContentPage
     {
         Portable.ReceiveViewModel vm;

@@ -33,7 +33,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
             // Toolbar
             ToolbarItems.Add(new ToolbarItem()
             {
-                Text = Localize.GetString("LABEL_Done", Globals.HazMatTargetApplication),
+                Text = Localize.GetString("LABEL_Done"),
                 Icon = Device.OnPlatform("", "", "classify.png"),
                 Command = new Command(() => reclassifyWaste())
             });
@@ -172,7 +172,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
             {
                 foreach (Msg_Action item in msgs)
                 {
-                    if (item.Type == (int) ProcessResult.Success)
+                    if (item.Type == (int)Msg_Action_Types.OK)
                     {
                         successful = true;
                     }
@@ -210,7 +210,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
                             do
                             {
                                 var msg = await vm.PrintLabels(vm.PrintableUnits[i]);
-                                if (msg.Type != (int)ProcessResult.Success)
+                                if (msg.Type != (int)Msg_Action_Types.OK)
                                 {
                                     PrintSuccess = await DisplayAlert("", msg.Message + "\n\n" + Localize.GetString("Retry") + "?", Localize.GetString("Yes"), Localize.GetString("No"));
                                 }

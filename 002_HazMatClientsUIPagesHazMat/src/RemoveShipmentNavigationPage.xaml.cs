@@ -14,7 +14,7 @@ using Xamarin.Forms.PlatformConfiguration.AndroidSpecific;
 
 namespace HazMat.Clients.UI.Pages.HazMat
 {
-    internal class RemoveShipmentNavigationPage : TabbedPage
+    internal class RemoveShipmentNavigationPage : Xamarin.Forms.TabbedPage
     {
         RemoveShipmentViewModel vm;
 
@@ -166,7 +166,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
                 {
 
 
-                    if (result.Type == (int)GlobalDefines.MsgActionTypes.Success)
+                    if (result.Type == (int)Msg_Action_Types.OK)
                     {
                         successful = true;
                     }

@@ -1,6 +1,5 @@
 using System;
 using HazMat.Clients.Portable;
-using HazMat.Clients.UI.CustomViews;
 using Xamarin.Forms;
 using Syncfusion.SfAutoComplete.XForms;
 using HazMat.Utils.Helpers;

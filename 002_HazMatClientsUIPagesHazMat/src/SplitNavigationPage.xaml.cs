@@ -12,12 +12,12 @@ namespace HazMat.Clients.UI.Pages.HazMat
     /// Tabbed page that walks the user through a split; every child tab shares the one
     /// SplitViewModel passed by ref.
     /// </summary>
-    class SplitNavigationPage : TabbedPage
+    class SplitNavigationPage : Xamarin.Forms.TabbedPage
     {
         SplitViewModel vm;
         public SplitNavigationPage()
         {
-            Globals.App = App.current as Application;
+            Globals.App = App.current as Xamarin.Forms.Application;
             ToolbarItems.Add(new ToolbarItem
             {
                 Text = Localize.GetString("LABEL_Done"),

@@ -8,6 +8,10 @@ Public Class cRetval
     Public Message As String
     Public DebugInfo As String
 
+    Public Sub New()
+        MyClass.New(eRetval.Valid)
+    End Sub
+
     Public Sub New(Type As eRetval)
         Me.Type = Type
         Message = ""

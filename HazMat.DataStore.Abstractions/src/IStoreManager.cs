@@ -8,7 +8,7 @@ namespace HazMat.DataStore.Abstractions
     /// </summary>
     public interface IStoreManager
     {
-        bool IsInitialized { get; }
+        bool IsInitialized { get; set; }
         Task InitializeAsync();
         Task<bool> SyncAllAsync(bool syncUserSpecific);
         void DropEverythingAsync();

@@ -493,7 +493,7 @@ namespace Stubs.Platform
                             Line(labelText);
                         return;
                     case Button button:
-                        Item(button, "Button: " + button.Text);
+                        Item(button, "Button: " + button.Text + (button.FontAttributes.HasFlag(FontAttributes.Bold) ? " (bold)" : ""));
                         return;
                     case ImageButton imageButton:
                         Item(imageButton, "ImageButton: " + Source(imageButton.Source));
