@@ -272,6 +272,7 @@ namespace HazMat.Clients.Portable
             menuList.Add("CREATEBATCH");
             menuList.Add("SETDISPOSALROUTE");
             menuList.Add("ADDTOBATCH");
+            menuList.Add("HZ1034");
 
             // HZ1030 is offered on every platform except iOS.
             if (Device.RuntimePlatform != "iOS")

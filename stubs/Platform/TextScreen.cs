@@ -891,8 +891,10 @@ namespace Stubs.Platform
                 }
                 if (target.Cell != null)
                 {
+                    // A list reloaded since it was shown has let go of the shown cell: the row's
+                    // current cell is tapped instead.
                     if (NoText(n, rest, "list row") && Usable(n, target.Cell.IsEnabled))
-                        ((IListViewController)target.List).NotifyRowTapped(target.Group, target.Index, target.Cell);
+                        ((IListViewController)target.List).NotifyRowTapped(target.Group, target.Index, target.Cell.BindingContext != null ? target.Cell : null);
                     return true;
                 }
                 if (target.Items != null)

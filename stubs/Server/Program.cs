@@ -52,6 +52,7 @@ namespace HazMat.Stubs.Server
             app.Logger.LogInformation("Data folder: {DataFolder}", dataFolder);
 
             app.MapGet("/api/initHaz", (HttpContext context) => SignIn(context));
+            app.MapGet("/api/changeLocation", (HttpContext context) => ChangeLocation(context));
             app.MapGet("/tables/{table}", (HttpContext context, string table) => GetRows(context, table));
             app.MapPost("/tables/{table}", (HttpContext context, string table) => PostRow(context, table));
             app.MapMethods("/tables/{table}/{id}", new[] { "PATCH" }, (HttpContext context, string table, string id) => PatchRow(context, table, id));
@@ -70,26 +71,8 @@ namespace HazMat.Stubs.Server
         static IResult SignIn(HttpContext context)
         {
             var headers = context.Request.Headers;
-            string userName = null;
-            string password = null;
-            try
-            {
-                var iv = Convert.FromBase64String(headers["iv"].ToString());
-                var plain = Crypto.Decrypt(headers["Authent"].ToString(), ref iv);
-                var colon = plain.IndexOf(':');
-                if (colon > 0)
-                {
-                    userName = plain.Substring(0, colon);
-                    password = Crypto.Decrypt(plain.Substring(colon + 1), ref iv);
-                }
-            }
-            catch (Exception)
-            {
-                userName = null;
-            }
-
-            var row = userName == null ? null : store.FindUser(userName);
-            if (row == null || (string)row["HZ_Password"] != password)
+            var row = SignedInUser(headers);
+            if (row == null)
             {
                 return Results.BadRequest(BadSignIn);
             }
@@ -110,6 +93,49 @@ namespace HazMat.Stubs.Server
             user.HZ_SyncAddress = context.Request.Scheme + "://" + context.Request.Host + context.Request.PathBase + "/";
             user.ServerUTCDateTime = DateTime.UtcNow;
             return Json(JsonConvert.SerializeObject(user), 200);
+        }
+
+        /// <summary>
+        /// The set site and zone page's report (signed in as for api/initHaz, with its
+        /// InstallationCode, Site and Zone headers): the user's site and zone are kept.
+        /// </summary>
+        static IResult ChangeLocation(HttpContext context)
+        {
+            var headers = context.Request.Headers;
+            var row = SignedInUser(headers);
+            if (row == null || headers["InstallationCode"].ToString() != (string)row["HZ_InstallationCode"])
+            {
+                return Results.Unauthorized();
+            }
+            store.SetUserLocation(row, headers["Site"].ToString(), headers["Zone"].ToString());
+            return Json("{}", 200);
+        }
+
+        /// <summary>
+        /// The user whose name and password the Authent and iv headers carry, or null.
+        /// </summary>
+        static JObject SignedInUser(IHeaderDictionary headers)
+        {
+            string userName = null;
+            string password = null;
+            try
+            {
+                var iv = Convert.FromBase64String(headers["iv"].ToString());
+                var plain = Crypto.Decrypt(headers["Authent"].ToString(), ref iv);
+                var colon = plain.IndexOf(':');
+                if (colon > 0)
+                {
+                    userName = plain.Substring(0, colon);
+                    password = Crypto.Decrypt(plain.Substring(colon + 1), ref iv);
+                }
+            }
+            catch (Exception)
+            {
+                userName = null;
+            }
+
+            var row = userName == null ? null : store.FindUser(userName);
+            return row == null || (string)row["HZ_Password"] != password ? null : row;
         }
 
         /// <summary>

@@ -107,6 +107,19 @@ namespace HazMat.Stubs.Server
             }
         }
 
+        /// <summary>
+        /// Keeps a user's site and zone, which the next sign-in answers.
+        /// </summary>
+        public void SetUserLocation(JObject user, string site, string zone)
+        {
+            lock (gate)
+            {
+                user["HZ_Site"] = site;
+                user["HZ_Zone"] = zone;
+                WriteJson(usersFile, new JArray(users));
+            }
+        }
+
         public bool IsInstallationCode(string code)
         {
             if (string.IsNullOrEmpty(code))
