@@ -4,10 +4,11 @@ Namespace SQLs
 Public Module Query
 
     Public sSQL As String = ""
-    'To distinguish between the HZP_ and the HZT_TrackingID table
+    'To distinguish between the HZP_ and the HZT_TrackingID table. HZP_TrackingID is 0, as in
+    'SQLs.eTrackingID, which callers pass here under the same name.
     Enum eTrackingID
-        HZT_TrackingID
-        HZP_TrackingID
+        HZT_TrackingID = 1
+        HZP_TrackingID = 0
 
     End Enum
     'To distinguish between HZT_Storage_Unit_History and HZP_Storage_Units
