@@ -403,9 +403,9 @@ Public Class Receive_Units
 
                     Else
 
-                        ' A rejected receive adds iReceiveRun to the rejected count.
+                        ' A rejected receive adds the quantity rejected to the rejected count.
                         If Not (Await SQLs.Update.ReceivedUnitMaster_Increment(receiveObject.currentReceiveRun,
-                                                                               SQLs.Update.RejectStatus.Rejected, receiveObject.iReceiveRun)) Then
+                                                                               SQLs.Update.RejectStatus.Rejected, receiveObject.iQuantity)) Then
 
                             msgActions.Add(New HazMat.DataObjects.HelperObjects.Msg_Action With
                              {.Style = cEnums.eStyle.MsgBox,

@@ -19,7 +19,8 @@ namespace Stubs.Platform
     /// <summary>
     /// Runs an application on a text screen. Commands, one a line: <c>N</c> taps item N;
     /// <c>N text</c> types text into entry N (<c>N ""</c> clears it); <c>N</c> on a picker lists
-    /// its items and <c>N k</c> picks item k; <c>t K</c> shows tab K; <c>f</c> opens or closes
+    /// its items and <c>N k</c> picks item k; <c>N =text</c> picks the one item of combo box N's
+    /// drop-down that text names; <c>t K</c> shows tab K; <c>f</c> opens or closes
     /// the flyout; <c>b</c> is the back button; <c>r</c> shows the screen again; <c>q</c> quits.
     /// </summary>
     public static class TextScreen
@@ -928,7 +929,9 @@ namespace Stubs.Platform
                         }
                         return true;
                     case Entry entry:
-                        if (Writable(n, entry.IsReadOnly))
+                        if (rest != null && rest.StartsWith("=") && entry.Parent is Stubs.Controls.ChoiceBox box)
+                            PickSuggestion(n, box, rest.Substring(1));
+                        else if (Writable(n, entry.IsReadOnly))
                             Type(entry, Entry.TextProperty, rest, entry.MaxLength, () => entry.SendCompleted());
                         return true;
                     case Editor editor:
@@ -1013,6 +1016,18 @@ namespace Stubs.Platform
                 Focus(view, true);
                 view.SetValueFromRenderer(property, value);
                 Focus(view, false);
+            }
+
+            // A combo box's drop-down: the text filters its items and the one item left is
+            // tapped, as a user picks from the list (no return key).
+            void PickSuggestion(int n, Stubs.Controls.ChoiceBox box, string text)
+            {
+                box.Text = text;
+                IList<object> suggestions = box.Suggestions;
+                if (suggestions.Count == 1)
+                    box.Choose(suggestions[0]);
+                else
+                    Error(suggestions.Count + " items match '" + text + "': " + string.Join(", ", suggestions.Select(box.GetDisplayText)) + " (type " + n + " =text naming one)");
             }
 
             bool Pick(int n, Picker picker, string rest)
