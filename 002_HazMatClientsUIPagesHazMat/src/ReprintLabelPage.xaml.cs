@@ -143,6 +143,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
             this.Title = displayName;
             this.BindingContext = this.vm = new ReprintLabelViewModel(this.Navigation, appParams);
             vm.LoadAllCommand.Execute(false);
+            ValidateTheParameters();
         }
 
         public void StorageUnitPrinterChange(object sender, QRCodeData qrCode)

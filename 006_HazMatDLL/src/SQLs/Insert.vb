@@ -178,7 +178,7 @@ Namespace SQLs
             ' The activity code is stored as the string "3".
             Dim zoneMove As New HZP_System_History With {.HZ_ActivityCode = CStr(3),
                                                                             .HZ_SourceObject = UnitsActive(0).HZ_Zone?.ToUpper,
-                                                                            .HZ_TargetObject = If(FromZone Is Nothing, Nothing, FromZone.ToUpper),
+                                                                            .HZ_TargetObject = If(sToZone Is Nothing, Nothing, sToZone.ToUpper),
                                                                             .HZ_InUnit = If(sUnit Is Nothing, Nothing, sUnit.ToUpper),
                                                                             .HZ_Site = If(site Is Nothing, Nothing, site.ToUpper),
                                                                             .HZ_Comment = If(Comment IsNot Nothing, Comment.Trim, Comment)}
