@@ -409,7 +409,7 @@ namespace Stubs.Platform
                         Line(flyout.IsPresented ? "(flyout open: f closes it)" : "(flyout: f opens it)");
                 }
                 Toolbar(pages);
-                if (pages.Any(p => p.IsBusy))
+                if (pages.Any(p => p.IsBusy || OwnIsBusy(p)))
                     busy = true;
                 if (busy)
                     Line("(busy)");
@@ -542,6 +542,14 @@ namespace Stubs.Platform
                             Walk(child, labelsShown);
                         return;
                 }
+            }
+
+            // A page may keep an IsBusy of its own (hiding Page.IsBusy) for what it shows while
+            // it works; that counts as busy too.
+            static bool OwnIsBusy(Page page)
+            {
+                PropertyInfo property = page.GetType().GetProperty("IsBusy", BindingFlags.Public | BindingFlags.Instance | BindingFlags.DeclaredOnly);
+                return property != null && property.PropertyType == typeof(bool) && (bool)property.GetValue(page);
             }
 
             void Item(View view, string line)
