@@ -138,7 +138,7 @@ namespace HazMat.Clients.Portable
         async Task<bool> ExecuteLoadSourceTrackingidsAsync(bool force = false)
         {
 
-            return true;
+            return await SearchTabSourcesExecuteAsync(force);
         }
 
         public System.Windows.Input.ICommand LoadSourceTrackingidCommand =>
@@ -147,7 +147,7 @@ namespace HazMat.Clients.Portable
 
         async Task<bool> ExecuteLoadSourceTrackingidAsync(bool force = false)
         {
-            return true;
+            return await SearchTabSourceContainersExecuteAsync(force);
         }
         #endregion
 

@@ -540,6 +540,10 @@ namespace Stubs.Platform
                         foreach (Element child in Children(layout))
                             Walk(child, labelsShown);
                         return;
+                    case View drawn when drawn.GetType().GetMethod(nameof(ToString), System.Type.EmptyTypes).DeclaringType != typeof(object):
+                        // A stand-in view that draws nothing (the map) says what it shows.
+                        Line(drawn.ToString());
+                        return;
                 }
             }
 

@@ -1,7 +1,10 @@
 // Plain stand-in for the Xamarin.Forms.Maps package (not served by any registry), written for this
 // project: a Map view that keeps its pins, its map type and the region it was last moved to. No map
-// is drawn here.
+// is drawn here: the text screen prints what it shows (its type, pins and region).
+using System;
 using System.Collections.Generic;
+using System.Globalization;
+using System.Text;
 
 namespace Xamarin.Forms.Maps
 {
@@ -30,6 +33,17 @@ namespace Xamarin.Forms.Maps
         public void MoveToRegion(MapSpan region)
         {
             VisibleRegion = region;
+        }
+
+        /// <summary>What the map shows, for the text screen: its type, pins and region.</summary>
+        public override string ToString()
+        {
+            var text = new StringBuilder("Map (" + MapType + ")");
+            foreach (Pin pin in Pins)
+                text.Append(": pin " + pin.Label + " at " + pin.Position.Latitude.ToString(CultureInfo.InvariantCulture) + ", " + pin.Position.Longitude.ToString(CultureInfo.InvariantCulture));
+            if (VisibleRegion != null)
+                text.Append("; centred on " + VisibleRegion.Center.Latitude.ToString(CultureInfo.InvariantCulture) + ", " + VisibleRegion.Center.Longitude.ToString(CultureInfo.InvariantCulture) + ", radius " + Math.Round(VisibleRegion.Radius.Meters) + " m");
+            return text.ToString();
         }
     }
 
