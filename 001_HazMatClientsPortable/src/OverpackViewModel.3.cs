@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using HazMat.DataStore.Abstractions;
 using HazMat.DataObjects;
+using HazMat.Utils.Helpers;
 
 namespace HazMat.Clients.Portable
 {
@@ -95,11 +96,37 @@ namespace HazMat.Clients.Portable
             return unit == null ? new List<Storage_Xref_Waste>() : new List<Storage_Xref_Waste> { unit };
         }
 
+        /// <summary>
+        /// Shows the target unit (IntoUnit) and lists the units packed in it; a new target starts a
+        /// new overpack, so the pending additions and removals are dropped. An unknown target sets
+        /// NoSourceFound.
+        /// </summary>
         async System.Threading.Tasks.Task ExecuteLoadStorageUntisAsync(bool force)
         {
             IsBusy = true;
-            StorageUnits.ReplaceRange(await getStorageUnitsByUnit(force));
+            NoSourceFound = false;
+            AddedStorageUnits.Clear();
+            RemoveStorageUnits.Clear();
+            var packed = new List<Storage_Xref_Waste>();
+            if (!string.IsNullOrWhiteSpace(IntoUnit))
+            {
+                if (await setStorageUnitByString(IntoUnit))
+                {
+                    string intoUnit = IntoUnit.ToUpper().Trim();
+                    foreach (var unit in (await StoreManager.StorageUnitStore.GetItemsAsync(force)).Where(u => u.HZ_InUnit != null && u.HZ_InUnit.ToUpper().Trim() == intoUnit))
+                        packed.Add(await getStorageUnitByString(unit.HZ_Unit));
+                }
+                else
+                {
+                    NoSourceFoundMessage = Localize.GetString("Storage_Unit_does_not_exist");
+                    NoSourceFound = true;
+                }
+            }
+            else
+                await setStorageUnitByString("");
+            StorageUnits.ReplaceRange(packed);
             SortUnits();
+            OnPropertyChanged("Value_TotalUnits");
             IsBusy = false;
         }
 
@@ -124,11 +151,12 @@ namespace HazMat.Clients.Portable
                 var removed = RemoveStorageUnits.FirstOrDefault(u => u.HZ_Unit == unit.HZ_Unit);
                 if (removed != null)
                     RemoveStorageUnits.Remove(removed);
-                else if (!AddedStorageUnits.Any(u => u.HZ_Unit == unit.HZ_Unit))
+                else if (!StorageUnits.Any(u => u.HZ_Unit == unit.HZ_Unit))
                     AddedStorageUnits.Add(unit);
                 if (!StorageUnits.Any(u => u.HZ_Unit == unit.HZ_Unit))
                     StorageUnits.Add(unit);
                 SortUnits();
+                OnPropertyChanged("Value_TotalUnits");
             }));
 
         /// <summary>
@@ -145,16 +173,25 @@ namespace HazMat.Clients.Portable
                     RemoveStorageUnits.Add(unit);
                 StorageUnits.Remove(StorageUnits.FirstOrDefault(u => u.HZ_Unit == unit.HZ_Unit));
                 SortUnits();
+                OnPropertyChanged("Value_TotalUnits");
             }));
 
         /// <summary>
-        /// Pushes what the overpack changed: the units, their tracked items and the history.
+        /// Pushes what the overpack changed (the units, their tracked items and the history) when
+        /// auto sync is on, as the other applets do.
         /// </summary>
         public async void SyncCreated()
         {
-            await StoreManager.StorageUnitStore.SyncAsync();
-            await StoreManager.TrackingidStore.SyncAsync();
-            await StoreManager.SystemHistoryStore.SyncAsync();
+            IConnection connection = Xamarin.Forms.DependencyService.Get<IConnection>();
+            if (Globals.AutoSyncAfterTrans_YN == "Y")
+            {
+                if ((Globals.AllowSyncOnCellular_YN == "Y" && connection.ActiveConnectionType() == ConnectionTypes.Cellular) || (connection.ActiveConnectionType() != ConnectionTypes.Cellular))
+                {
+                    await StoreManager.StorageUnitStore.SyncAsync();
+                    await StoreManager.TrackingidStore.SyncAsync();
+                    await StoreManager.SystemHistoryStore.SyncAsync();
+                }
+            }
         }
 
         /// <summary>

@@ -678,6 +678,22 @@ namespace Stubs.Platform
                 int n = Number(new Target { Element = list, List = list, Cell = cell, Group = group, Index = index });
                 bool selected = cell.BindingContext != null && Equals(cell.BindingContext, list.SelectedItem);
                 Line("  [" + n + "] " + CellText(cell) + (selected ? " (selected)" : "") + (cell.IsEnabled ? "" : " (disabled)"));
+                if (cell is ViewCell viewCell)
+                    RowButtons(viewCell.View);
+            }
+
+            // The buttons in a list row, each numbered under its row, as a phone lets them be pressed.
+            void RowButtons(Element element)
+            {
+                if (element is VisualElement visual && !visual.IsVisible)
+                    return;
+                if (element is Button button)
+                    Line("      [" + Number(button) + "] Button: " + button.Text + Enabled(button));
+                else if (element is Layout layout)
+                {
+                    foreach (Element child in Children(layout))
+                        RowButtons(child);
+                }
             }
 
             void DrawHeader(object element, object header)
