@@ -678,22 +678,10 @@ namespace Stubs.Platform
                 int n = Number(new Target { Element = list, List = list, Cell = cell, Group = group, Index = index });
                 bool selected = cell.BindingContext != null && Equals(cell.BindingContext, list.SelectedItem);
                 Line("  [" + n + "] " + CellText(cell) + (selected ? " (selected)" : "") + (cell.IsEnabled ? "" : " (disabled)"));
+                // What a row holds that a user works (buttons, entries, pickers) is numbered under
+                // the row, as a phone lets it be used in place.
                 if (cell is ViewCell viewCell)
-                    RowButtons(viewCell.View);
-            }
-
-            // The buttons in a list row, each numbered under its row, as a phone lets them be pressed.
-            void RowButtons(Element element)
-            {
-                if (element is VisualElement visual && !visual.IsVisible)
-                    return;
-                if (element is Button button)
-                    Line("      [" + Number(button) + "] Button: " + button.Text + Enabled(button));
-                else if (element is Layout layout)
-                {
-                    foreach (Element child in Children(layout))
-                        RowButtons(child);
-                }
+                    Walk(viewCell.View, true);
             }
 
             void DrawHeader(object element, object header)
