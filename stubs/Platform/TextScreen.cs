@@ -691,6 +691,10 @@ namespace Stubs.Platform
                 int n = Number(new Target { Element = list, List = list, Cell = cell, Group = group, Index = index });
                 bool selected = cell.BindingContext != null && Equals(cell.BindingContext, list.SelectedItem);
                 Line("  [" + n + "] " + CellText(cell) + (selected ? " (selected)" : "") + (cell.IsEnabled ? "" : " (disabled)"));
+                // What a row holds that a user works (buttons, entries, pickers) is numbered under
+                // the row, as a phone lets it be used in place.
+                if (cell is ViewCell viewCell)
+                    Walk(viewCell.View, true);
             }
 
             void DrawHeader(object element, object header)
