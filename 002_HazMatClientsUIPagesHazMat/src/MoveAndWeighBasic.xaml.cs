@@ -272,7 +272,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
                 pScales.SelectedItem = null;
                 return;
             }
-
+            pScales.SelectedItem = (HZP_Scales)qrCode.SelectedItem;
         }
 
         async void ButtonClicked_GetWeight(object s, EventArgs e)
