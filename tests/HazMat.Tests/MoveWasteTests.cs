@@ -1,0 +1,113 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.Linq;
+using System.Net.Http;
+using System.Threading;
+using System.Threading.Tasks;
+using HazMat.Clients.UI;
+using HazMat.Clients.UI.Pages.HazMat;
+using HazMat.DataObjects;
+using HazMat.Utils.Helpers;
+using Newtonsoft.Json.Linq;
+using Stubs.Platform;
+using Xamarin.Forms;
+using Xunit;
+
+namespace HazMat.Tests
+{
+    /// <summary>
+    /// Move waste (HZ1006) as a user runs it on the text screen, against the server replacement:
+    /// the seed's unit DR000301 in ACCUM1.
+    /// </summary>
+    public class MoveWasteTests
+    {
+        /// <summary>
+        /// Runs App on the text screen with one line of input a step; gives what it showed. The
+        /// sign-in's first sync can pause longer than the screen waits, so a line "r" waits for
+        /// the menu before the screen is shown again.
+        /// </summary>
+        internal static async Task<string> Run(params string[] lines)
+        {
+            await TestSetup.StartAsync();
+            Settings.InitURL = TestSetup.ServerUrl;
+            HazMat.Host.Program.Register();
+            HZT_Users user = Globals.user;
+            var output = new StringWriter();
+            try
+            {
+                TextScreen.Run(new App(), new MenuWaitingReader(string.Join("\n", lines) + "\n"), output);
+            }
+            finally
+            {
+                Globals.user = user;
+            }
+            return output.ToString();
+        }
+
+        class MenuWaitingReader : StringReader
+        {
+            public MenuWaitingReader(string text) : base(text) { }
+
+            public override string ReadLine()
+            {
+                string line = base.ReadLine();
+                var clock = Stopwatch.StartNew();
+                while (line == "r" && !(Application.Current?.MainPage is NavigationPage nav && nav.RootPage is MenuPage) && clock.Elapsed < TimeSpan.FromSeconds(30))
+                    Thread.Sleep(100);
+                return line;
+            }
+        }
+
+        internal static async Task<JArray> ServerRows(string table)
+        {
+            using (var client = new HttpClient())
+            {
+                client.DefaultRequestHeaders.Add("InstallationCode", Globals.user.HZ_InstallationCode);
+                return JArray.Parse(await client.GetStringAsync(TestSetup.ServerUrl + "tables/" + table));
+            }
+        }
+
+        static string ZoneOf(string unit)
+        {
+            using (var db = DependencyService.Get<HazMatDLL.ISQLite>().GetConnection())
+                return db.ExecuteScalar<string>("SELECT HZ_Zone FROM HZP_Storage_Units WHERE HZ_Unit = ?", unit);
+        }
+
+        static string ServerZoneOf(JArray units, string unit)
+        {
+            return (string)units.First(r => (string)r["HZ_Unit"] == unit)["HZ_Zone"];
+        }
+
+        [Fact]
+        public async Task ScannedUnitMovesToTheTargetZone()
+        {
+            // 4 opens Move Waste: 3 is the Unit mode, 5 the unit, 6 the target zone, 1 Done.
+            string screen = await Run("2 DEMO", "3 demo123", "5", "r", "4", "3", "5 DR000301", "6 STORE1", "1", "1", "1");
+
+            Assert.Contains("Units Being Moved 1", screen);
+            Assert.Contains("Move 1 Unit to Zone Central waste store", screen);
+            Assert.Contains("All Containers moved successfully", screen);
+            Assert.Equal("STORE1", ZoneOf("DR000301"));
+            Assert.Contains(await ServerRows("HZP_Storage_Units"), r => (string)r["HZ_Unit"] == "DR000301" && (string)r["HZ_Zone"] == "STORE1");
+            Assert.Contains(await ServerRows("HZP_System_History"), r => (string)r["HZ_InUnit"] == "DR000301" && (string)r["HZ_TargetObject"] == "STORE1");
+        }
+
+        [Fact]
+        public async Task UnknownUnitOrNoTargetZoneMovesNothing()
+        {
+            await TestSetup.StartAsync();
+            string zoneBefore = ServerZoneOf(await ServerRows("HZP_Storage_Units"), "DR000301");
+
+            // An unknown unit, then DR000301 with no target zone, then Done.
+            string screen = await Run("2 DEMO", "3 demo123", "5", "r", "4", "3", "5 NOSUCH", "1", "5 DR000301", "1", "1");
+
+            Assert.Contains("Unit does not exist", screen);
+            Assert.Contains("Units Being Moved 1", screen);
+            Assert.Contains("Target Zone Required", screen);
+            Assert.DoesNotContain("moved successfully", screen);
+            Assert.Equal(zoneBefore, ZoneOf("DR000301"));
+            Assert.Equal(zoneBefore, ServerZoneOf(await ServerRows("HZP_Storage_Units"), "DR000301"));
+        }
+    }
+}
