@@ -60,6 +60,10 @@ namespace HazMat.Clients.Portable
             disposeUnits.gbAllowDisposealByBatch = true;
 
             SetParams(appParams);
+
+            // The basic page opened alone from the menu has no tabbed page to load its pickers.
+            if (disposeUnits.PARAM_InBasicMode)
+                LoadStorageUntisCommand.Execute(false);
         }
 
         /// <summary>
@@ -328,7 +332,7 @@ namespace HazMat.Clients.Portable
                 }
                 else
                 {
-                    addContainersToListOfContainers(disposeUnits.PARAM_InBasicMode);
+                    await addContainersToListOfContainers(disposeUnits.PARAM_InBasicMode);
                 }
 
                 SortUnits();
@@ -358,9 +362,18 @@ namespace HazMat.Clients.Portable
         /// switched on, since scanning it is choosing it; so is every container in basic mode,
         /// where there is no list to choose from. Containers of a zone or a batch are otherwise
         /// listed switched off for the user to choose. A container already listed stays once.
+        /// The basic page has no list and no Done, so in basic mode the containers found are
+        /// disposed at once, after the same confirmation as Done.
         /// </summary>
-        public void addContainersToListOfContainers(bool inBasicMode)
+        public async Task addContainersToListOfContainers(bool inBasicMode)
         {
+            if (inBasicMode && containersFound.Any() && DisposeToZone == null)
+            {
+                containersFound = new List<Storage_Xref_Waste>();
+                await Globals.App.MainPage.DisplayAlert("", Localize.GetString("MSG_Disposal_Zone_Required"), Localize.GetString("Ok"));
+                return;
+            }
+
             foreach (Storage_Xref_Waste unit in containersFound)
             {
                 unit.IsMoving = inBasicMode || FilterBy == "UNIT";
@@ -373,6 +386,31 @@ namespace HazMat.Clients.Portable
             SortUnits();
             refreshNumberOfContainersSpecified();
             refreshNumberOfContainersSelectedForDisposal();
+
+            if (inBasicMode && StorageUnits.Any())
+                await DisposeListedContainersAsync();
+        }
+
+        /// <summary>
+        /// Basic mode: disposes every listed container into DisposeToZone once the user confirms,
+        /// shows the library's messages, then empties the list and syncs.
+        /// </summary>
+        async Task DisposeListedContainersAsync()
+        {
+            containersToDispose = StorageUnits.Where(u => u.IsMoving).ToList();
+
+            var confirm = string.Format(Localize.GetString("Dispose_X_Unit_in_Zone_Y"), containersToDispose.Count, DisposeToZone.HZ_Description);
+            if (!await Globals.App.MainPage.DisplayAlert("", confirm, Localize.GetString("Yes"), Localize.GetString("No")))
+                return;
+
+            foreach (var msg in await DisposeUnits())
+                await Globals.App.MainPage.DisplayAlert("", msg.Message, Localize.GetString("Ok"));
+
+            StorageUnits.ReplaceRange(new List<Storage_Xref_Waste>());
+            SortUnits();
+            refreshNumberOfContainersSpecified();
+            refreshNumberOfContainersSelectedForDisposal();
+            SyncCreated();
         }
 
         /// <summary>
