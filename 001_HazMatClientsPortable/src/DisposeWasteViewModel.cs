@@ -63,7 +63,7 @@ namespace HazMat.Clients.Portable
 
             // The basic page opened alone from the menu has no tabbed page to load its pickers.
             if (disposeUnits.PARAM_InBasicMode)
-                LoadStorageUntisCommand.Execute(false);
+                LoadListsAsync(false);
         }
 
         /// <summary>
@@ -237,13 +237,25 @@ namespace HazMat.Clients.Portable
         }
 
         ICommand loadStorageUntisCommand;
+        Task loadingLists;
 
         /// <summary>
         /// Loads the lists the pickers choose from: the source zones, the disposal zones and the
         /// batches. The parameter asks for a refresh from the server.
         /// </summary>
         public ICommand LoadStorageUntisCommand =>
-            loadStorageUntisCommand ?? (loadStorageUntisCommand = new Command<bool>(async (bool force) => await ExecuteLoadStorageUntisAsync(force)));
+            loadStorageUntisCommand ?? (loadStorageUntisCommand = new Command<bool>(async (bool force) => await LoadListsAsync(force)));
+
+        /// <summary>
+        /// The lists are loaded once, so the objects chosen from them stay the ones the pickers
+        /// list; a refresh from the server loads them again.
+        /// </summary>
+        Task LoadListsAsync(bool force)
+        {
+            if (force || loadingLists == null)
+                loadingLists = ExecuteLoadStorageUntisAsync(force);
+            return loadingLists;
+        }
 
         async Task ExecuteLoadStorageUntisAsync(bool force)
         {
@@ -259,12 +271,13 @@ namespace HazMat.Clients.Portable
         }
 
         /// <summary>
-        /// Selects the disposal zone by its code in the user's site. Returns whether it was found;
-        /// no match clears it.
+        /// Selects the disposal zone by its code among the disposal zones of the user's site that
+        /// the picker lists. Returns whether it was found; no match clears it.
         /// </summary>
         public async Task<bool> setDisposeZoneByString(string zone)
         {
-            DisposeToZone = (await StoreManager.ZoneStore.GetZoneByString(zone)).FirstOrDefault();
+            await LoadListsAsync(false);
+            DisposeToZone = DisposalZones.FirstOrDefault(z => z.HZ_Zone.ToUpper().Trim() == zone.ToUpper().Trim());
             return DisposeToZone != null;
         }
 
