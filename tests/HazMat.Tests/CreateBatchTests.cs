@@ -1,0 +1,43 @@
+using System.IO;
+using System.Linq;
+using System.Threading.Tasks;
+using HazMat.Host;
+using Xunit;
+
+namespace HazMat.Tests
+{
+    /// <summary>
+    /// Create batch (CREATEBATCH) on the text screen: batches made from a root and a description,
+    /// each one's label printed on BT01 in the seed's BATCH format.
+    /// </summary>
+    public class CreateBatchTests
+    {
+        static readonly string[] SignIn = { "2 DEMO", "3 demo123", "5", "r" };
+
+        [Fact]
+        public async Task BatchesAreCreatedAndTheirLabelsPrinted()
+        {
+            // 25 opens the applet: 2 the root, 3 the description, 4 how many; on tab 2 the printer
+            // and one label each; 1 Done, Yes, the printer reminder, the summary.
+            string screen = await MoveWasteTests.Run(SignIn.Concat(new[] { "25", "2 CB", "3 Test drums", "4 2", "t 2", "2 =BT01", "3 1", "1", "1", "1", "1" }).ToArray());
+
+            Assert.Contains("MSG Creating 2 Batches For Batch ID CB", screen);
+            Assert.Contains("MSG 2 Batches Created", screen);
+            var batches = await DisposeTests.ServerRowsWhen("HZP_Batch_Info", rows => rows.Count(r => ((string)r["HZ_BatchNo"]).StartsWith("CB-")) == 2);
+            Assert.Contains(batches, r => (string)r["HZ_BatchNo"] == "CB-1" && (string)r["HZ_Description"] == "Test drums (1)" && (string)r["HZ_Site"] == "SITE1");
+            Assert.Contains(batches, r => (string)r["HZ_BatchNo"] == "CB-2" && (string)r["HZ_Description"] == "Test drums (2)");
+            string labels = File.ReadAllText(FilePrinter.FileFor("00:06:66:00:51:8F"));
+            Assert.Contains("BATCH CB-1", labels);
+            Assert.Contains("BATCH CB-2", labels);
+        }
+
+        [Fact]
+        public async Task RootWithoutDescriptionCreatesNothing()
+        {
+            string screen = await MoveWasteTests.Run(SignIn.Concat(new[] { "25", "2 NODESC", "1", "1" }).ToArray());
+
+            Assert.Contains("MSG No Description For Batch Specified", screen);
+            Assert.DoesNotContain(await MoveWasteTests.ServerRows("HZP_Batch_Info"), r => ((string)r["HZ_BatchNo"]).StartsWith("NODESC"));
+        }
+    }
+}
