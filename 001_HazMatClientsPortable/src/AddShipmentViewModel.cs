@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using System.Threading;
 using System.Threading.Tasks;
 using System.Windows.Input;
 using HazMat.DataObjects;
@@ -53,6 +54,7 @@ namespace HazMat.Clients.Portable
         public bool thereWasAnErrorButatLeastOneTransactionWasSuccessful { get; set; }
 
         Task shippingIDsLoading;
+        readonly SemaphoreSlim unitsOnShipmentLoading = new SemaphoreSlim(1, 1);
 
         public AddShipmentViewModel(INavigation navigation, List<HZP_MobileMenusAppletDetails> appParams) : base(navigation)
         {
@@ -208,6 +210,9 @@ namespace HazMat.Clients.Portable
         /// </summary>
         public async Task ExecutePopulateStorageUnitsAsync(bool force = false)
         {
+            // The basic page and the added-units tab both ask for the units when the shipment
+            // changes; the loads run one after the other.
+            await unitsOnShipmentLoading.WaitAsync();
             try
             {
                 IsBusy = true;
@@ -227,6 +232,7 @@ namespace HazMat.Clients.Portable
             finally
             {
                 IsBusy = false;
+                unitsOnShipmentLoading.Release();
             }
         }
 

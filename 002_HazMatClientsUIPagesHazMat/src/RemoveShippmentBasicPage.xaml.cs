@@ -52,6 +52,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
             this.vm = vm;
             this.BindingContext = vm;
             Padding = new Thickness(Device.OnPlatform(10, 10, 0), 20, Device.OnPlatform(10, 10, 0), 5);
+            btnGroup.Items = BtnOptions;
             ValidateTheParameters();
         }
 
