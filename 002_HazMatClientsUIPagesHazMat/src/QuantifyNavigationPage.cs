@@ -132,7 +132,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
                 return;
             }
 
-            if (vm.quantifyWaste.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.ContainsBothQuantifiedAndUnquantified)
+            if (vm.quantifyWaste.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.Error)
             {
                 vm.IsBusy = false;
                 string tmpString =  Localize.GetString("Operation_Cannot_Be_Performed") + Environment.NewLine + Environment.NewLine
@@ -150,7 +150,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
                 return;
             }
 
-            if (vm.quantifyWaste.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.UnQuantified)
+            if (vm.quantifyWaste.QuantifiedStatusOfWasteInUnit == Enums.eUnitWasteQuantifiedStatus.ContainsBothQuantifiedAndUnquantified)
             {
                 vm.IsBusy = false;
                 string tmpString = Localize.GetString("Operation_Cannot_Be_Performed") + Environment.NewLine + Environment.NewLine
