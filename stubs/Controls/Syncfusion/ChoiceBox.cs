@@ -185,6 +185,8 @@ namespace Stubs.Controls
             return null;
         }
 
+        bool typing;
+
         static void OnDataSourceChanged(BindableObject bindable, object oldValue, object newValue)
         {
             var box = (ChoiceBox)bindable;
@@ -211,7 +213,11 @@ namespace Stubs.Controls
                 return;
             string text = (string)newValue ?? "";
             if (box.SelectedItem != null && text != box.GetDisplayText(box.SelectedItem))
+            {
+                box.typing = true;
                 box.SelectedItem = null;
+                box.typing = false;
+            }
             box.IsDropDownOpen = text.Length > 0 && box.Suggestions.Count > 0;
         }
 
@@ -220,8 +226,11 @@ namespace Stubs.Controls
             var box = (ChoiceBox)bindable;
             box.selecting = true;
             box.SelectedIndex = box.IndexOf(newValue);
+            // The code clearing the choice clears the text; the user's typing keeps it.
             if (newValue != null)
                 box.Text = box.GetDisplayText(newValue);
+            else if (oldValue != null && !box.typing)
+                box.Text = "";
             box.selecting = false;
 
             var args = (SelectionChangedEventArgs)selectionArgsConstructor.Invoke(new[] { oldValue, newValue });
