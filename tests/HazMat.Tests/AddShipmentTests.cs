@@ -10,23 +10,13 @@ using HazMat.Utils.Helpers;
 using Newtonsoft.Json.Linq;
 using Xamarin.Forms;
 using Xunit;
+using static HazMat.Tests.TestSetup;
 
 namespace HazMat.Tests
 {
     /// <summary>Add to shipment (HZ1040) through its view model, as its pages call it.</summary>
     public class AddShipmentTests
     {
-        static IStoreManager Stores => DependencyService.Get<IStoreManager>();
-
-        static async Task<JArray> ServerRows(string table)
-        {
-            using (var client = new HttpClient())
-            {
-                client.DefaultRequestHeaders.Add("InstallationCode", Globals.user.HZ_InstallationCode);
-                return JArray.Parse(await client.GetStringAsync(TestSetup.ServerUrl + "tables/" + table));
-            }
-        }
-
         /// <summary>The view model as the pages leave it: the tables the menu syncs, the shipment chosen.</summary>
         static async Task<AddShipmentViewModel> Page(string shippingID)
         {
@@ -56,7 +46,7 @@ namespace HazMat.Tests
         public async Task DrumAndItsItemsAreAddedToTheShipment()
         {
             var vm = await Page("SH000002");
-            await FindUnit(vm, "DR000101");
+            await FindUnit(vm, "DR000107");
             vm.ShipmentUnits = vm.StorageUnitsToAdd.Where(u => u.IsMoving).ToList();
 
             Msg_Action done = Assert.Single(await vm.MoveUnits());
@@ -64,12 +54,12 @@ namespace HazMat.Tests
             Assert.False(vm.thereWasAnErrorButatLeastOneTransactionWasSuccessful);
 
             await vm.ExecutePopulateStorageUnitsAsync();
-            Assert.Equal("DR000101", Assert.Single(vm.StorageUnitsOnShipment).HZ_Unit);
+            Assert.Equal("DR000107", Assert.Single(vm.StorageUnitsOnShipment).HZ_Unit);
 
             Assert.True(await Stores.StorageUnitStore.SyncAsync());
             Assert.True(await Stores.TrackingidStore.SyncAsync());
-            Assert.Equal("SH000002", (string)(await ServerRows("HZP_Storage_Units")).Single(r => (string)r["HZ_Unit"] == "DR000101")["HZ_Shippingid"]);
-            Assert.All((await ServerRows("HZP_TrackingID")).Where(r => (string)r["HZ_Unit"] == "DR000101"), r => Assert.Equal("SH000002", (string)r["HZ_Shippingid"]));
+            Assert.Equal("SH000002", (string)(await ServerRows("HZP_Storage_Units")).Single(r => (string)r["HZ_Unit"] == "DR000107")["HZ_Shippingid"]);
+            Assert.All((await ServerRows("HZP_TrackingID")).Where(r => (string)r["HZ_Unit"] == "DR000107"), r => Assert.Equal("SH000002", (string)r["HZ_Shippingid"]));
         }
 
         [Fact]
@@ -81,15 +71,15 @@ namespace HazMat.Tests
             Assert.Empty(vm.StorageUnitsToAdd);
 
             // Empty units are refused unless the applet's AllowEmptyUnits parameter says YES.
-            await FindUnit(vm, "DR000103");
+            await FindUnit(vm, "DR000108");
             vm.ShipmentUnits = vm.StorageUnitsToAdd.Where(u => u.IsMoving).ToList();
             List<Msg_Action> results = await vm.MoveUnits();
 
             Assert.Equal(2, results.Count);
-            Assert.Equal("DR000103", results[0].ErrorTargetID);
-            Assert.EndsWith("Storage Unit DR000103 is empty.", results[0].Message);
+            Assert.Equal("DR000108", results[0].ErrorTargetID);
+            Assert.EndsWith("Storage Unit DR000108 is empty.", results[0].Message);
             Assert.StartsWith("Some Units May not have been Added to Shipment", results[1].Message);
-            Assert.Null((await Stores.StorageUnitStore.GetStorageUnitsByUnit(false, "DR000103")).Single().HZ_Shippingid);
+            Assert.Null((await Stores.StorageUnitStore.GetStorageUnitsByUnit(false, "DR000108")).Single().HZ_Shippingid);
         }
     }
 }

@@ -2,6 +2,7 @@ using System.Linq;
 using System.Threading.Tasks;
 using Xamarin.Forms;
 using Xunit;
+using static HazMat.Tests.TestSetup;
 
 namespace HazMat.Tests
 {
@@ -43,7 +44,7 @@ namespace HazMat.Tests
         public async Task NoBatchOrNoRouteChangesNothing()
         {
             await TestSetup.StartAsync();
-            string before = (string)(await MoveWasteTests.ServerRows("HZP_Storage_Units")).First(r => (string)r["HZ_Unit"] == "DR000601")["HZ_DisposalRouteid"];
+            string before = (string)(await ServerRows("HZP_Storage_Units")).First(r => (string)r["HZ_Unit"] == "DR000601")["HZ_DisposalRouteid"];
 
             // Done with nothing chosen, then with the batch but no route.
             string screen = await MoveWasteTests.Run(SignIn.Concat(new[] { "19", "1", "1", "2 =BATCH1-1", "1", "1" }).ToArray());

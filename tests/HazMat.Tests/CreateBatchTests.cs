@@ -3,6 +3,7 @@ using System.Linq;
 using System.Threading.Tasks;
 using HazMat.Host;
 using Xunit;
+using static HazMat.Tests.TestSetup;
 
 namespace HazMat.Tests
 {
@@ -37,7 +38,7 @@ namespace HazMat.Tests
             string screen = await MoveWasteTests.Run(SignIn.Concat(new[] { "25", "2 NODESC", "1", "1" }).ToArray());
 
             Assert.Contains("MSG No Description For Batch Specified", screen);
-            Assert.DoesNotContain(await MoveWasteTests.ServerRows("HZP_Batch_Info"), r => ((string)r["HZ_BatchNo"]).StartsWith("NODESC"));
+            Assert.DoesNotContain(await ServerRows("HZP_Batch_Info"), r => ((string)r["HZ_BatchNo"]).StartsWith("NODESC"));
         }
     }
 }

@@ -14,14 +14,13 @@ using Newtonsoft.Json.Linq;
 using Stubs.Platform;
 using Xamarin.Forms;
 using Xunit;
+using static HazMat.Tests.TestSetup;
 
 namespace HazMat.Tests
 {
     /// <summary>Create waste (HZ1005) through its view model, as its pages call it.</summary>
     public class CreateWasteTests
     {
-        static IStoreManager Stores => DependencyService.Get<IStoreManager>();
-
         /// <summary>
         /// Signs the seed's user in on the text screen, which syncs the site's data and gets this
         /// device its ID ranges (the signed-in user carries the device id that the IDs are taken
@@ -68,14 +67,6 @@ namespace HazMat.Tests
             await vm.setCreateZoneByString(vm.StorageUnitObject.HZ_Zone);
         }
 
-        static async Task<JArray> ServerRows(string table)
-        {
-            using (var client = new HttpClient())
-            {
-                client.DefaultRequestHeaders.Add("InstallationCode", Globals.user.HZ_InstallationCode);
-                return JArray.Parse(await client.GetStringAsync(TestSetup.ServerUrl + "tables/" + table));
-            }
-        }
 
         [Fact]
         public async Task TwoWastesGoIntoOneUnitWithTheirHistoryAndLabels()

@@ -5,6 +5,7 @@ using HazMat.Utils.Helpers;
 using Newtonsoft.Json.Linq;
 using Xamarin.Forms;
 using Xunit;
+using static HazMat.Tests.TestSetup;
 
 namespace HazMat.Tests
 {
@@ -17,11 +18,11 @@ namespace HazMat.Tests
         /// <summary>The server's rows of the table once one matches, or after ten seconds.</summary>
         internal static async Task<JArray> ServerRowsOnce(string table, Func<JToken, bool> match)
         {
-            JArray rows = await MoveWasteTests.ServerRows(table);
+            JArray rows = await ServerRows(table);
             for (int i = 0; i < 100 && !rows.Any(match); i++)
             {
                 await Task.Delay(100);
-                rows = await MoveWasteTests.ServerRows(table);
+                rows = await ServerRows(table);
             }
             return rows;
         }
@@ -47,7 +48,7 @@ namespace HazMat.Tests
             Assert.Contains(details, r => (string)r["HZ_Unit"] == "DR000701" && (string)r["HZ_Zone"] == "CC1" && (string)r["HZ_PrevZone"] == "CC1");
             Assert.Contains(details, r => (string)r["HZ_Unit"] == "DR000703" && (string)r["HZ_Zone"] == "CC1" && (string)r["HZ_PrevZone"] == "STORE1");
             string countID = (string)details.First(r => (string)r["HZ_Unit"] == "DR000701")["HZ_CycleCountID"];
-            Assert.Contains(await MoveWasteTests.ServerRows("HZP_CycleCountHeader"), r => (string)r["HZ_CycleCountID"] == countID && (string)r["HZ_Zone"] == "CC1" && (string)r["HZ_StartUserID"] == "DEMO");
+            Assert.Contains(await ServerRows("HZP_CycleCountHeader"), r => (string)r["HZ_CycleCountID"] == countID && (string)r["HZ_Zone"] == "CC1" && (string)r["HZ_StartUserID"] == "DEMO");
         }
 
         [Fact]
@@ -58,7 +59,7 @@ namespace HazMat.Tests
             Assert.Contains("Unit does not exist", screen);
             Assert.Contains("No Inventory Found For Container DR000799", screen);
             Assert.Equal(0, LocalDetails("DR000799"));
-            Assert.DoesNotContain(await MoveWasteTests.ServerRows("HZP_CycleCountDetail"), r => (string)r["HZ_Unit"] == "DR000799");
+            Assert.DoesNotContain(await ServerRows("HZP_CycleCountDetail"), r => (string)r["HZ_Unit"] == "DR000799");
         }
     }
 }

@@ -5,6 +5,7 @@ using HazMat.Utils.Helpers;
 using Newtonsoft.Json.Linq;
 using Xamarin.Forms;
 using Xunit;
+using static HazMat.Tests.TestSetup;
 
 namespace HazMat.Tests
 {
@@ -21,11 +22,11 @@ namespace HazMat.Tests
         /// <summary>The table's rows on the server once the condition holds (the push runs after the page's alerts).</summary>
         internal static async Task<JArray> ServerRowsWhen(string table, Func<JArray, bool> condition)
         {
-            JArray rows = await MoveWasteTests.ServerRows(table);
+            JArray rows = await ServerRows(table);
             for (int i = 0; i < 100 && !condition(rows); i++)
             {
                 await Task.Delay(100);
-                rows = await MoveWasteTests.ServerRows(table);
+                rows = await ServerRows(table);
             }
             return rows;
         }
@@ -63,14 +64,14 @@ namespace HazMat.Tests
             var dispositions = units.Where(r => ((string)r["HZ_Unit"]).StartsWith("DR00060")).Select(r => (string)r["HZ_Dispositionid"]).Where(d => d != null).ToList();
             var onSite = await ServerRowsWhen("HZP_OnSite_Disposition", rows => dispositions.All(d => rows.Any(r => (string)r["HZ_DispositionID"] == d)));
             Assert.All(dispositions, d => Assert.Contains(onSite, r => (string)r["HZ_DispositionID"] == d && (string)r["HZ_DisposalZone"] == "DISP1"));
-            Assert.DoesNotContain(await MoveWasteTests.ServerRows("HZP_TrackingID"), r => (string)r["HZ_Trackingid"] == "00603" || (string)r["HZ_Trackingid"] == "00605");
+            Assert.DoesNotContain(await ServerRows("HZP_TrackingID"), r => (string)r["HZ_Trackingid"] == "00603" || (string)r["HZ_Trackingid"] == "00605");
         }
 
         [Fact]
         public async Task DoneWithoutDisposalZoneOrUnitDisposesNothing()
         {
             await TestSetup.StartAsync();
-            int dispositionsBefore = (await MoveWasteTests.ServerRows("HZP_OnSite_Disposition")).Count;
+            int dispositionsBefore = (await ServerRows("HZP_OnSite_Disposition")).Count;
 
             // An unknown unit lists nothing; Done without a disposal zone, then with one but no unit.
             string screen = await MoveWasteTests.Run(SignIn.Concat(new[] { "20", "5 NOSUCH", "1", "1", "6 =Disposal", "1", "1" }).ToArray());
@@ -78,7 +79,7 @@ namespace HazMat.Tests
             Assert.Contains("MSG Disposal Zone Required", screen);
             Assert.Contains("At Least One Storage Unit is Required", screen);
             Assert.DoesNotContain("have been disposed", screen);
-            Assert.Equal(dispositionsBefore, (await MoveWasteTests.ServerRows("HZP_OnSite_Disposition")).Count);
+            Assert.Equal(dispositionsBefore, (await ServerRows("HZP_OnSite_Disposition")).Count);
         }
     }
 }

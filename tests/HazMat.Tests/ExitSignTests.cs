@@ -11,23 +11,13 @@ using HazMat.Utils.Helpers;
 using Newtonsoft.Json.Linq;
 using Xamarin.Forms;
 using Xunit;
+using static HazMat.Tests.TestSetup;
 
 namespace HazMat.Tests
 {
     /// <summary>Exit sign (HZ1037) through its view model, as its three tabs and Done call it.</summary>
     public class ExitSignTests
     {
-        static IStoreManager Stores => DependencyService.Get<IStoreManager>();
-
-        static async Task<JArray> ServerRows(string table)
-        {
-            using (var client = new HttpClient())
-            {
-                client.DefaultRequestHeaders.Add("InstallationCode", Globals.user.HZ_InstallationCode);
-                return JArray.Parse(await client.GetStringAsync(TestSetup.ServerUrl + "tables/" + table));
-            }
-        }
-
         static HZP_MobileMenusAppletDetails Param(string name, string value) => new HZP_MobileMenusAppletDetails { HZ_ParamName = name, HZ_ParamValue = value };
 
         /// <summary>The seed's parameters; a sign by serial into DR000105 with a pre-printed tracking ID.</summary>

@@ -3,6 +3,7 @@ using System.Threading.Tasks;
 using Newtonsoft.Json.Linq;
 using Xamarin.Forms;
 using Xunit;
+using static HazMat.Tests.TestSetup;
 
 namespace HazMat.Tests
 {
@@ -41,7 +42,7 @@ namespace HazMat.Tests
                 && (string)r["HZ_Result1"] == "P" && (string)r["HZ_Result2"] == "F" && (string)r["HZ_Comment"] == "Drum dented");
             JArray headers = await CycleCountTests.ServerRowsOnce("HZP_SELRIZA_Inspection_Results_Header", r => (string)r["HZ_Zone"] == "INSP1" && r["HZ_FinishedDate"].Type != JTokenType.Null);
             Assert.Contains(headers, r => (string)r["HZ_Zone"] == "INSP1" && (string)r["HZ_FinishedUser"] == "DEMO");
-            Assert.Contains(await MoveWasteTests.ServerRows("HZP_TrackingID"), r => (string)r["HZ_Trackingid"] == "00711" && (double)r["HZ_Qty"] == 25);
+            Assert.Contains(await ServerRows("HZP_TrackingID"), r => (string)r["HZ_Trackingid"] == "00711" && (double)r["HZ_Qty"] == 25);
         }
 
         [Fact]
@@ -55,7 +56,7 @@ namespace HazMat.Tests
             Assert.DoesNotContain("Inspection ==", screen);
             Assert.Null(Local<string>("SELECT HZ_Unit FROM HZP_SELRIZA_Inspection_Results WHERE HZ_Unit IN (?, ?)", "DR000799", "DR000712"));
             Assert.Null(Local<string>("SELECT HZ_Zone FROM HZP_SELRIZA_Inspection_Results_Header WHERE HZ_Zone = ?", "CC1"));
-            Assert.DoesNotContain(await MoveWasteTests.ServerRows("HZP_SELRIZA_Inspection_Results"), r => (string)r["HZ_Unit"] == "DR000799" || (string)r["HZ_Unit"] == "DR000712");
+            Assert.DoesNotContain(await ServerRows("HZP_SELRIZA_Inspection_Results"), r => (string)r["HZ_Unit"] == "DR000799" || (string)r["HZ_Unit"] == "DR000712");
         }
     }
 }

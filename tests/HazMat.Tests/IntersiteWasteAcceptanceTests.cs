@@ -7,14 +7,13 @@ using HazMat.DataStore.Abstractions;
 using HazMat.Utils.Helpers;
 using Xamarin.Forms;
 using Xunit;
+using static HazMat.Tests.TestSetup;
 
 namespace HazMat.Tests
 {
     /// <summary>Intersite waste acceptance (INTERSITE_ACCEPTANCE) through its view model, as its page calls it.</summary>
     public class IntersiteWasteAcceptanceTests
     {
-        static IStoreManager Stores => DependencyService.Get<IStoreManager>();
-
         [Fact]
         public async Task DrumIsReclassifiedQuantifiedAndAcceptedIntoTheZone()
         {

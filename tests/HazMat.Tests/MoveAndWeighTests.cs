@@ -3,6 +3,7 @@ using System.Threading.Tasks;
 using HazMat.Utils.Helpers;
 using Xamarin.Forms;
 using Xunit;
+using static HazMat.Tests.TestSetup;
 
 namespace HazMat.Tests
 {
@@ -27,8 +28,8 @@ namespace HazMat.Tests
                 Assert.Equal("STORE1", db.ExecuteScalar<string>("SELECT HZ_Zone FROM HZP_Storage_Units WHERE HZ_Unit = ?", "DR000402"));
                 Assert.Equal(90.72, db.ExecuteScalar<double>("SELECT HZ_Qty FROM HZP_TrackingID WHERE HZ_Trackingid = ?", "00402"), 2);
             }
-            Assert.Contains(await MoveWasteTests.ServerRows("HZP_TrackingID"), r => (string)r["HZ_Trackingid"] == "00402" && Math.Round((double)r["HZ_Qty"], 2) == 90.72 && (string)r["HZ_UOM"] == "KG");
-            Assert.Contains(await MoveWasteTests.ServerRows("HZP_Storage_Units"), r => (string)r["HZ_Unit"] == "DR000402" && (string)r["HZ_Zone"] == "STORE1");
+            Assert.Contains(await ServerRows("HZP_TrackingID"), r => (string)r["HZ_Trackingid"] == "00402" && Math.Round((double)r["HZ_Qty"], 2) == 90.72 && (string)r["HZ_UOM"] == "KG");
+            Assert.Contains(await ServerRows("HZP_Storage_Units"), r => (string)r["HZ_Unit"] == "DR000402" && (string)r["HZ_Zone"] == "STORE1");
         }
 
         [Fact]

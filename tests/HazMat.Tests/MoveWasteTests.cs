@@ -13,6 +13,7 @@ using Newtonsoft.Json.Linq;
 using Stubs.Platform;
 using Xamarin.Forms;
 using Xunit;
+using static HazMat.Tests.TestSetup;
 
 namespace HazMat.Tests
 {
@@ -59,14 +60,6 @@ namespace HazMat.Tests
             }
         }
 
-        internal static async Task<JArray> ServerRows(string table)
-        {
-            using (var client = new HttpClient())
-            {
-                client.DefaultRequestHeaders.Add("InstallationCode", Globals.user.HZ_InstallationCode);
-                return JArray.Parse(await client.GetStringAsync(TestSetup.ServerUrl + "tables/" + table));
-            }
-        }
 
         static string ZoneOf(string unit)
         {

@@ -10,14 +10,13 @@ using HazMat.Utils.Helpers;
 using Newtonsoft.Json.Linq;
 using Xamarin.Forms;
 using Xunit;
+using static HazMat.Tests.TestSetup;
 
 namespace HazMat.Tests
 {
     /// <summary>New unit (HZ1022) through its view model, as the menu's tabbed page runs it.</summary>
     public class NewUnitTests
     {
-        static IStoreManager Stores => DependencyService.Get<IStoreManager>();
-
         /// <summary>The host's services and the stores registered as App has them, the site's data pulled.</summary>
         internal static async Task SyncedAsync()
         {

@@ -11,23 +11,13 @@ using HazMat.Utils.Helpers;
 using Newtonsoft.Json.Linq;
 using Xamarin.Forms;
 using Xunit;
+using static HazMat.Tests.TestSetup;
 
 namespace HazMat.Tests
 {
     /// <summary>Overpack (HZ1049) through its view model, as its two tabs and Done call it.</summary>
     public class OverpackTests
     {
-        static IStoreManager Stores => DependencyService.Get<IStoreManager>();
-
-        static async Task<JArray> ServerRows(string table)
-        {
-            using (var client = new HttpClient())
-            {
-                client.DefaultRequestHeaders.Add("InstallationCode", Globals.user.HZ_InstallationCode);
-                return JArray.Parse(await client.GetStringAsync(TestSetup.ServerUrl + "tables/" + table));
-            }
-        }
-
         static async Task<OverpackViewModel> OpenAsync(string intoUnit)
         {
             await TestSetup.StartAsync();

@@ -6,6 +6,7 @@ using HazMat.Utils.Helpers;
 using Newtonsoft.Json.Linq;
 using Xamarin.Forms;
 using Xunit;
+using static HazMat.Tests.TestSetup;
 
 namespace HazMat.Tests
 {
@@ -15,15 +16,6 @@ namespace HazMat.Tests
     /// </summary>
     public class PendingUnitsTests
     {
-        static async Task<JArray> ServerRows(string table)
-        {
-            using (var client = new HttpClient())
-            {
-                client.DefaultRequestHeaders.Add("InstallationCode", Globals.user.HZ_InstallationCode);
-                return JArray.Parse(await client.GetStringAsync(TestSetup.ServerUrl + "tables/" + table));
-            }
-        }
-
         static T Scalar<T>(string sql, params object[] args)
         {
             using (var db = DependencyService.Get<HazMatDLL.ISQLite>().GetConnection())

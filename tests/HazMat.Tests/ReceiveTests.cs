@@ -11,23 +11,13 @@ using HazMat.Utils.Helpers;
 using Newtonsoft.Json.Linq;
 using Xamarin.Forms;
 using Xunit;
+using static HazMat.Tests.TestSetup;
 
 namespace HazMat.Tests
 {
     /// <summary>Receive (HZ1015) through its view model, as the receive pages call it.</summary>
     public class ReceiveTests
     {
-        static IStoreManager Stores => DependencyService.Get<IStoreManager>();
-
-        static async Task<JArray> ServerRows(string table)
-        {
-            using (var client = new HttpClient())
-            {
-                client.DefaultRequestHeaders.Add("InstallationCode", Globals.user.HZ_InstallationCode);
-                return JArray.Parse(await client.GetStringAsync(TestSetup.ServerUrl + "tables/" + table));
-            }
-        }
-
         static List<HZP_MobileMenusAppletDetails> Params(params string[] nameValues)
         {
             var list = new List<HZP_MobileMenusAppletDetails>();

@@ -10,23 +10,13 @@ using HazMat.Utils.Helpers;
 using Newtonsoft.Json.Linq;
 using Xamarin.Forms;
 using Xunit;
+using static HazMat.Tests.TestSetup;
 
 namespace HazMat.Tests
 {
     /// <summary>Remove from shipment (HZ1041) through its view model, as its pages call it.</summary>
     public class RemoveShipmentTests
     {
-        static IStoreManager Stores => DependencyService.Get<IStoreManager>();
-
-        static async Task<JArray> ServerRows(string table)
-        {
-            using (var client = new HttpClient())
-            {
-                client.DefaultRequestHeaders.Add("InstallationCode", Globals.user.HZ_InstallationCode);
-                return JArray.Parse(await client.GetStringAsync(TestSetup.ServerUrl + "tables/" + table));
-            }
-        }
-
         /// <summary>The view model as the pages leave it: shipment SH000003 chosen, a unit typed in by its ID.</summary>
         static async Task<RemoveShipmentViewModel> Page(string unit)
         {

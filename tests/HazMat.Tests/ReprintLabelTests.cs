@@ -6,14 +6,13 @@ using HazMat.DataStore.Abstractions;
 using HazMat.Host;
 using Xamarin.Forms;
 using Xunit;
+using static HazMat.Tests.TestSetup;
 
 namespace HazMat.Tests
 {
     /// <summary>Reprint label (HZ1030) through its view model, as its page runs it.</summary>
     public class ReprintLabelTests
     {
-        static IStoreManager Stores => DependencyService.Get<IStoreManager>();
-
         static async Task<ReprintLabelViewModel> OpenAsync(string menu)
         {
             await NewUnitTests.SyncedAsync();

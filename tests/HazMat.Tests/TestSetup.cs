@@ -9,6 +9,7 @@ using HazMat.DataStore.Abstractions;
 using HazMat.DataStore.Azure;
 using HazMat.Utils.Helpers;
 using Microsoft.WindowsAzure.MobileServices.SQLiteStore;
+using Newtonsoft.Json.Linq;
 using SQLite;
 using Xamarin.Forms;
 
@@ -29,6 +30,18 @@ namespace HazMat.Tests
         {
             Environment.SetEnvironmentVariable("HAZMAT_SETTINGS", SettingsFile);
             Environment.SetEnvironmentVariable("HAZMAT_DATA", Path.Combine(Folder, "device"));
+        }
+
+        public static IStoreManager Stores => DependencyService.Get<IStoreManager>();
+
+        /// <summary>The server replacement's rows of a table.</summary>
+        public static async Task<JArray> ServerRows(string table)
+        {
+            using (var client = new System.Net.Http.HttpClient())
+            {
+                client.DefaultRequestHeaders.Add("InstallationCode", "DEMO01");
+                return JArray.Parse(await client.GetStringAsync(ServerUrl + "tables/" + table));
+            }
         }
 
         static readonly Lazy<Task> started = new Lazy<Task>(Start);
