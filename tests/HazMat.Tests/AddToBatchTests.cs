@@ -2,6 +2,7 @@ using System.Linq;
 using System.Threading.Tasks;
 using Xamarin.Forms;
 using Xunit;
+using static HazMat.Tests.TestSetup;
 
 namespace HazMat.Tests
 {
@@ -17,7 +18,7 @@ namespace HazMat.Tests
         public async Task ScannedUnitIsAddedToTheBatchAndAnUnknownOneIsNot()
         {
             // 26 opens the applet: 2 the batch, 3 an unknown unit (Ok), 3 DR000606, 1 Done, Yes, Ok.
-            string screen = await MoveWasteTests.Run(SignIn.Concat(new[] { "26", "2 =BATCH2-1", "3 NOSUCH", "1", "3 DR000606", "1", "1", "1" }).ToArray());
+            string screen = await Screen(SignIn.Concat(new[] { "26", "2 =BATCH2-1", "3 NOSUCH", "1", "3 DR000606", "1", "1", "1" }).ToArray());
 
             Assert.Contains("Container not known to HazMat", screen);
             Assert.Contains("MSG These 1 Containers will be assigned to Batch Drums for landfill (1) BATCH2-1", screen);

@@ -25,7 +25,7 @@ namespace HazMat.Tests
         public async Task EveryUnitOfTheBatchAndItsItemsGetTheRoute()
         {
             // 19 opens the applet: 2 the batch, 3 the route, 1 Done, Yes, Ok.
-            string screen = await MoveWasteTests.Run(SignIn.Concat(new[] { "19", "2 =BATCH1-1", "3 =Landfill", "1", "1", "1" }).ToArray());
+            string screen = await Screen(SignIn.Concat(new[] { "19", "2 =BATCH1-1", "3 =Landfill", "1", "1", "1" }).ToArray());
 
             Assert.Contains("MSG 2 Containers belong to Batch Solvent drums for incineration (1) BATCH1-1", screen);
             Assert.Contains("Operation completed", screen);
@@ -47,7 +47,7 @@ namespace HazMat.Tests
             string before = (string)(await ServerRows("HZP_Storage_Units")).First(r => (string)r["HZ_Unit"] == "DR000601")["HZ_DisposalRouteid"];
 
             // Done with nothing chosen, then with the batch but no route.
-            string screen = await MoveWasteTests.Run(SignIn.Concat(new[] { "19", "1", "1", "2 =BATCH1-1", "1", "1" }).ToArray());
+            string screen = await Screen(SignIn.Concat(new[] { "19", "1", "1", "2 =BATCH1-1", "1", "1" }).ToArray());
 
             Assert.Contains("MSG You must select Batch", screen);
             Assert.Contains("MSG You must select Disposal Route", screen);

@@ -53,24 +53,17 @@ namespace HazMat.Tests
         /// <summary>Signs in, then gives the menu the lines; returns what the screen showed.</summary>
         public static async Task<string> Run(params string[] lines)
         {
-            await TestSetup.StartAsync();
-            Settings.InitURL = TestSetup.ServerUrl;
-            HazMat.Host.Program.Register();
-            HZT_Users user = Globals.user;
             TimeSpan quiet = TextScreen.QuietTime;
-            var output = new StringWriter();
             try
             {
                 // The jobs' operations show nothing while they run: wait longer before the next line.
                 TextScreen.QuietTime = TimeSpan.FromSeconds(1);
-                TextScreen.Run(new App(), new StringReader(string.Join("\n", new[] { "2 DEMO", "3 demo123", "5" }.Concat(lines)) + "\n"), output);
+                return await TestSetup.Screen(new[] { "2 DEMO", "3 demo123", "5" }.Concat(lines).ToArray());
             }
             finally
             {
-                Globals.user = user;
                 TextScreen.QuietTime = quiet;
             }
-            return output.ToString();
         }
 
         /// <summary>One value from the local tables.</summary>

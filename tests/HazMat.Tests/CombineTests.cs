@@ -61,49 +61,7 @@ namespace HazMat.Tests
         /// <summary>Signs in, then runs the given lines from the menu; gives what the screen showed.</summary>
         public static async Task<string> Run(params string[] lines)
         {
-            await TestSetup.StartAsync();
-            Settings.InitURL = TestSetup.ServerUrl;
-            HazMat.Host.Program.Register();
-            HZT_Users user = Globals.user;
-            var output = new StringWriter();
-            try
-            {
-                TextScreen.Run(new App(), new AfterSignIn(lines), output);
-            }
-            finally
-            {
-                Globals.user = user;
-            }
-            return output.ToString();
-        }
-
-        /// <summary>
-        /// The sign-in's lines, then the job's. The sign-in page's progress does not show as busy
-        /// on the text screen, so the job's first line waits for the menu, and "r" shows it.
-        /// </summary>
-        class AfterSignIn : TextReader
-        {
-            readonly Queue<string> lines = new Queue<string>(new[] { "2 DEMO", "3 demo123", "5" });
-            string[] jobLines;
-
-            public AfterSignIn(string[] jobLines)
-            {
-                this.jobLines = jobLines;
-            }
-
-            public override string ReadLine()
-            {
-                if (lines.Count == 0 && jobLines != null)
-                {
-                    for (int i = 0; i < 600 && !(Application.Current?.MainPage is NavigationPage page && page.RootPage is MenuPage); i++)
-                        Thread.Sleep(100);
-                    lines.Enqueue("r");
-                    foreach (string line in jobLines)
-                        lines.Enqueue(line);
-                    jobLines = null;
-                }
-                return lines.Count > 0 ? lines.Dequeue() : null;
-            }
+            return await TestSetup.Screen(new[] { "2 DEMO", "3 demo123", "5" }.Concat(lines).ToArray());
         }
 
         /// <summary>A drum in the user's zone holding tracked items of W001 (item id, kg).</summary>

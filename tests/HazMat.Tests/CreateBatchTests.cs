@@ -20,7 +20,7 @@ namespace HazMat.Tests
         {
             // 25 opens the applet: 2 the root, 3 the description, 4 how many; on tab 2 the printer
             // and one label each; 1 Done, Yes, the printer reminder, the summary.
-            string screen = await MoveWasteTests.Run(SignIn.Concat(new[] { "25", "2 CB", "3 Test drums", "4 2", "t 2", "2 =BT01", "3 1", "1", "1", "1", "1" }).ToArray());
+            string screen = await Screen(SignIn.Concat(new[] { "25", "2 CB", "3 Test drums", "4 2", "t 2", "2 =BT01", "3 1", "1", "1", "1", "1" }).ToArray());
 
             Assert.Contains("MSG Creating 2 Batches For Batch ID CB", screen);
             Assert.Contains("MSG 2 Batches Created", screen);
@@ -35,7 +35,7 @@ namespace HazMat.Tests
         [Fact]
         public async Task RootWithoutDescriptionCreatesNothing()
         {
-            string screen = await MoveWasteTests.Run(SignIn.Concat(new[] { "25", "2 NODESC", "1", "1" }).ToArray());
+            string screen = await Screen(SignIn.Concat(new[] { "25", "2 NODESC", "1", "1" }).ToArray());
 
             Assert.Contains("MSG No Description For Batch Specified", screen);
             Assert.DoesNotContain(await ServerRows("HZP_Batch_Info"), r => ((string)r["HZ_BatchNo"]).StartsWith("NODESC"));

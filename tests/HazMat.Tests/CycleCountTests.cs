@@ -38,7 +38,7 @@ namespace HazMat.Tests
         {
             // 18 opens Cycle Count: 2 picks the zone (1 starts or resumes its count), 5 takes a
             // unit (DR000703's zone mismatch is acknowledged with 1), toolbar 1 is Done.
-            string screen = await MoveWasteTests.Run("2 DEMO", "3 demo123", "5", "r", "18", "2 =CC1", "1", "5 DR000701", "5 DR000703", "1", "1");
+            string screen = await Screen("2 DEMO", "3 demo123", "5", "r", "18", "2 =CC1", "1", "5 DR000701", "5 DR000703", "1", "1");
 
             Assert.Contains("Containers Counted 2", screen);
             Assert.Contains("Container's Zone:" + Environment.NewLine + "STORE1 (Central waste store)", screen);
@@ -54,7 +54,7 @@ namespace HazMat.Tests
         [Fact]
         public async Task UnknownUnitIsNotCounted()
         {
-            string screen = await MoveWasteTests.Run("2 DEMO", "3 demo123", "5", "r", "18", "2 =CC1", "1", "5 DR000799", "1", "1");
+            string screen = await Screen("2 DEMO", "3 demo123", "5", "r", "18", "2 =CC1", "1", "5 DR000799", "1", "1");
 
             Assert.Contains("Unit does not exist", screen);
             Assert.Contains("No Inventory Found For Container DR000799", screen);

@@ -44,9 +44,9 @@ namespace HazMat.Tests
         public async Task UnitsAreDisposedIntoTheDisposalZoneInBothForms()
         {
             // Tabbed: 20 Dispose, 6 the disposal zone, 5 the unit, tab 2 lists it, 1 Done, Yes, Ok.
-            string tabbed = await MoveWasteTests.Run(SignIn.Concat(new[] { "20", "6 =Disposal", "5 DR000603", "t 2", "1", "1", "1" }).ToArray());
+            string tabbed = await Screen(SignIn.Concat(new[] { "20", "6 =Disposal", "5 DR000603", "t 2", "1", "1", "1" }).ToArray());
             // Basic: 28 Utilities, 7 Dispose (basic), 4 the unit, Yes, Ok.
-            string basic = await MoveWasteTests.Run(SignIn.Concat(new[] { "28", "7", "4 DR000605", "1", "1" }).ToArray());
+            string basic = await Screen(SignIn.Concat(new[] { "28", "7", "4 DR000605", "1", "1" }).ToArray());
 
             foreach (string screen in new[] { tabbed, basic })
             {
@@ -74,7 +74,7 @@ namespace HazMat.Tests
             int dispositionsBefore = (await ServerRows("HZP_OnSite_Disposition")).Count;
 
             // An unknown unit lists nothing; Done without a disposal zone, then with one but no unit.
-            string screen = await MoveWasteTests.Run(SignIn.Concat(new[] { "20", "5 NOSUCH", "1", "1", "6 =Disposal", "1", "1" }).ToArray());
+            string screen = await Screen(SignIn.Concat(new[] { "20", "5 NOSUCH", "1", "1", "6 =Disposal", "1", "1" }).ToArray());
 
             Assert.Contains("MSG Disposal Zone Required", screen);
             Assert.Contains("At Least One Storage Unit is Required", screen);

@@ -7,6 +7,7 @@ using HazMat.DataObjects;
 using HazMat.Utils.Helpers;
 using Stubs.Platform;
 using Xunit;
+using static HazMat.Tests.TestSetup;
 
 namespace HazMat.Tests
 {
@@ -16,68 +17,13 @@ namespace HazMat.Tests
     /// </summary>
     public class IdentifyWasteTests
     {
-        /// <summary>
-        /// Runs App on the text screen with one line of input a step; gives what it showed. A line
-        /// "?text" types nothing: it shows the screen again until the screen shows text (a sync
-        /// before the next page can outlast the screen's quiet time), at most a minute.
-        /// </summary>
-        internal static async Task<string> Run(params string[] lines)
-        {
-            await TestSetup.StartAsync();
-            Settings.InitURL = TestSetup.ServerUrl;
-            HazMat.Host.Program.Register();
-            HZT_Users user = Globals.user;
-            var output = new StringWriter();
-            try
-            {
-                TextScreen.Run(new App(), new WaitingReader(lines, output), output);
-            }
-            finally
-            {
-                Globals.user = user;
-            }
-            return output.ToString();
-        }
-
-        class WaitingReader : TextReader
-        {
-            readonly Queue<string> lines;
-            readonly StringWriter output;
-            int shownFrom;
-            DateTime waitEnds = DateTime.MaxValue;
-
-            public WaitingReader(IEnumerable<string> lines, StringWriter output)
-            {
-                this.lines = new Queue<string>(lines);
-                this.output = output;
-            }
-
-            public override string ReadLine()
-            {
-                while (lines.Count > 0 && lines.Peek().StartsWith("?"))
-                {
-                    if (waitEnds == DateTime.MaxValue)
-                        waitEnds = DateTime.Now.AddMinutes(1);
-                    string shown = output.ToString();
-                    if (!shown.Substring(shownFrom).Contains(lines.Peek().Substring(1)) && DateTime.Now < waitEnds)
-                    {
-                        shownFrom = shown.Length;
-                        return "r";
-                    }
-                    lines.Dequeue();
-                    waitEnds = DateTime.MaxValue;
-                }
-                shownFrom = output.ToString().Length;
-                return lines.Count > 0 ? lines.Dequeue() : null;
-            }
-        }
 
         [Fact]
         public async Task UnitIsShownWithItsContentsAndItsPositionOnTheMap()
         {
             // 14 opens Identify Waste; 3 is the unit entry (1 and 2 choose unit or tracking ID);
             // 4 is the unit's GPS position, which opens the map.
-            string screen = await Run("2 DEMO", "3 demo123", "5", "?[14] Identify Waste", "14", "?== Identify Waste ==", "3 DR000901", "4");
+            string screen = await Screen("2 DEMO", "3 demo123", "5", "?[14] Identify Waste", "14", "?== Identify Waste ==", "3 DR000901", "4");
 
             string shown = screen.Substring(screen.LastIndexOf("> 3 DR000901"));
             Assert.Contains("Zone: Workshop accumulation area (ACCUM1)", shown);
@@ -91,7 +37,7 @@ namespace HazMat.Tests
         [Fact]
         public async Task UnknownUnitIsReportedAndNothingIsShown()
         {
-            string screen = await Run("2 DEMO", "3 demo123", "5", "?[14] Identify Waste", "14", "?== Identify Waste ==", "3 XX999");
+            string screen = await Screen("2 DEMO", "3 demo123", "5", "?[14] Identify Waste", "14", "?== Identify Waste ==", "3 XX999");
 
             string shown = screen.Substring(screen.LastIndexOf("> 3 XX999"));
             Assert.Contains("Nothing found for: XX999", shown);

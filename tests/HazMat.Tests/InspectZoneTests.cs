@@ -27,7 +27,7 @@ namespace HazMat.Tests
             // 21 opens Inspect Zone: 6 picks the zone, 7 takes the unit and opens its inspection
             // (2 the comment, 4 and 6 the answers; tab 2's entry 7 the weight; toolbar 1 saves);
             // toolbar 1 completes the zone, 1 says yes, 1 acknowledges.
-            string screen = await MoveWasteTests.Run("2 DEMO", "3 demo123", "5", "r", "21", "6 =INSP1", "7 DR000711",
+            string screen = await Screen("2 DEMO", "3 demo123", "5", "r", "21", "6 =INSP1", "7 DR000711",
                 "2 Drum dented", "4 Y", "6 Y", "t 2", "7 25", "t 1", "1", "t 3", "t 1", "1", "1", "1");
 
             Assert.Contains("== DR000711 Inspection ==", screen);
@@ -49,7 +49,7 @@ namespace HazMat.Tests
         public async Task UnknownUnitOrUnitOfAnotherZoneRecordsNothing()
         {
             // In zone CC1: an unknown unit, then INSP1's DR000712, declined (2).
-            string screen = await MoveWasteTests.Run("2 DEMO", "3 demo123", "5", "r", "21", "6 =CC1", "7 DR000799", "1", "7 DR000712", "2");
+            string screen = await Screen("2 DEMO", "3 demo123", "5", "r", "21", "6 =CC1", "7 DR000799", "1", "7 DR000712", "2");
 
             Assert.Contains("Not Valid Storage Unit: DR000799", screen);
             Assert.Contains("Unit DR000712 is in Zone INSP1 Inspect it with Zone Cycle count bay", screen);

@@ -19,7 +19,7 @@ namespace HazMat.Tests
         {
             // 24 opens Move and Weigh: 2 is the target zone, 3 the unit, 4 the scale, 5 Get
             // Weight (the scale reads 200 lb), 9 Confirm Container, tab 2 the list, 1 Done.
-            string screen = await MoveWasteTests.Run("2 DEMO", "3 demo123", "5", "r", "24", "2 STORE1", "3 DR000402", "4 SC02", "5", "1 200", "9", "t 2", "1", "1", "1");
+            string screen = await Screen("2 DEMO", "3 demo123", "5", "r", "24", "2 STORE1", "3 DR000402", "4 SC02", "5", "1 200", "9", "t 2", "1", "1", "1");
 
             Assert.Contains("DR000402 - 90.72 kg", screen);
             Assert.Contains("Operation completed", screen);
@@ -36,7 +36,7 @@ namespace HazMat.Tests
         public async Task UnknownContainerIsRefusedAndNothingIsMoved()
         {
             // An unknown container, then Done with no container listed.
-            string screen = await MoveWasteTests.Run("2 DEMO", "3 demo123", "5", "r", "24", "2 STORE1", "3 NOSUCH", "1", "1", "1");
+            string screen = await Screen("2 DEMO", "3 demo123", "5", "r", "24", "2 STORE1", "3 NOSUCH", "1", "1", "1");
 
             Assert.Contains("Container not known to HazMat", screen);
             Assert.Contains("At Least One Storage Unit is Required", screen);

@@ -23,42 +23,6 @@ namespace HazMat.Tests
     /// </summary>
     public class MoveWasteTests
     {
-        /// <summary>
-        /// Runs App on the text screen with one line of input a step; gives what it showed. The
-        /// sign-in's first sync can pause longer than the screen waits, so a line "r" waits for
-        /// the menu before the screen is shown again.
-        /// </summary>
-        internal static async Task<string> Run(params string[] lines)
-        {
-            await TestSetup.StartAsync();
-            Settings.InitURL = TestSetup.ServerUrl;
-            HazMat.Host.Program.Register();
-            HZT_Users user = Globals.user;
-            var output = new StringWriter();
-            try
-            {
-                TextScreen.Run(new App(), new MenuWaitingReader(string.Join("\n", lines) + "\n"), output);
-            }
-            finally
-            {
-                Globals.user = user;
-            }
-            return output.ToString();
-        }
-
-        class MenuWaitingReader : StringReader
-        {
-            public MenuWaitingReader(string text) : base(text) { }
-
-            public override string ReadLine()
-            {
-                string line = base.ReadLine();
-                var clock = Stopwatch.StartNew();
-                while (line == "r" && !(Application.Current?.MainPage is NavigationPage nav && nav.RootPage is MenuPage) && clock.Elapsed < TimeSpan.FromSeconds(30))
-                    Thread.Sleep(100);
-                return line;
-            }
-        }
 
 
         static string ZoneOf(string unit)
@@ -76,7 +40,7 @@ namespace HazMat.Tests
         public async Task ScannedUnitMovesToTheTargetZone()
         {
             // 4 opens Move Waste: 3 is the Unit mode, 5 the unit, 6 the target zone, 1 Done.
-            string screen = await Run("2 DEMO", "3 demo123", "5", "r", "4", "3", "5 DR000401", "6 STORE1", "1", "1", "1");
+            string screen = await Screen("2 DEMO", "3 demo123", "5", "r", "4", "3", "5 DR000401", "6 STORE1", "1", "1", "1");
 
             Assert.Contains("Units Being Moved 1", screen);
             Assert.Contains("Move 1 Unit to Zone Central waste store", screen);
@@ -93,7 +57,7 @@ namespace HazMat.Tests
             string zoneBefore = ServerZoneOf(await ServerRows("HZP_Storage_Units"), "DR000401");
 
             // An unknown unit, then DR000401 with no target zone, then Done.
-            string screen = await Run("2 DEMO", "3 demo123", "5", "r", "4", "3", "5 NOSUCH", "1", "5 DR000401", "1", "1");
+            string screen = await Screen("2 DEMO", "3 demo123", "5", "r", "4", "3", "5 NOSUCH", "1", "5 DR000401", "1", "1");
 
             Assert.Contains("Unit does not exist", screen);
             Assert.Contains("Units Being Moved 1", screen);

@@ -27,7 +27,7 @@ namespace HazMat.Tests
         {
             // 22 opens Pending Units: 1 is the container, 5 the comment, 6 Accept; then Identify
             // Waste (14) shows the accepted container with its history.
-            string screen = await IdentifyWasteTests.Run("2 DEMO", "3 demo123", "5", "?[22] Pending Units", "22", "?== Pending Units ==", "1 PU000901", "5 Checked at gate", "6", "1", "b", "?[14] Identify Waste", "14", "?== Identify Waste ==", "3 PU000901");
+            string screen = await Screen("2 DEMO", "3 demo123", "5", "?[22] Pending Units", "22", "?== Pending Units ==", "1 PU000901", "5 Checked at gate", "6", "1", "b", "?[14] Identify Waste", "14", "?== Identify Waste ==", "3 PU000901");
 
             Assert.Contains("[2] Entry (Drum No): D01", screen);
             Assert.Contains("Container has been ACCEPTED.", screen);
@@ -44,7 +44,7 @@ namespace HazMat.Tests
         public async Task RejectedOrUnknownContainerIsRefusedWhenScanned()
         {
             // PU000902 is rejected, then scanned again; ZZ123 is known nowhere.
-            string screen = await IdentifyWasteTests.Run("2 DEMO", "3 demo123", "5", "?[22] Pending Units", "22", "?== Pending Units ==", "1 PU000902", "5 Leaking", "7", "1", "1 PU000902", "1", "1 ZZ123", "1");
+            string screen = await Screen("2 DEMO", "3 demo123", "5", "?[22] Pending Units", "22", "?== Pending Units ==", "1 PU000902", "5 Leaking", "7", "1", "1 PU000902", "1", "1 ZZ123", "1");
 
             Assert.Contains("Container has been REJECTED.", screen);
             Assert.Contains("Container has already been rejected.", screen);

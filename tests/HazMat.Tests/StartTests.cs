@@ -6,6 +6,7 @@ using HazMat.Utils.Helpers;
 using Stubs.Platform;
 using Xamarin.Forms;
 using Xunit;
+using static HazMat.Tests.TestSetup;
 
 [assembly: CollectionBehavior(DisableTestParallelization = true)]
 
@@ -17,30 +18,12 @@ namespace HazMat.Tests
     /// </summary>
     public class StartTests
     {
-        /// <summary>Runs App on the text screen with one line of input a step; gives what it showed.</summary>
-        static async Task<string> Run(params string[] lines)
-        {
-            await TestSetup.StartAsync();
-            Settings.InitURL = TestSetup.ServerUrl;
-            HazMat.Host.Program.Register();
-            HZT_Users user = Globals.user;
-            var output = new StringWriter();
-            try
-            {
-                TextScreen.Run(new App(), new StringReader(string.Join("\n", lines) + "\n"), output);
-            }
-            finally
-            {
-                Globals.user = user;
-            }
-            return output.ToString();
-        }
 
         [Fact]
         public async Task SignInSyncsAndOpensTheMenuWithItsSubMenu()
         {
             // Entries: 2 user, 3 password; 5 signs in. A wrong password is refused first.
-            string screen = await Run("2 DEMO", "3 wrong", "5", "1", "3 demo123", "5", "28");
+            string screen = await Screen("2 DEMO", "3 wrong", "5", "1", "3 demo123", "5", "28");
 
             Assert.Contains("Invalid User ID or Password", screen);
             Assert.Contains("[27] Force Refresh", screen);
@@ -56,7 +39,7 @@ namespace HazMat.Tests
         {
             // 2 opens Set Site and Zone: 7 is the zone, 8 Remember, 1 Done; then sign out from
             // Options and in again, and open the page once more.
-            string screen = await Run("2 DEMO", "3 demo123", "5", "2", "7 STORE1", "8", "1", "1", "1", "3", "3 demo123", "5", "2", "7 ACCUM1", "8", "1", "1");
+            string screen = await Screen("2 DEMO", "3 demo123", "5", "2", "7 STORE1", "8", "1", "1", "1", "3", "3 demo123", "5", "2", "7 ACCUM1", "8", "1", "1");
 
             int reopened = screen.IndexOf("== Set Site and Zone ==", screen.LastIndexOf("> 5"));
             Assert.Contains("User Zone has been updated", screen);

@@ -1,9 +1,11 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Net;
 using System.Net.Sockets;
 using System.Runtime.CompilerServices;
 using System.Threading.Tasks;
+using HazMat.Clients.UI;
 using HazMat.DataObjects;
 using HazMat.DataStore.Abstractions;
 using HazMat.DataStore.Azure;
@@ -11,6 +13,7 @@ using HazMat.Utils.Helpers;
 using Microsoft.WindowsAzure.MobileServices.SQLiteStore;
 using Newtonsoft.Json.Linq;
 using SQLite;
+using Stubs.Platform;
 using Xamarin.Forms;
 
 namespace HazMat.Tests
@@ -41,6 +44,62 @@ namespace HazMat.Tests
             {
                 client.DefaultRequestHeaders.Add("InstallationCode", "DEMO01");
                 return JArray.Parse(await client.GetStringAsync(ServerUrl + "tables/" + table));
+            }
+        }
+
+        /// <summary>
+        /// Runs App with the host's services on the text screen, one line of input a step; gives what it showed. A line
+        /// "?text" types nothing: it shows the screen again until the screen shows text (a sync
+        /// before the next page can outlast the screen's quiet time), at most a minute.
+        /// </summary>
+        public static async Task<string> Screen(params string[] lines)
+        {
+            await StartAsync();
+            Settings.InitURL = ServerUrl;
+            HazMat.Host.Program.Register();
+            HZT_Users user = Globals.user;
+            var output = new StringWriter();
+            try
+            {
+                TextScreen.Run(new App(), new WaitingReader(lines, output), output);
+            }
+            finally
+            {
+                Globals.user = user;
+            }
+            return output.ToString();
+        }
+
+        class WaitingReader : TextReader
+        {
+            readonly Queue<string> lines;
+            readonly StringWriter output;
+            int shownFrom;
+            DateTime waitEnds = DateTime.MaxValue;
+
+            public WaitingReader(IEnumerable<string> lines, StringWriter output)
+            {
+                this.lines = new Queue<string>(lines);
+                this.output = output;
+            }
+
+            public override string ReadLine()
+            {
+                while (lines.Count > 0 && lines.Peek().StartsWith("?"))
+                {
+                    if (waitEnds == DateTime.MaxValue)
+                        waitEnds = DateTime.Now.AddMinutes(1);
+                    string shown = output.ToString();
+                    if (!shown.Substring(shownFrom).Contains(lines.Peek().Substring(1)) && DateTime.Now < waitEnds)
+                    {
+                        shownFrom = shown.Length;
+                        return "r";
+                    }
+                    lines.Dequeue();
+                    waitEnds = DateTime.MaxValue;
+                }
+                shownFrom = output.ToString().Length;
+                return lines.Count > 0 ? lines.Dequeue() : null;
             }
         }
 
