@@ -1,3 +1,6 @@
+// This machine's platform services for the app (the SQLite file, network, culture, closing,
+// Wi-Fi) and the plain stand-ins for the phone's devices: the label printer (a file per printer),
+// the weighing scale and the hardware scanner (the user types what they read).
 using System;
 using System.Globalization;
 using System.IO;
