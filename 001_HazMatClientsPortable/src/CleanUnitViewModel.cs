@@ -181,8 +181,8 @@ namespace HazMat.Clients.Portable
 		}
 
 		/// <summary>
-		/// The unit with this code as a list row, with its last waste's description and hazard
-		/// class, or null when no unit matches. Only the first match is used.
+		/// The unit with this code as a list row, switched on, or null when no unit matches. Only
+		/// the first match is used.
 		/// </summary>
 		async Task<Storage_Xref_Waste> getStorageUnitByString(string storageUnit, bool force)
 		{
@@ -192,49 +192,9 @@ namespace HazMat.Clients.Portable
 				return null;
 			}
 
-			var wasteMasters = (await StoreManager.WasteMasterStore.GetItemsAsync(false)).ToList();
-			var storageUnitTypes = (await StoreManager.StorageUnitTypeStore.GetItemsAsync(false)).ToList();
-			var zones = (await StoreManager.ZoneStore.GetItemsAsync(false)).ToList();
-			var UN_Hazard_Classes = (await StoreManager.UN_Hazard_ClassesStore.GetItemsAsync(false)).ToList();
-			var UN_Images = (await StoreManager.UN_ImagesStore.GetItemsAsync(false)).ToList();
-
-			// Left joins, so a missing waste, type, zone, class or image leaves empty text rather
-			// than dropping the unit.
-			return (from unit in new List<HZP_Storage_Units> { UnitObject }
-					join wasteMaster in wasteMasters on unit.HZ_LastWaste equals wasteMaster.HZ_Waste into sxw
-					from sub in sxw.DefaultIfEmpty()
-					join storageUnitType in storageUnitTypes on unit.HZ_UnitType equals storageUnitType.HZ_UnitType into sut
-					from sub2 in sut.DefaultIfEmpty()
-					join zone in zones on unit.HZ_Zone equals zone.HZ_Zone into suz
-					from sub3 in suz.DefaultIfEmpty()
-					join UN_Hazard_Class in UN_Hazard_Classes on (sub == null ? string.Empty : sub.HZ_HazardClass) equals UN_Hazard_Class.HZ_HazardClass into wmhc
-					from sub4 in wmhc.DefaultIfEmpty()
-					join UN_Image in UN_Images on (sub4 == null ? string.Empty : sub4.HZ_Imageid) equals UN_Image.HZ_Imageid into hci
-					from sub5 in hci.DefaultIfEmpty()
-					select new Storage_Xref_Waste
-					{
-						HZ_InstallationCode = unit.HZ_InstallationCode,
-						HZ_Waste = unit.HZ_LastWaste,
-						HZ_Description = sub == null ? string.Empty : sub.HZ_Description,
-						HZ_HazardClass = sub == null ? string.Empty : sub.HZ_HazardClass,
-						HZ_Location = unit.HZ_Location,
-						HZ_Site = unit.HZ_Site,
-						HZ_Zone = unit.HZ_Zone,
-						HZ_ZoneDescription = sub3 == null ? string.Empty : sub3.HZ_Description,
-						HZ_TopHazard = unit.HZ_TopHazard,
-						HZ_Unit = unit.HZ_Unit,
-						HZ_UnitType = unit.HZ_UnitType,
-						HZ_UnitDescription = sub2 == null ? string.Empty : sub2.HZ_Description,
-						HZ_UNImage = sub5 == null ? null : sub5.HZ_UNImage,
-						HZ_LotNumber = unit.HZ_LotNumber,
-						HZ_Clean = unit.HZ_Clean,
-						HZ_DateTimeCompliance = unit.HZ_DateTimeCompliance,
-						HZ_DateTimeCleaned = unit.HZ_DateTimeCleaned,
-						HZ_DateTimeShipped = unit.HZ_DateTimeShipped,
-						HZ_GPS = unit.HZ_GPS,
-						IsVisible = true,
-						IsMoving = true
-					}).FirstOrDefault();
+			var row = (await StorageUnitRowsAsync(new List<HZP_Storage_Units> { UnitObject })).First();
+			row.IsMoving = true;
+			return row;
 		}
 	}
 }

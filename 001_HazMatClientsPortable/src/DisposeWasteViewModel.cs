@@ -325,7 +325,7 @@ namespace HazMat.Clients.Portable
                         units = await StoreManager.StorageUnitStore.GetStorageUnitsByUnit(force, Filter);
                 }
 
-                containersFound = await getStorageUnitsXrefWaste(units);
+                containersFound = await StorageUnitRowsAsync(units);
 
                 // The first container that belongs to a campaign with a password decides the
                 // password that is asked for.
@@ -424,52 +424,6 @@ namespace HazMat.Clients.Portable
             refreshNumberOfContainersSpecified();
             refreshNumberOfContainersSelectedForDisposal();
             SyncCreated();
-        }
-
-        /// <summary>
-        /// The units with their last waste, unit type and zone descriptions, as the list shows
-        /// and groups them. Every join is a left join, so a unit without a match keeps empty text.
-        /// </summary>
-        async Task<List<Storage_Xref_Waste>> getStorageUnitsXrefWaste(IEnumerable<HZP_Storage_Units> units)
-        {
-            if (!units.Any())
-                return new List<Storage_Xref_Waste>();
-
-            var wasteMasters = (await StoreManager.WasteMasterStore.GetItemsAsync(false)).ToList();
-            var storageUnitTypes = (await StoreManager.StorageUnitTypeStore.GetItemsAsync(false)).ToList();
-            var zones = (await StoreManager.ZoneStore.GetItemsAsync(false)).ToList();
-
-            return (from unit in units
-                    join wasteMaster in wasteMasters on unit.HZ_LastWaste equals wasteMaster.HZ_Waste into sxw
-                    from sub in sxw.Take(1).DefaultIfEmpty()
-                    join storageUnitType in storageUnitTypes on unit.HZ_UnitType equals storageUnitType.HZ_UnitType into sut
-                    from sub2 in sut.Take(1).DefaultIfEmpty()
-                    join zone in zones on unit.HZ_Zone equals zone.HZ_Zone into suz
-                    from sub3 in suz.Take(1).DefaultIfEmpty()
-                    select new Storage_Xref_Waste
-                    {
-                        HZ_InstallationCode = unit.HZ_InstallationCode,
-                        HZ_Unit = unit.HZ_Unit,
-                        HZ_Waste = unit.HZ_LastWaste,
-                        HZ_Description = sub == null ? string.Empty : sub.HZ_Description,
-                        HZ_HazardClass = sub == null ? string.Empty : sub.HZ_HazardClass,
-                        HZ_Site = unit.HZ_Site,
-                        HZ_Zone = unit.HZ_Zone,
-                        HZ_ZoneDescription = sub3 == null ? string.Empty : sub3.HZ_Description,
-                        HZ_Location = unit.HZ_Location,
-                        HZ_UnitType = unit.HZ_UnitType,
-                        HZ_UnitDescription = sub2 == null ? string.Empty : sub2.HZ_Description,
-                        HZ_TopHazard = unit.HZ_TopHazard,
-                        HZ_LotNumber = unit.HZ_LotNumber,
-                        HZ_Clean = unit.HZ_Clean,
-                        HZ_ShippingID = unit.HZ_Shippingid,
-                        HZ_DateTimeShipped = unit.HZ_DateTimeShipped,
-                        HZ_DateTimeDisposed = unit.HZ_DateTimeDisposed,
-                        HZ_DateTimeCompliance = unit.HZ_DateTimeCompliance,
-                        HZ_Campaign = unit.HZ_Campaign,
-                        HZ_Seq = unit.HZ_Seq,
-                        IsVisible = true
-                    }).ToList();
         }
 
         /// <summary>

@@ -130,6 +130,63 @@ namespace HazMat.Clients.Portable
         }
 
         /// <summary>
+        /// The units as list rows: with their last waste's description, hazard class, hazardous flag
+        /// and UN image, and their unit type's and zone's descriptions. Every join is a left join
+        /// that takes the first match, so a unit without a match keeps empty text.
+        /// </summary>
+        protected async System.Threading.Tasks.Task<System.Collections.Generic.List<Storage_Xref_Waste>> StorageUnitRowsAsync(System.Collections.Generic.IEnumerable<HZP_Storage_Units> units)
+        {
+            if (!units.Any())
+                return new System.Collections.Generic.List<Storage_Xref_Waste>();
+
+            var wasteMasters = (await StoreManager.WasteMasterStore.GetItemsAsync(false)).ToList();
+            var storageUnitTypes = (await StoreManager.StorageUnitTypeStore.GetItemsAsync(false)).ToList();
+            var zones = (await StoreManager.ZoneStore.GetItemsAsync(false)).ToList();
+            var UN_Hazard_Classes = (await StoreManager.UN_Hazard_ClassesStore.GetItemsAsync(false)).ToList();
+            var UN_Images = (await StoreManager.UN_ImagesStore.GetItemsAsync(false)).ToList();
+
+            return (from unit in units
+                    join wasteMaster in wasteMasters on unit.HZ_LastWaste equals wasteMaster.HZ_Waste into sxw
+                    from sub in sxw.Take(1).DefaultIfEmpty()
+                    join storageUnitType in storageUnitTypes on unit.HZ_UnitType equals storageUnitType.HZ_UnitType into sut
+                    from sub2 in sut.Take(1).DefaultIfEmpty()
+                    join zone in zones on unit.HZ_Zone equals zone.HZ_Zone into suz
+                    from sub3 in suz.Take(1).DefaultIfEmpty()
+                    join UN_Hazard_Class in UN_Hazard_Classes on (sub == null ? string.Empty : sub.HZ_HazardClass) equals UN_Hazard_Class.HZ_HazardClass into wmhc
+                    from sub4 in wmhc.Take(1).DefaultIfEmpty()
+                    join UN_Image in UN_Images on (sub4 == null ? string.Empty : sub4.HZ_Imageid) equals UN_Image.HZ_Imageid into hci
+                    from sub5 in hci.Take(1).DefaultIfEmpty()
+                    select new Storage_Xref_Waste
+                    {
+                        HZ_InstallationCode = unit.HZ_InstallationCode,
+                        HZ_Unit = unit.HZ_Unit,
+                        HZ_Waste = unit.HZ_LastWaste,
+                        HZ_Description = sub == null ? string.Empty : sub.HZ_Description,
+                        HZ_HazardClass = sub == null ? string.Empty : sub.HZ_HazardClass,
+                        HZ_IsHazardous = sub == null ? null : sub.HZ_IsHazardous,
+                        HZ_UNImage = sub5 == null ? null : sub5.HZ_UNImage,
+                        HZ_Site = unit.HZ_Site,
+                        HZ_Zone = unit.HZ_Zone,
+                        HZ_ZoneDescription = sub3 == null ? string.Empty : sub3.HZ_Description,
+                        HZ_Location = unit.HZ_Location,
+                        HZ_UnitType = unit.HZ_UnitType,
+                        HZ_UnitDescription = sub2 == null ? string.Empty : sub2.HZ_Description,
+                        HZ_TopHazard = unit.HZ_TopHazard,
+                        HZ_LotNumber = unit.HZ_LotNumber,
+                        HZ_Clean = unit.HZ_Clean,
+                        HZ_ShippingID = unit.HZ_Shippingid,
+                        HZ_DateTimeShipped = unit.HZ_DateTimeShipped,
+                        HZ_DateTimeDisposed = unit.HZ_DateTimeDisposed,
+                        HZ_DateTimeCompliance = unit.HZ_DateTimeCompliance,
+                        HZ_DateTimeCleaned = unit.HZ_DateTimeCleaned,
+                        HZ_Campaign = unit.HZ_Campaign,
+                        HZ_Seq = unit.HZ_Seq,
+                        HZ_GPS = unit.HZ_GPS,
+                        IsVisible = true
+                    }).ToList();
+        }
+
+        /// <summary>
         /// Support for Settings from the static class Settings in Utils.Helpers
         /// </summary>
         public Settings Settings { get { return Settings.Current; } }
