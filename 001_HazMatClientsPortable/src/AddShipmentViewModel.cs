@@ -177,18 +177,15 @@ namespace HazMat.Clients.Portable
         }
 
         /// <summary>
-        /// The shipments produced at the user's site that have not been shipped yet.
+        /// The shipments produced at the user's site that have not been shipped yet (the store's
+        /// GetShipments); force pulls them from the server first.
         /// </summary>
         async Task LoadShippingIDsAsync(bool force)
         {
-            string site = Globals.user.HZ_Site.ToUpper().Trim();
+            if (force)
+                await StoreManager.ShippingIDsStore.GetItemsAsync(true);
 
-            var shipments = (await StoreManager.ShippingIDsStore.GetItemsAsync(force))
-                .Where(s => s.HZ_ProducingSite != null && s.HZ_ProducingSite.ToUpper().Trim() == site && s.HZ_DateTimeShipped == null)
-                .OrderBy(s => s.HZ_ShippingID)
-                .ToList();
-
-            ShippingIDs.ReplaceRange(shipments);
+            ShippingIDs.ReplaceRange((await StoreManager.ShippingIDsStore.GetShipments()).OrderBy(s => s.HZ_ShippingID));
         }
 
         /// <summary>
