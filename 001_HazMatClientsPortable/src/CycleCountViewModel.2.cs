@@ -257,6 +257,8 @@ namespace HazMat.Clients.Portable
                         HZ_Unit = unit.HZ_Unit,
                         HZ_UnitType = unit.HZ_UnitType,
                         HZ_DateTimeCompliance = unit.HZ_DateTimeCompliance,
+                        HZ_DateTimeShipped = unit.HZ_DateTimeShipped,
+                        HZ_DateTimeDisposed = unit.HZ_DateTimeDisposed,
                         HZ_UnitDescription = type == null ? string.Empty : type.HZ_Description,
                         HZ_UNImage = image == null ? null : image.HZ_UNImage,
                         HZ_Qty = qty == null ? "0" : qty.Qty + " " + qty.UOM,

@@ -162,8 +162,6 @@ namespace HazMat.Clients.Portable
             // null here.
             StorageUnitObject = result.FirstOrDefault();
 
-            // The shipped properties are raised only on success. On the not-found path they are
-            // not refreshed, so any binding on them keeps its last value.
             OnPropertyChanged("IsShipped");
             OnPropertyChanged("Caption_Shipped");
             OnPropertyChanged("Value_ShippedDate");

@@ -193,9 +193,9 @@ namespace HazMat.Clients.Portable
                         HZ_ShippingID = t.HZ_Shippingid,
                         HZ_OriginalDate = t.HZ_OriginalDate,
                         HZ_UNImage = image == null ? null : image.HZ_UNImage,
-                        HZ_Qty = t.HZ_Qty + " " + t.HZ_UOM,
+                        HZ_Qty = t.HZ_Qty + " " + t.HZ_OriginalUOM,
                         HZ_QtyFigure = t.HZ_Qty,
-                        HZ_UOM = t.HZ_UOM,
+                        HZ_UOM = t.HZ_OriginalUOM,
                         IsVisible = true
                     }).ToList();
         }

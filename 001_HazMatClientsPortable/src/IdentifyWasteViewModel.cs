@@ -71,11 +71,14 @@ namespace HazMat.Clients.Portable
             }
             set
             {
-                // No change notification is raised here, so the Caption_ and Value_ properties
-                // that read this object are not refreshed by setting it alone.
+                // Only the shipped caption and date are raised here; the other Caption_ and Value_
+                // properties that read this object are not refreshed by setting it alone.
                 if (_StorageUnitObject != value)
                 {
                     _StorageUnitObject = value;
+                    OnPropertyChanged("IsShipped");
+                    OnPropertyChanged("Caption_Shipped");
+                    OnPropertyChanged("Value_ShippedDate");
                 }
             }
         }

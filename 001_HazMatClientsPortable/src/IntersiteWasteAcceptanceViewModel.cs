@@ -721,7 +721,7 @@ namespace HazMat.Clients.Portable
                     cEnums.eArchiveAction_TrackedItems.MoveToHistoryOnly, 
                     false, 
                     false, 
-                    false);
+                    true);
                 
                 if (!cRV.IsValid())
                 {

@@ -50,7 +50,7 @@ Public Class cRetval
     End Function
 
     Public Function PrefixWith(PrefixToMessage As String) As cRetval
-        If PrefixToMessage.EndsWith("") = False Then PrefixToMessage = PrefixToMessage & ""
+        If PrefixToMessage.EndsWith(" ") = False Then PrefixToMessage = PrefixToMessage & " "
         ' The marker is stripped and put back first, so it is not doubled: "System Error: X" with
         ' prefix "P: " gives "System Error: P: X".
         If Type = eRetval.Error Then

@@ -77,7 +77,7 @@ namespace HazMat.Tests
 
             Assert.Equal(2, results.Count);
             Assert.Equal("DR000108", results[0].ErrorTargetID);
-            Assert.EndsWith("Storage Unit DR000108 is empty.", results[0].Message);
+            Assert.Equal("Invalid Storage Unit Storage Unit DR000108 is empty.", results[0].Message);
             Assert.StartsWith("Some Units May not have been Added to Shipment", results[1].Message);
             Assert.Null((await Stores.StorageUnitStore.GetStorageUnitsByUnit(false, "DR000108")).Single().HZ_Shippingid);
         }

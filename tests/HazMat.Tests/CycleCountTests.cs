@@ -52,6 +52,19 @@ namespace HazMat.Tests
         }
 
         [Fact]
+        public async Task ShippedOrDisposedUnitIsCountedOnlyWhenTheUserSaysYes()
+        {
+            // DR000704 was shipped (2 answers No), DR000705 disposed (1 answers Yes).
+            string screen = await Screen("2 DEMO", "3 demo123", "5", "r", "18", "2 =CC1", "1", "5 DR000704", "2", "5 DR000705", "1", "1");
+
+            Assert.Contains("having been Shipped on (10 Jan 25)", screen);
+            Assert.Contains("having been Disposed on (03 Feb 25)", screen);
+            Assert.Contains("Containers Counted 1", screen);
+            Assert.Equal(0, LocalDetails("DR000704"));
+            Assert.Equal(1, LocalDetails("DR000705"));
+        }
+
+        [Fact]
         public async Task UnknownUnitIsNotCounted()
         {
             string screen = await Screen("2 DEMO", "3 demo123", "5", "r", "18", "2 =CC1", "1", "5 DR000799", "1", "1");

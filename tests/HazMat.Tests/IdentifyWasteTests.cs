@@ -31,7 +31,19 @@ namespace HazMat.Tests
             Assert.Contains("Quantity In Unit: 30.00 kg", shown);
             Assert.Contains("[4] 51.5074,-0.1278", shown);
             Assert.Contains("00901 | 30 KG", shown);
+            Assert.DoesNotContain("Shipped:", shown);
             Assert.Contains("Map (Street): pin DR000901 at 51.5074, -0.1278", screen.Substring(screen.LastIndexOf("> 4")));
+        }
+
+        [Fact]
+        public async Task ShippedUnitShowsItsShippedDateAndItsItemsTheirUnitOfMeasure()
+        {
+            // DR000704's item 00704 carries its unit of measure only as the device writes it (HZ_OriginalUOM).
+            string screen = await Screen("2 DEMO", "3 demo123", "5", "?[14] Identify Waste", "14", "?== Identify Waste ==", "3 DR000704");
+
+            string shown = screen.Substring(screen.LastIndexOf("> 3 DR000704"));
+            Assert.Contains("Shipped: 10-Jan-2025  11:00", shown);
+            Assert.Contains("00704 | 20 KG", shown);
         }
 
         [Fact]

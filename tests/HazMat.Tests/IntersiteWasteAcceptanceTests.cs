@@ -65,6 +65,9 @@ namespace HazMat.Tests
                 Assert.All(items, t => Assert.Equal(("W003", "SITE2", (string)null), (t.HZ_Waste, t.HZ_PreviousSite, t.HZ_Shippingid)));
                 Assert.Contains("DR000301", vm.listContainersAcceptedThisSession);
                 Assert.Equal(1, vm.NumberOfContainersOnShipment);
+                // The unit was archived as shipped, at the shipping site, before it was changed.
+                using (var db = DependencyService.Get<HazMatDLL.ISQLite>().GetConnection())
+                    Assert.Equal("SITE2", db.ExecuteScalar<string>("SELECT HZ_Site FROM HZP_Storage_Unit_History WHERE HZ_Unit = ?", "DR000301"));
             }
             finally
             {
