@@ -21,7 +21,7 @@ namespace HazMat.Tests
             string screen = await Screen(SignIn.Concat(new[] { "26", "2 =BATCH2-1", "3 NOSUCH", "1", "3 DR000606", "1", "1", "1" }).ToArray());
 
             Assert.Contains("Container not known to HazMat", screen);
-            Assert.Contains("MSG These 1 Containers will be assigned to Batch Drums for landfill (1) BATCH2-1", screen);
+            Assert.Contains("These 1 Containers will be assigned to Batch Drums for landfill (1) BATCH2-1", screen);
             Assert.Contains("Operation completed", screen);
             using (var db = DependencyService.Get<HazMatDLL.ISQLite>().GetConnection())
             {

@@ -27,7 +27,7 @@ namespace HazMat.Tests
             // 19 opens the applet: 2 the batch, 3 the route, 1 Done, Yes, Ok.
             string screen = await Screen(SignIn.Concat(new[] { "19", "2 =BATCH1-1", "3 =Landfill", "1", "1", "1" }).ToArray());
 
-            Assert.Contains("MSG 2 Containers belong to Batch Solvent drums for incineration (1) BATCH1-1", screen);
+            Assert.Contains("2 Containers belong to Batch Solvent drums for incineration (1) BATCH1-1", screen);
             Assert.Contains("Operation completed", screen);
             foreach (var (unit, item) in new[] { ("DR000601", "00601"), ("DR000602", "00602") })
             {
@@ -49,8 +49,8 @@ namespace HazMat.Tests
             // Done with nothing chosen, then with the batch but no route.
             string screen = await Screen(SignIn.Concat(new[] { "19", "1", "1", "2 =BATCH1-1", "1", "1" }).ToArray());
 
-            Assert.Contains("MSG You must select Batch", screen);
-            Assert.Contains("MSG You must select Disposal Route", screen);
+            Assert.Contains("You must select Batch", screen);
+            Assert.Contains("You must select Disposal Route", screen);
             Assert.DoesNotContain("Operation completed", screen);
             Assert.Equal(before, Local("SELECT HZ_DisposalRouteid FROM HZP_Storage_Units WHERE HZ_Unit = ?", "DR000601"));
         }

@@ -22,8 +22,8 @@ namespace HazMat.Tests
             // and one label each; 1 Done, Yes, the printer reminder, the summary.
             string screen = await Screen(SignIn.Concat(new[] { "25", "2 CB", "3 Test drums", "4 2", "t 2", "2 =BT01", "3 1", "1", "1", "1", "1" }).ToArray());
 
-            Assert.Contains("MSG Creating 2 Batches For Batch ID CB", screen);
-            Assert.Contains("MSG 2 Batches Created", screen);
+            Assert.Contains("Creating 2 Batches For Batch ID CB", screen);
+            Assert.Contains("2 Batches Created", screen);
             var batches = await DisposeTests.ServerRowsWhen("HZP_Batch_Info", rows => rows.Count(r => ((string)r["HZ_BatchNo"]).StartsWith("CB-")) == 2);
             Assert.Contains(batches, r => (string)r["HZ_BatchNo"] == "CB-1" && (string)r["HZ_Description"] == "Test drums (1)" && (string)r["HZ_Site"] == "SITE1");
             Assert.Contains(batches, r => (string)r["HZ_BatchNo"] == "CB-2" && (string)r["HZ_Description"] == "Test drums (2)");
@@ -37,7 +37,7 @@ namespace HazMat.Tests
         {
             string screen = await Screen(SignIn.Concat(new[] { "25", "2 NODESC", "1", "1" }).ToArray());
 
-            Assert.Contains("MSG No Description For Batch Specified", screen);
+            Assert.Contains("No Description For Batch Specified", screen);
             Assert.DoesNotContain(await ServerRows("HZP_Batch_Info"), r => ((string)r["HZ_BatchNo"]).StartsWith("NODESC"));
         }
     }

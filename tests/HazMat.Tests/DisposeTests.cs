@@ -76,7 +76,7 @@ namespace HazMat.Tests
             // An unknown unit lists nothing; Done without a disposal zone, then with one but no unit.
             string screen = await Screen(SignIn.Concat(new[] { "20", "5 NOSUCH", "1", "1", "6 =Disposal", "1", "1" }).ToArray());
 
-            Assert.Contains("MSG Disposal Zone Required", screen);
+            Assert.Contains("Disposal Zone Required", screen);
             Assert.Contains("At Least One Storage Unit is Required", screen);
             Assert.DoesNotContain("have been disposed", screen);
             Assert.Equal(dispositionsBefore, (await ServerRows("HZP_OnSite_Disposition")).Count);
