@@ -104,8 +104,7 @@ namespace HazMat.Tests
                     ["HZ_Waste"] = "W001",
                     ["HZ_Unit"] = unit,
                     ["HZ_LastUnit"] = unit,
-                    ["HZ_LabSmallYorN"] = "N",
-                    ["HZ_OriginalPhantom"] = "N"
+                    ["HZ_LabSmallYorN"] = "N"
                 });
             }
         }
