@@ -488,7 +488,7 @@ namespace HazMat.Clients.Portable
                     from unitType in gt.DefaultIfEmpty()
                     let items = trackingIDs.Where(t => t.HZ_Unit != null && t.HZ_Unit.ToUpper().Trim() == unit.HZ_Unit.ToUpper().Trim()).ToList()
                     let qty = items.Sum(t => t.HZ_Qty ?? 0)
-                    let uom = items.Select(t => t.HZ_UOM).FirstOrDefault()
+                    let uom = items.Select(t => t.HZ_OriginalUOM).FirstOrDefault()
                     select new Storage_Xref_Waste()
                     {
                         HZ_InstallationCode = unit.HZ_InstallationCode,

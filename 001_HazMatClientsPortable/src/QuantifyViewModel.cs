@@ -344,9 +344,9 @@ namespace HazMat.Clients.Portable
 												   HZ_Zone = unit == null ? null : unit.HZ_Zone,
 												   HZ_Location = unit == null ? null : unit.HZ_Location,
 												   HZ_DateTimeCompliance = unit == null ? null : unit.HZ_DateTimeCompliance,
-												   HZ_Qty = t.HZ_Qty + " " + t.HZ_UOM,
+												   HZ_Qty = t.HZ_Qty + " " + t.HZ_OriginalUOM,
 												   HZ_QtyFigure = t.HZ_Qty ?? 0,
-												   HZ_UOM = t.HZ_UOM ?? "",
+												   HZ_UOM = t.HZ_OriginalUOM ?? "",
 												   IsVisible = true
 											   }).ToList());
 

@@ -658,7 +658,7 @@ namespace HazMat.Clients.Portable
                                                   HZ_Zone = unit.HZ_Zone,
                                                   HZ_Location = unit.HZ_Location,
                                                   HZ_QtyFigure = t.HZ_Qty ?? 0,
-                                                  HZ_UOM = t.HZ_UOM ?? string.Empty,
+                                                  HZ_UOM = t.HZ_OriginalUOM ?? string.Empty,
                                                   IsVisible = true
                                               }).ToList();
 

@@ -24,7 +24,7 @@ Public Class UOMTests
         Dim converted As Decimal = -1
         Dim r = cUOM.Convert(2D, "XX", "KG", converted)
         Assert.Equal(eRetval.Invalid, r.Type)
-        Assert.Equal("Conversion failed, Invalid 'From UOM'.UOM XX does not exist", r.Message)
+        Assert.Equal("Conversion failed, Invalid 'From UOM'. UOM XX does not exist", r.Message)
 
         r = cUOM.Convert(2D, "LB", "G", converted)
         Assert.Equal(eRetval.Invalid, r.Type)
