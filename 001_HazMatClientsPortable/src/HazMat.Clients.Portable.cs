@@ -162,9 +162,6 @@ namespace HazMat.Clients.Portable
             // null here.
             StorageUnitObject = result.FirstOrDefault();
 
-            OnPropertyChanged("IsShipped");
-            OnPropertyChanged("Caption_Shipped");
-            OnPropertyChanged("Value_ShippedDate");
             OnPropertyChanged("Caption_UnitID");
             OnPropertyChanged("Value_UnitID");
             OnPropertyChanged("Caption_UnitType");
