@@ -66,6 +66,22 @@ namespace HazMat.Clients.Portable
             }
         }
 
+        private async Task<int> getHighestSequenceForRoot(string prefix)
+        {
+            IEnumerable<HZP_Batch_Info> batches = await StoreManager.Batch_InfoStore.GetBatchesBeginningWithRootValue(prefix, false);
+            int highest = 0;
+            if (batches == null)
+                return highest;
+            foreach (var batch in batches)
+            {
+                int seq;
+                if (batch.HZ_BatchNo != null && batch.HZ_BatchNo.Length > prefix.Length
+                    && int.TryParse(batch.HZ_BatchNo.Substring(prefix.Length).Trim(), out seq) && seq > highest)
+                    highest = seq;
+            }
+            return highest;
+        }
+
         public async Task<int> getNumberOfBatchesBeginningWithRootValue(string batchRootValue)
         {
             // A null result is counted as zero existing batches.
@@ -213,8 +229,10 @@ namespace HazMat.Clients.Portable
 
                 HZP_Batch_Info batchInfo;
                 // The lookup uses the root plus "-", so a root of "AB" matches "AB-1" but not
-                // "ABC-1". The count found here becomes the offset for new sequence numbers.
+                // "ABC-1". The larger of the count and the highest existing suffix becomes the
+                // offset for new sequence numbers.
                 NumberOfExistingBatchesForRoot = await getNumberOfBatchesBeginningWithRootValue(oCreateBatch.batchRootValue + "-");
+                int HighestExistingSeqForRoot = await getHighestSequenceForRoot(oCreateBatch.batchRootValue + "-");
                 if (NumberOfExistingBatchesForRoot == 0)
                 {
                     msg = string.Format(Localize.GetString("MSG_Creating_X_Batches_For_Batch_ID_X"), new object[] { oCreateBatch.NoOfBatchesToCreate.ToString(), oCreateBatch.batchRootValue });
@@ -252,11 +270,10 @@ namespace HazMat.Clients.Portable
                 // as created, because 0 == 0, and nothing after it runs.
                 for (int counter = 1; counter <= oCreateBatch.NoOfBatchesToCreate; counter++)
                 {
-                    // Sequence numbers continue after the existing count. For example, with 3
-                    // existing batches and 2 to create, the new numbers are root-4 and root-5.
-                    // This relies on the count matching the highest existing suffix; gaps in the
-                    // numbering would cause a clash with an existing batch number.
-                    string BatchSeqValue = (counter + NumberOfExistingBatchesForRoot).ToString().Trim();
+                    // Sequence numbers continue after the highest existing suffix (or the count,
+                    // if larger). For example, with existing batches up to root-3 and 2 to create,
+                    // the new numbers are root-4 and root-5, even if there are gaps.
+                    string BatchSeqValue = (counter + Math.Max(NumberOfExistingBatchesForRoot, HighestExistingSeqForRoot)).ToString().Trim();
 
                     batchInfo = new HZP_Batch_Info
                     {
@@ -360,8 +377,9 @@ namespace HazMat.Clients.Portable
                     }
                 }
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                await Globals.App.MainPage.DisplayAlert("", ex.Message, Localize.GetString("Ok"));
             }
             finally
             {

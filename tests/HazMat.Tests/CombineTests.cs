@@ -138,7 +138,7 @@ namespace HazMat.Tests
             }
         }
 
-        static async Task PostAsync(string table, JObject row)
+        public static async Task PostAsync(string table, JObject row)
         {
             using (var client = new HttpClient())
             {

@@ -2,6 +2,7 @@ using System.IO;
 using System.Linq;
 using System.Threading.Tasks;
 using HazMat.Host;
+using Newtonsoft.Json.Linq;
 using Xunit;
 using static HazMat.Tests.TestSetup;
 
@@ -30,6 +31,21 @@ namespace HazMat.Tests
             string labels = File.ReadAllText(FilePrinter.FileFor("00:06:66:00:51:8F"));
             Assert.Contains("BATCH CB-1", labels);
             Assert.Contains("BATCH CB-2", labels);
+        }
+
+        [Fact]
+        public async Task NewNumbersFollowTheHighestExistingOneForTheRoot()
+        {
+            // GAP-2 stands without a GAP-1: the new batch is GAP-3, not a second GAP-2.
+            await StartAsync();
+            await JobScreen.PostAsync("HZP_Batch_Info", new JObject { ["id"] = "GAP-2", ["HZ_InstallationCode"] = "DEMO01", ["HZ_BatchNo"] = "GAP-2", ["HZ_Description"] = "Gap (2)", ["HZ_Site"] = "SITE1" });
+            string screen = await Screen(SignIn.Concat(new[] { "25", "2 GAP", "3 Gap test", "4 1", "1", "1", "1" }).ToArray());
+
+            Assert.Contains("Already 1 Batches For Batch ID GAP", screen);
+            Assert.Contains("1 Batches Created", screen);
+            var batches = await DisposeTests.ServerRowsWhen("HZP_Batch_Info", rows => rows.Any(r => (string)r["HZ_BatchNo"] == "GAP-3"));
+            Assert.Contains(batches, r => (string)r["HZ_BatchNo"] == "GAP-3" && (string)r["HZ_Description"] == "Gap test (3)");
+            Assert.Single(batches, r => (string)r["HZ_BatchNo"] == "GAP-2");
         }
 
         [Fact]
