@@ -3096,7 +3096,7 @@ namespace HazMat.Clients.Portable
             if (StorageUnit != null && StorageUnit != "")
             {
                 var curUnitQty = TrackingIDs.Sum(t => t.HZ_OriginalQty);
-                return curUnitQty.ToString() + " " + StorageUnitObject.HZ_TareUOM + " currently in unit";
+                return curUnitQty.ToString() + " " + StorageUnitObject?.HZ_TareUOM + " currently in unit";
             }
             else
             {
