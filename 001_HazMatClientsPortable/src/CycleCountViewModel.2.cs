@@ -86,6 +86,7 @@ namespace HazMat.Clients.Portable
                          select new { countedUnit, cusu = unitGroups.DefaultIfEmpty() }
                         into b
                          from unit in b.cusu
+                         where unit != null
                          select new { b, unit })
                          .GroupJoin(
                          wasteMasters,
