@@ -313,10 +313,9 @@ namespace HazMat.Clients.Portable
                     
                     var FoundUnits = await getUnitsCountedForZone(force);
                     
-                    // When the zone has no counted units the previous list is kept rather than
-                    // cleared.
-                    if (FoundUnits.Count() > 0)
-                        UnitsCountedForZone.ReplaceRange(FoundUnits);
+                    // The list is replaced even when the zone has no counted units, so the
+                    // previous zone's units are cleared.
+                    UnitsCountedForZone.ReplaceRange(FoundUnits);
                 }
                 else
                     UnitsCountedForZone.ReplaceRange(new ObservableRangeCollection<Storage_Xref_Waste>());
@@ -327,9 +326,9 @@ namespace HazMat.Clients.Portable
                 
                 IsBusy = false;
             }
-            catch (Exception)
+            catch (Exception ex)
             {
-
+                await Globals.App.MainPage.DisplayAlert("", ex.Message, "Ok");
             }
             finally
             {
@@ -510,9 +509,9 @@ namespace HazMat.Clients.Portable
                     if (f.HZ_Zone != ZoneToCylceCount.HZ_Zone)
                     {
                         // foundzone is null if the container's zone is not in the zone store, and
-                        // reading it then throws.
+                        // the container's own zone code is shown then.
                         var foundzone = (await StoreManager.ZoneStore.GetZoneByString(f.HZ_Zone)).FirstOrDefault();
-                        msg = string.Format("Zone Misatch{0}{0}Container's Zone:{0}{1} ({2}){0}{0}Stock Check Zone:{0}{3} ({4})", Environment.NewLine, foundzone.HZ_Zone, foundzone.HZ_Description, ZoneToCylceCount.HZ_Zone, ZoneToCylceCount.HZ_Description);
+                        msg = string.Format("Zone Misatch{0}{0}Container's Zone:{0}{1} ({2}){0}{0}Stock Check Zone:{0}{3} ({4})", Environment.NewLine, foundzone?.HZ_Zone ?? f.HZ_Zone, foundzone?.HZ_Description, ZoneToCylceCount.HZ_Zone, ZoneToCylceCount.HZ_Description);
                         await Globals.App.MainPage.DisplayAlert("", msg, "Ok");
                     }
                 }
