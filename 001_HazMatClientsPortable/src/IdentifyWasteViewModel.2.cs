@@ -124,9 +124,8 @@ namespace HazMat.Clients.Portable
                                      select new Storage_Xref_Waste
                                      {
                                          // The query is deferred, so these assignments run only
-                                         // when FirstOrDefault enumerates it. HZ_Qty.Value throws
-                                         // InvalidOperationException when the tracking record has
-                                         // no quantity.
+                                         // when FirstOrDefault enumerates it. A tracking record
+                                         // with no quantity gives the default quantity.
                                          HZ_InstallationCode = trackingID.HZ_InstallationCode,
                                          HZ_Waste = trackingID == null ? string.Empty : trackingID.HZ_Waste,
                                          HZ_Description = sub == null ? string.Empty : sub.HZ_Description,
@@ -151,7 +150,7 @@ namespace HazMat.Clients.Portable
                                          HZ_DateTimeOldest = storageUnit.HZ_DateTimeOldest,
                                          HZ_GPS = storageUnit.HZ_GPS,
                                          HZ_DisposalRoute = "",
-                                         HZ_QtyFigure = trackingID.HZ_Qty.Value,
+                                         HZ_QtyFigure = trackingID.HZ_Qty.GetValueOrDefault(),
                                          HZ_UOM = trackingID.HZ_OriginalUOM
                                      });
             // Only one tracking record feeds the query, so at most one row is expected; if the
