@@ -205,9 +205,9 @@ namespace HazMat.Clients.Portable
 
                     // -- START calculate total qty in unit
                     UOM = StorageUnitObject.HZ_UOM;
-                    // HZ_QtyFigure is nullable and .Value throws when it holds no value, so this
-                    // path relies on every resolved container having a quantity figure.
-                    TotalQty = StorageUnitObject.HZ_QtyFigure.Value;
+                    // HZ_QtyFigure is nullable; a container with no quantity figure, such as one
+                    // holding unquantified waste, shows a zero total.
+                    TotalQty = StorageUnitObject.HZ_QtyFigure.GetValueOrDefault();
                     // END calculate total qty in unit
                 }
                 else
