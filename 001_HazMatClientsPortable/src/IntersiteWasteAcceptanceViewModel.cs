@@ -824,7 +824,7 @@ namespace HazMat.Clients.Portable
                 // Weight is only adjusted if the unit of measure changed, or if a current weight
                 // is known and differs from the edited one. When the current weight is null, only
                 // a unit-of-measure change triggers an adjustment.
-                if (oIntersiteWasteAcceptance.currentUOMObject.HZ_UOM != oIntersiteWasteAcceptance.newUOMObject.HZ_UOM
+                if (oIntersiteWasteAcceptance.currentUOMObject?.HZ_UOM != oIntersiteWasteAcceptance.newUOMObject?.HZ_UOM
                     || (oIntersiteWasteAcceptance.currentWeightVolume.HasValue && oIntersiteWasteAcceptance.currentWeightVolume.Value != oIntersiteWasteAcceptance.newWeightVolume))
                 {
                     bool skipUnitWeightVolumeUpdate = false;
@@ -834,7 +834,7 @@ namespace HazMat.Clients.Portable
                     // rows.
                     cRV = await cUnit.AdjustUnitsWeightVolume_Quantified_Overwrite_Proportionally(unit.HZ_Unit,
                                                                             oIntersiteWasteAcceptance.newWeightVolume,
-                                                                            oIntersiteWasteAcceptance.newUOMObject.HZ_UOM,
+                                                                            oIntersiteWasteAcceptance.newUOMObject?.HZ_UOM,
                                                                             skipUnitWeightVolumeUpdate);
 
                     if (!cRV.IsValid())
@@ -847,14 +847,14 @@ namespace HazMat.Clients.Portable
                     msg = string.Format("Weight/Volume of Container ({0}) adjusted as part of Intersite Waste Acceptance. New Weight/Volume = ({1} {2}), Previous Weight/Volume = ({3} {4}).",
                                                                         unit.HZ_Unit,
                                                                         oIntersiteWasteAcceptance.newWeightVolume.ToString(),
-                                                                        oIntersiteWasteAcceptance.newUOMObject.HZ_UOM,
+                                                                        oIntersiteWasteAcceptance.newUOMObject?.HZ_UOM,
                                                                         oIntersiteWasteAcceptance.currentWeightVolume.ToString(),
-                                                                        oIntersiteWasteAcceptance.currentUOMObject.HZ_UOM);
+                                                                        oIntersiteWasteAcceptance.currentUOMObject?.HZ_UOM);
 
                     cRV = await HazMatDLL.cAuditing.cSystemHistory.RecordStorageUnitQuantified(unit.HZ_Unit,
                                                                              Globals.user.HZ_Site,
                                                                              oIntersiteWasteAcceptance.newWeightVolume,
-                                                                             oIntersiteWasteAcceptance.newUOMObject.HZ_UOM,
+                                                                             oIntersiteWasteAcceptance.newUOMObject?.HZ_UOM,
                                                                              msg);
 
                     if (!cRV.IsValid())
