@@ -213,10 +213,8 @@ namespace HazMat.Clients.Portable
 
                 await StoreManager.ZoneStore.InsertAsync(oZone);
 
-                // PopulateZones is async void and does not wait for the reload. The next lookup
-                // reloads the zones itself only if the collection is empty, so it may not see the
-                // new zone.
-                PopulateZones(reload: true);
+                // The zones are reloaded and awaited here so the next lookup sees the new zone.
+                Zones.ReplaceRange(await StoreManager.ZoneStore.GetItemsAsync(forceRefresh));
 
                 await setTargetZoneByString(deviceZoneID);
             }
@@ -1464,8 +1462,9 @@ namespace HazMat.Clients.Portable
 
                 return;
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                await Globals.App.MainPage.DisplayAlert("", ex.Message, Localize.GetString("Ok"));
                 return;
             }
             finally
