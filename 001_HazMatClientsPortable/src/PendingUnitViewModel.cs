@@ -377,6 +377,7 @@ namespace HazMat.Clients.Portable
             // One UTC timestamp covers the whole batch so all rejections carry the same date.
             DateTime rejectedDate = DateTime.UtcNow;
             TransactionInProgress = true;
+            string currentUnit = String.Empty;
 
             try
             {
@@ -384,6 +385,7 @@ namespace HazMat.Clients.Portable
                   // failure returns that unit's ID and leaves earlier units rejected.
                   foreach (var pendingUnit in oPendingUnit.listPendingUnitObjects)
                         {
+                            currentUnit = pendingUnit.HZ_Unit ?? String.Empty;
                             var newSu = new HZP_Storage_Unit_Rejected
                             {
                                 HZ_InstallationCode = Globals.user.HZ_InstallationCode,
@@ -444,10 +446,11 @@ namespace HazMat.Clients.Portable
             }
             catch (Exception ex)
             {
-                // As with accept, an exception is displayed and the method still returns null.
+                // As with accept, an exception is displayed and the unit being processed is returned.
                 Microsoft.AppCenter.Crashes.Crashes.TrackError(ex);
                 msg = String.Format("Exception within [rejectSpecifiedPendingUnits()]. Ex = {0}", ex.Message);
                 await Globals.App.MainPage.DisplayActionSheet("", msg, Localize.GetString("Ok"));
+                return currentUnit;
             }
             finally
             {
@@ -477,11 +480,13 @@ namespace HazMat.Clients.Portable
             // and accepted times match across units.
             DateTime acceptedDate = DateTime.UtcNow;
             TransactionInProgress = true;
+            string currentUnit = String.Empty;
 
             try
             {
                 foreach (var pendingUnit in oPendingUnit.listPendingUnitObjects)
                 {
+                    currentUnit = pendingUnit.HZ_Unit ?? String.Empty;
 
                     // get the unit type details - required for the tare
                     var unitTypeDetail = UnitTypes.Where(u => u.HZ_UnitType.ToUpper().Trim() == pendingUnit.HZ_UnitType.ToUpper()).FirstOrDefault();
@@ -611,11 +616,12 @@ namespace HazMat.Clients.Portable
             }
             catch (Exception ex)
             {
-                // Exceptions are shown to the user, but the method still returns null, which
-                // callers read as success.
+                // Exceptions are shown to the user, and the unit being processed is returned so
+                // callers do not read it as success.
                 Microsoft.AppCenter.Crashes.Crashes.TrackError(ex);
                 msg = String.Format("Exception within [acceptSpecifiedPendingUnits()]. Ex = {0}", ex.Message);
                 await Globals.App.MainPage.DisplayActionSheet("", msg, Localize.GetString("Ok"));
+                return currentUnit;
             }
             finally
             {
