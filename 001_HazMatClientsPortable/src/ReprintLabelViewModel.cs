@@ -83,10 +83,10 @@ namespace HazMat.Clients.Portable
                 return;
             }
 
-            // && binds tighter than ||, so the stores sync either on Wifi when
-            // AllowSyncOnCellular_YN is "Y", or on any connection type other than Wifi.
-            if ((Globals.AllowSyncOnCellular_YN == "Y") && (_Connection.ActiveConnectionType() == ConnectionTypes.Wifi)
-                || (_Connection.ActiveConnectionType() != ConnectionTypes.Wifi))
+            // && binds tighter than ||, so the stores sync either on Cellular when
+            // AllowSyncOnCellular_YN is "Y", or on any connection type other than Cellular.
+            if ((Globals.AllowSyncOnCellular_YN == "Y") && (_Connection.ActiveConnectionType() == ConnectionTypes.Cellular)
+                || (_Connection.ActiveConnectionType() != ConnectionTypes.Cellular))
             {
                 // Storage units sync first, then tracking ids, then system history, each awaited
                 // before the next starts.
