@@ -139,7 +139,8 @@ namespace HazMat.Clients.UI.Pages.HazMat
 					vm.SyncCreated ();
 
 				vm.IsBusy = false;
-			}catch(Exception){
+			}catch(Exception ex){
+				await DisplayAlert ("", ex.Message, Localize.GetString ("Ok"));
 				
 			}finally{
 				vm.IsBusy = false;
