@@ -109,7 +109,8 @@ namespace HazMat.Clients.UI.Pages.HazMat
 					Globals.canTriggerChildren = false;
 					Globals.canTriggerParent = false;
 
-					foreach (Storage_Xref_Waste unit in group)
+					GroupedStorageUnitCollection<string, Storage_Xref_Waste> units = group.Count() == 0 ? vm.StorageUnitsToAddGroupedCopy.Where(g => g.Key == group.Key).FirstOrDefault() : group;
+					foreach (Storage_Xref_Waste unit in units)
 					{
 						if (unit.IsMoving != selectAll.IsToggled)
 						{
