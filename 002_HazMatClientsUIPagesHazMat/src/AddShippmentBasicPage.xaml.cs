@@ -292,7 +292,13 @@ namespace HazMat.Clients.UI.Pages.HazMat
                     group.IsMovingGroup = sender.IsToggled;
                     Globals.canTriggerChildren = false;
                     Globals.canTriggerParent = false;
-                    foreach (Storage_Xref_Waste unit in group)
+                    // A collapsed group is empty in the shown list; its units live in the copy.
+                    GroupedStorageUnitCollection<String, Storage_Xref_Waste> units = group;
+                    if (group.Count() == 0)
+                    {
+                        units = vm.StorageUnitsToAddGroupedCopy.Where(g => g.Key == group.Key).FirstOrDefault() ?? group;
+                    }
+                    foreach (Storage_Xref_Waste unit in units)
                     {
                         if (unit.IsMoving != sender.IsToggled)
                         {
