@@ -167,7 +167,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
                         if (vm.batchInfoObjectForContainersCurrentBatch != null)
                         {
                             // Batch numbers are compared with case and surrounding spaces ignored.
-                            if (vm.batchInfoObjectForContainersCurrentBatch.HZ_BatchNo.ToUpper().Trim() == vm.batchInfoObject.HZ_BatchNo.ToUpper().Trim())
+                            if (vm.batchInfoObject != null && vm.batchInfoObjectForContainersCurrentBatch.HZ_BatchNo.ToUpper().Trim() == vm.batchInfoObject.HZ_BatchNo.ToUpper().Trim())
                             {
                                 ContainerIsValid = false;
                                 
