@@ -67,7 +67,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
                     group.IsMovingGroup = selectAllSwitch.IsToggled;
                     Globals.canTriggerChildren = false;
                     Globals.canTriggerParent = false;
-					foreach (Storage_Xref_Waste unit in group) {
+					foreach (Storage_Xref_Waste unit in (group.Count == 0 ? vm.StorageUnits_XRef_Waste_GroupedCopy.Where (g => g.Key == group.Key).FirstOrDefault () : group)) {
 						if (unit.IsMoving != selectAllSwitch.IsToggled) {
                             unit.IsMoving = selectAllSwitch.IsToggled;
 						}
@@ -78,6 +78,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
 			Globals.canTriggerParent = vm.StorageUnits_XRef_Waste_Grouped != null && vm.StorageUnits_XRef_Waste_Grouped.Count > 0;
 			Globals.canTriggerChildren = vm.StorageUnits_XRef_Waste_Grouped != null && vm.StorageUnits_XRef_Waste_Grouped.Count > 0;
 			Globals.updateCount = true;
+			countSelected ();
 			vm.IsBusy = false;
 		}
 
