@@ -45,7 +45,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
             // Only messages sent with Globals.App as the sender reach this handler, and the int
             // payload is ignored.
             MessagingCenter.Subscribe<Application, int>(
-                   Globals.App, "CreateBatch_SetFocus_BatchRoot", CreateBatch_SetFocus_BatchRoot);
+                   this, "CreateBatch_SetFocus_BatchRoot", CreateBatch_SetFocus_BatchRoot, Globals.App);
         }
 
 		public CreateBatchBasicPage(ref CreateBatchViewModel vm) : this()
@@ -78,6 +78,9 @@ namespace HazMat.Clients.UI.Pages.HazMat
 		protected override async void OnAppearing()
 		{
 			base.OnAppearing();
+			MessagingCenter.Unsubscribe<Application, int>(this, "CreateBatch_SetFocus_BatchRoot");
+			MessagingCenter.Subscribe<Application, int>(
+				this, "CreateBatch_SetFocus_BatchRoot", CreateBatch_SetFocus_BatchRoot, Globals.App);
 			// Resize keeps the entries above the keyboard while this page is shown. OnDisappearing
 			// sets Pan again, so the two calls must stay paired.
 			if (Device.RuntimePlatform == "Android")
@@ -97,6 +100,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
 		protected override void OnDisappearing()
 		{
 			base.OnDisappearing();
+			MessagingCenter.Unsubscribe<Application, int>(this, "CreateBatch_SetFocus_BatchRoot");
 			if (Device.RuntimePlatform == "Android")
 			{
 				var current = Application.Current;
