@@ -70,6 +70,8 @@ namespace HazMat.Clients.UI.Pages.HazMat
             // The short delay gives the busy indicator a chance to draw before the scale call
             // starts.
             await Task.Delay(100);
+            try
+            {
             Msg_Action rtn = await DependencyService.Get<IWeigh>().Weigh(vm.SelectedScale);
             if (rtn.Type == 0)
             {
@@ -106,8 +108,12 @@ namespace HazMat.Clients.UI.Pages.HazMat
             {
                 await DisplayAlert("", rtn.Message, "Ok");
             }
-            // IsBusy is reset after both success and failure. If Parse or Weigh throws, it stays
-            // set.
+            }
+            catch (Exception ex)
+            {
+                await DisplayAlert("", ex.Message, "Ok");
+            }
+            // IsBusy is reset after success, failure, or when Parse or Weigh throws.
             vm.IsBusy = false;
         }
 
