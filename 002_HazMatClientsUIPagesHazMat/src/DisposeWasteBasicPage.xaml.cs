@@ -150,7 +150,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
             base.OnAppearing();
 
             // The 3 second wait lets the page settle before the unit barcode entry takes focus.
-            if (btnGroup.SelectedIndex == 1)
+            if (SelectedMode() == Localize.GetString("Unit"))
             {
 
                 await Task.Delay(3000);
@@ -172,6 +172,14 @@ namespace HazMat.Clients.UI.Pages.HazMat
 
         } // eom
 
+        string SelectedMode()
+        {
+            if (BtnOptions.Count == 1)
+                return BtnOptions[0];
+            int i = btnGroup.SelectedIndex;
+            return i >= 0 && i < BtnOptions.Count ? BtnOptions[i] : "";
+        }
+
         public void OnResume()
         {
             
@@ -184,8 +192,8 @@ namespace HazMat.Clients.UI.Pages.HazMat
         async void sourceChanged(object s ,   QRCodeData qrCode)
         {
 
-            // Scans are only handled while index 1 is selected.
-            if (btnGroup.SelectedIndex == 1)
+            // Scans are only handled while Unit mode is selected.
+            if (SelectedMode() == Localize.GetString("Unit"))
             {
 
                 if (!string.IsNullOrWhiteSpace(qrCode.ErrorMessage))
@@ -298,7 +306,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
 
             // In every mode except Unit, editing the text drops the filter and empties the grouped
             // grid.
-            if (btnGroup.Items[btnGroup.SelectedIndex] != Localize.GetString("Unit"))
+            if (SelectedMode() != Localize.GetString("Unit"))
 
             {
                 this.Last = "";
@@ -437,7 +445,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
 
 
 
-            if (btnGroup.Items[btnGroup.SelectedIndex] == Localize.GetString("Zone"))
+            if (SelectedMode() == Localize.GetString("Zone"))
             {
 
                 bool BlockSpinner = false;
@@ -475,7 +483,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
 
 
             }
-            else if (btnGroup.Items[btnGroup.SelectedIndex] == Localize.GetString("Batch"))
+            else if (SelectedMode() == Localize.GetString("Batch"))
             {
                 bool BlockSpinner = false;
 
