@@ -88,7 +88,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
 					group.IsMovingGroup = selectAllSwitch.IsToggled;
 					Globals.canTriggerChildren = false;
 					Globals.canTriggerParent = false;
-					foreach (Storage_Xref_Waste item in group)
+					foreach (Storage_Xref_Waste item in (group.Count == 0 ? vm.StorageUnitsGroupedCopy.Where(g => g.Key == group.Key).FirstOrDefault() : group))
 					{
 						if (item.IsMoving != selectAllSwitch.IsToggled)
 						{
