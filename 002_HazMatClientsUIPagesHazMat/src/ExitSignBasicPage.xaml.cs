@@ -231,14 +231,15 @@ namespace HazMat.Clients.UI.Pages.HazMat
             }
 
             esInToUnit.Text = unitID;
-            // Last is set before the lookup, so re-entering an ID that just failed is dropped by
-            // the check above and not looked up again.
+            // Last is set before the lookup and cleared when the unit is not found, so re-entering
+            // that ID looks it up again.
             Last = unitID;
 
             if (!(await vm.setStorageUnitObjectByString(unitID)))
             {
                 await DisplayAlert("", $"The Container ({unitID}) dose not exist.", "Ok");
                 esInToUnit.Text = "";
+                Last = "";
             }
         }
 
@@ -256,8 +257,8 @@ namespace HazMat.Clients.UI.Pages.HazMat
                 string trackingID = qrCode.OriginalInputValue;
                 trackingID = trackingID.Trim().ToUpper();
 
-                // The same ID twice in a row is skipped once and the memory is reset, so a third
-                // identical entry is checked again.
+                // The same accepted ID twice in a row is skipped once and the memory is reset, so a
+                // third identical entry is checked again.
                 if (trackingID == LastTrackingID)
                 {
                     LastTrackingID = "";
@@ -275,6 +276,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
 
                     esReplacementTrackingID.Text = "";
                     vm.prePrintedTrackingID = null;
+                    LastTrackingID = "";
                 }
                 else
                 {
