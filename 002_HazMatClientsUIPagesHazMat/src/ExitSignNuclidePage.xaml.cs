@@ -53,7 +53,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
 		
 		void btnAddNuclide_Clicked(object sender, System.EventArgs e)
 		{
-			vm.ItemNuclides.Add(new DataObjects.ItemNuclide());
+			ViewModel.ItemNuclides.Add(new DataObjects.ItemNuclide());
 		}
 	}
 }
