@@ -193,7 +193,9 @@ namespace HazMat.Clients.UI
 
         private async void LaunchWinScannerAsync()
         {
+            ResultFound = false;
             var result = await DependencyService.Get<IScanner>().BarcodeScan();
+            input.IsEnabled = true;
             ScanPage_OnScanResult(result);
         }
 
@@ -236,7 +238,8 @@ namespace HazMat.Clients.UI
             // The scanner can raise OnScanResult several times for one code.
             if (ResultFound) return;
             ResultFound = true;
-            scanPage.IsScanning = false;
+            if (scanPage != null)
+                scanPage.IsScanning = false;
 
             // A ScanCallback replaces the default handling entirely: no item lookup, no page pop
             // and no Completed event.
