@@ -91,7 +91,7 @@ namespace HazMat.Clients.UI
         {
             // An index of -1 or one past the end of ItemsSource clears SelectedItem. The null
             // check skips a needless property change.
-            if (SelectedIndex < 0 || SelectedIndex > ((ICollection)ItemsSource).Count - 1)
+            if (ItemsSource == null || SelectedIndex < 0 || SelectedIndex > ((ICollection)ItemsSource).Count - 1)
             {
                 if (this.SelectedItem != null)
                     this.SelectedItem = null;
@@ -135,15 +135,27 @@ namespace HazMat.Clients.UI
                         }
                     }
                     
-                    // Added items go to the end and removed items are matched by text. Both use
-                    // ToString(), not getDescription, and a null item becomes an empty string.
-                    if (args.NewItems != null)
-                        foreach (var item in args.NewItems)
-                            picker.Items.Add((item ?? "").ToString());
-
+                    // Removed items are taken out at their old index and added items are put in at
+                    // their new index. Both use getDescription, and a null item becomes an empty string.
                     if (args.OldItems != null)
-                        foreach (var item in args.OldItems)
-                            picker.Items.Remove((item ?? "").ToString());
+                        for (int i = 0; i < args.OldItems.Count; i++)
+                            if (args.OldStartingIndex >= 0 && args.OldStartingIndex < picker.Items.Count)
+                                picker.Items.RemoveAt(args.OldStartingIndex);
+                            else
+                                picker.Items.Remove(GetItemDescription(args.OldItems[i], picker.DisplayStyle));
+
+                    if (args.NewItems != null)
+                    {
+                        int index = args.NewStartingIndex;
+                        foreach (var item in args.NewItems)
+                        {
+                            string description = GetItemDescription(item, picker.DisplayStyle);
+                            if (index >= 0 && index <= picker.Items.Count)
+                                picker.Items.Insert(index++, description);
+                            else
+                                picker.Items.Add(description);
+                        }
+                    }
                 };
             }
 
@@ -164,6 +176,17 @@ namespace HazMat.Clients.UI
 
                 picker.Items.Add(description);
             }
+        }
+
+        private static string GetItemDescription(dynamic item, int displayStyle)
+        {
+            string description = "";
+            try
+            {
+                description = item.getDescription(displayStyle);
+            }
+            catch { }
+            return description;
         }
 
         /// <summary>
