@@ -65,7 +65,7 @@ namespace HazMat.Clients.UI.Helpers
 
             // Timestamp in UTC ISO form, e.g. 2020-01-02T03:04:05.6Z; FFF drops trailing zero
             // fractions.
-            string requestXml = DeflateEncode(string.Format(SamlRequestTemplate, AuthorizeUrl.AbsoluteUri, DateTime.UtcNow.ToString("yyyy-MM-ddTHH:mm:ss.FFFZ"), EndpointUri, ClientId,HazMat.Utils.Helpers.Settings.PastUserSSO));
+            string requestXml = DeflateEncode(string.Format(SamlRequestTemplate, AuthorizeUrl.AbsoluteUri, DateTime.UtcNow.ToString("yyyy-MM-ddTHH:mm:ss.FFFZ", System.Globalization.CultureInfo.InvariantCulture), EndpointUri, ClientId,HazMat.Utils.Helpers.Settings.PastUserSSO));
             string redirectUri = AuthorizeUrl.AbsoluteUri;
             // An optional username hint comes first, so the query always ends with '?' or '&'
             // before SAMLRequest is added.
