@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Text;
+using System.Globalization;
 using Xamarin.Forms;
 using Xamarin.Forms.Xaml;
 
@@ -40,7 +41,7 @@ namespace HazMat.Clients.UI.Pages.Maps
             // Kept as text so OnAppearing can parse it again and recentre the map on every
             // appearance.
             this.Position = Position;
-            var _Position = new Position(double.Parse(PositionArr[0]), double.Parse(PositionArr[1]));
+            var _Position = new Position(double.Parse(PositionArr[0], CultureInfo.InvariantCulture), double.Parse(PositionArr[1], CultureInfo.InvariantCulture));
 
             Pin pin = new Pin
             {
@@ -55,7 +56,7 @@ namespace HazMat.Clients.UI.Pages.Maps
         {
             base.OnAppearing();
             var PositionArr = Position.Split(',');
-            var _Position = new Position(double.Parse(PositionArr[0]), double.Parse(PositionArr[1]));
+            var _Position = new Position(double.Parse(PositionArr[0], CultureInfo.InvariantCulture), double.Parse(PositionArr[1], CultureInfo.InvariantCulture));
             ItemMap.MoveToRegion(MapSpan.FromCenterAndRadius(_Position, Distance.FromMiles(10)));
             // The user's location dot is left off on UWP and turned on for every other platform.
             if (Device.RuntimePlatform != Device.UWP)
