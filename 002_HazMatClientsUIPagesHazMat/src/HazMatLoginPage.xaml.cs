@@ -276,6 +276,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
                                             BtnLogin.Text = Localize.GetString("Sign_In");
                                             BtnLogin.BackgroundColor = Color.FromHex("#357ed5");
                                             Application.Current.MainPage = new NavigationPage(new MenuPage(Globals.user.HZ_InitialMenu));
+                                            return;
                                         }
                                     }
                                 }
