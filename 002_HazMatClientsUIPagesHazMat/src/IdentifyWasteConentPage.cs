@@ -97,6 +97,8 @@ namespace HazMat.Clients.UI.Pages.HazMat
             if (!Globals.canTriggerParent)
                 return;
 
+            IdentifyWasteViewModel vm = ViewModel;
+
             vm.IsBusy = true;
 
             var mySwitch = (Switch)s;
@@ -156,6 +158,8 @@ namespace HazMat.Clients.UI.Pages.HazMat
         {
             if (!Globals.canTriggerChildren)
                 return;
+
+            IdentifyWasteViewModel vm = ViewModel;
 
             vm.IsBusy = true;
 
@@ -219,7 +223,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
 
         void allGroupVisibilityChange(object s, EventArgs e)
         {
-            IdentifyWasteViewModel vm = this.vm;
+            IdentifyWasteViewModel vm = ViewModel;
             vm.IsBusy = true;
 
             // When true, the groups are currently collapsed and this click expands them.
@@ -275,7 +279,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
 
         void groupVisibilityChange(object s, EventArgs e)
         {
-            IdentifyWasteViewModel vm = this.vm;
+            IdentifyWasteViewModel vm = ViewModel;
             vm.IsBusy = true;
 
             // The sender is the tapped header StackLayout. Its first child is the Grid, and the
