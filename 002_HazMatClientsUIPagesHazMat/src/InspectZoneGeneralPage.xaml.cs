@@ -92,12 +92,12 @@ namespace HazMat.Clients.UI.Pages.HazMat
             }
             Button btn = (Button)sender;
             string UnitID = btn.CommandParameter.ToString();
-            // The returned message encodes the outcome. An empty message means proceed, a message
+            // The returned message encodes the outcome. An empty message or "~" means proceed, a message
             // containing '#' asks for Yes/No confirmation with the '#' removed, and any other text
             // is an error that stops the flow.
             string msg = await vm.AddNonComplientUnit(UnitID.Trim(), false);
 
-            if (msg != "")
+            if (msg != "" && msg != "~")
             {
                 if (msg.Contains("#"))
                 {
@@ -116,11 +116,10 @@ namespace HazMat.Clients.UI.Pages.HazMat
                     await DisplayAlert("", msg, Localize.GetString("Ok", Localize.CurrentCultureInfo)); eUnitID.Text = ""; return;
                 }
             }
-            // Matching trims and upper-cases the stored ID but only upper-cases UnitID, so an ID
-            // from the button with surrounding spaces will not match. Either lookup may then yield
-            // null.
-            HZP_SELRIZA_Inspection_Results newRecord = vm.InspectedUnitsResults.Where(u => u.HZ_Unit.ToUpper().Trim() == UnitID.ToUpper()).FirstOrDefault();
-            Storage_Xref_Waste unit = vm.ZoneUnits.Where(u => u.HZ_Unit.ToUpper().Trim() == UnitID.ToUpper()).FirstOrDefault();
+            // Matching trims and upper-cases both the stored ID and UnitID. Either lookup may
+            // still yield null.
+            HZP_SELRIZA_Inspection_Results newRecord = vm.InspectedUnitsResults.Where(u => u.HZ_Unit.ToUpper().Trim() == UnitID.Trim().ToUpper()).FirstOrDefault();
+            Storage_Xref_Waste unit = vm.ZoneUnits.Where(u => u.HZ_Unit.ToUpper().Trim() == UnitID.Trim().ToUpper()).FirstOrDefault();
 
             await Navigation.PushAsync(new InspectionDetailNavigationPage(ref newRecord, ref unit));
         }
@@ -135,7 +134,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
             Button btn = (Button)sender;
             string UnitID = btn.CommandParameter.ToString();
             string msg = await vm.AddNonComplientUnit(UnitID.Trim(), false);
-            if (msg != "")
+            if (msg != "" && msg != "~")
             {
 
                 if (msg.Contains("#"))
@@ -152,10 +151,10 @@ namespace HazMat.Clients.UI.Pages.HazMat
 
                 else { await DisplayAlert("", msg, Localize.GetString("Ok", Localize.CurrentCultureInfo)); eUnitID.Text = ""; return; }
             }
-            HZP_SELRIZA_Inspection_Results newRecord = vm.InspectedUnitsResults.Where(u => u.HZ_Unit.ToUpper().Trim() == UnitID.ToUpper()).FirstOrDefault();
+            HZP_SELRIZA_Inspection_Results newRecord = vm.InspectedUnitsResults.Where(u => u.HZ_Unit.ToUpper().Trim() == UnitID.Trim().ToUpper()).FirstOrDefault();
             // Edit looks the unit up among non-conforming units, whereas add looks it up among
             // zone units.
-            Storage_Xref_Waste unit = vm.NonConformingUnits.Where(u => u.HZ_Unit.ToUpper().Trim() == UnitID.ToUpper()).FirstOrDefault();
+            Storage_Xref_Waste unit = vm.NonConformingUnits.Where(u => u.HZ_Unit.ToUpper().Trim() == UnitID.Trim().ToUpper()).FirstOrDefault();
             await Navigation.PushAsync(new InspectionDetailNavigationPage(ref newRecord, ref unit));
         }
 
@@ -275,13 +274,12 @@ namespace HazMat.Clients.UI.Pages.HazMat
                 string response = await DisplayActionSheet(string.Format(str, vm.Zone.HZ_Description), Localize.GetString("Cancel", Localize.CurrentCultureInfo), null, new string[] { Localize.GetString("Complete", Localize.CurrentCultureInfo), Localize.GetString("Discard", Localize.CurrentCultureInfo) });
 
                 // Responses are compared against localized strings, so the button labels and these
-                // lookups must use the same keys. A dismissal returning any other value falls
-                // through and switches zone without saving.
+                // lookups must use the same keys. A dismissal returning null is treated as cancel.
                 if (response == Localize.GetString("Complete", Localize.CurrentCultureInfo))
                     await vm.SaveInspection();
                 else if (response == Localize.GetString("Discard", Localize.CurrentCultureInfo))
                     await vm.DeleteInspectionResults();
-                else if (response == Localize.GetString("Cancel", Localize.CurrentCultureInfo))
+                else if (response == null || response == Localize.GetString("Cancel", Localize.CurrentCultureInfo))
                 {
                     pZones.SelectedItem = vm.Zone;
                     return;
