@@ -107,11 +107,11 @@ namespace HazMat.Clients.UI.Pages.HazMat
 
 
             // Need to add the unit inspection record
-            HZP_SELRIZA_Inspection_Results newRecord = vm.InspectedUnitsResults.Where(u => u.HZ_Unit.ToUpper().Trim() == UnitID.ToUpper()).FirstOrDefault();
-            // The lookup upper-cases and trims the stored unit but only upper-cases UnitID, which
-            // was already trimmed for the add. If nothing matches, null is passed on to the detail
+            HZP_SELRIZA_Inspection_Results newRecord = vm.InspectedUnitsResults.Where(u => u.HZ_Unit.ToUpper().Trim() == UnitID.ToUpper().Trim()).FirstOrDefault();
+            // The lookup upper-cases and trims both the stored unit and UnitID. If nothing
+            // matches, null is passed on to the detail
             // page.
-            Storage_Xref_Waste Waste = vm.ZoneUnits.Where(u => u.HZ_Unit.ToUpper().Trim() == UnitID.ToUpper()).FirstOrDefault();
+            Storage_Xref_Waste Waste = vm.ZoneUnits.Where(u => u.HZ_Unit.ToUpper().Trim() == UnitID.ToUpper().Trim()).FirstOrDefault();
 
             await Navigation.PushAsync(new InspectionDetailNavigationPage(ref newRecord, ref Waste));
 
@@ -140,8 +140,8 @@ namespace HazMat.Clients.UI.Pages.HazMat
 
             var errorResult = await vm.AddNonComplientUnit(UnitID.Trim(), false);
 
-            // Unlike the add button, this check treats "~" as an error and shows it in an alert.
-            if (errorResult != "")
+            // As with the add button, an empty result and "~" both mean the unit was added.
+            if (errorResult != "" && errorResult != "~")
             {
                 if (errorResult.Contains("#"))
                 {
@@ -161,9 +161,9 @@ namespace HazMat.Clients.UI.Pages.HazMat
                 }
             }
 
-            HZP_SELRIZA_Inspection_Results newRecord = vm.InspectedUnitsResults.Where(u => u.HZ_Unit.ToUpper().Trim() == UnitID.ToUpper()).FirstOrDefault();
+            HZP_SELRIZA_Inspection_Results newRecord = vm.InspectedUnitsResults.Where(u => u.HZ_Unit.ToUpper().Trim() == UnitID.ToUpper().Trim()).FirstOrDefault();
             // For an edit the waste record is taken from NonConformingUnits, not ZoneUnits.
-            Storage_Xref_Waste Waste = vm.NonConformingUnits.Where(u => u.HZ_Unit.ToUpper().Trim() == UnitID.ToUpper()).FirstOrDefault();
+            Storage_Xref_Waste Waste = vm.NonConformingUnits.Where(u => u.HZ_Unit.ToUpper().Trim() == UnitID.ToUpper().Trim()).FirstOrDefault();
 
             await Navigation.PushAsync(new InspectionDetailNavigationPage(ref newRecord, ref Waste));
 
