@@ -102,8 +102,10 @@ namespace HazMat.Clients.UI.Pages.HazMat
 
                 await Navigation.PopAsync();
             }
-            catch (Exception)
-            { }
+            catch (Exception ex)
+            {
+                await DisplayAlert("", ex.Message, Localize.GetString("Ok"));
+            }
             }
 
         /// <summary>
