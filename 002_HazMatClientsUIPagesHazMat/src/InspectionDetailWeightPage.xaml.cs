@@ -75,7 +75,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
             }
             else
             {
-                await DisplayAlert("", m.Message, Localize.GetString("Ok"));
+                await DisplayAlert("", m?.Message, Localize.GetString("Ok"));
             }
 
             vm.IsBusy = false;
