@@ -140,20 +140,30 @@ namespace HazMat.Clients.UI.Pages.HazMat
         private async void ProcessMenuItemClick(HazMatMenuOption option)
         {
             // Detaching the tap handler while navigation is in flight means a second tap on the
-            // list cannot start another navigation. It is reattached only after NavigateTo
-            // completes, so any exception thrown before then leaves taps disconnected.
+            // list cannot start another navigation. It is reattached once NavigateTo
+            // completes or throws.
             AppList.ItemTapped -= OnMenuItemClick;
 
-            vm.IsBusy = true;
+            try
+            {
+                vm.IsBusy = true;
 
 
-            //Get the option based on menu name
-            var selectedOption = vm.MenuOptions.findOption(option.HZ_MenuName);
+                //Get the option based on menu name
+                var selectedOption = vm.MenuOptions.findOption(option.HZ_MenuName);
 
-            //Navigate to the selected page
-            await NavigateTo(selectedOption);
-
-            AppList.ItemTapped += OnMenuItemClick;
+                //Navigate to the selected page
+                await NavigateTo(selectedOption);
+            }
+            catch (Exception ex)
+            {
+                await DisplayAlert("", ex.Message, Localize.GetString("Ok"));
+            }
+            finally
+            {
+                vm.IsBusy = false;
+                AppList.ItemTapped += OnMenuItemClick;
+            }
         }
 
 
