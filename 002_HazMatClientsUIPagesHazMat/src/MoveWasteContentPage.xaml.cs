@@ -71,7 +71,8 @@ namespace HazMat.Clients.UI.Pages.HazMat
                     group.IsMovingGroup = switcher.IsToggled;
                     Globals.canTriggerChildren = false;
                     Globals.canTriggerParent = false;
-                    foreach (var unit in group)
+                    var units = group.Count() == 0 ? vm.StorageUnitsGroupedCopy.Where(g1 => g1.Key == group.Key).FirstOrDefault() : group;
+                    foreach (var unit in units)
                     {
                         if (unit.IsMoving != switcher.IsToggled)
                         {
