@@ -81,13 +81,15 @@ namespace HazMat.Clients.UI.Pages.HazMat
             }
         }
 
+        bool overPackRunning;
+
         /// <summary>
-        /// Toolbar handler; IsBusy guards against a second tap starting a parallel overpack while
-        /// awaits are pending.
+        /// Toolbar handler; IsBusy and overPackRunning guard against a second tap starting a
+        /// parallel overpack while awaits are pending.
         /// </summary>
         private async void overPack()
         {
-            if (vm.IsBusy) { return; }
+            if (vm.IsBusy || overPackRunning) { return; }
 
 
             // Needs at least one unit added or removed; with both lists empty nothing is sent and
@@ -100,6 +102,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
             }
 
             vm.IsBusy = true;
+            overPackRunning = true;
             try
             {
                 // GPS is optional: a timeout or location failure after one second is swallowed and
@@ -151,6 +154,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
                 vm.SyncCreated();
             }
             vm.IsBusy = false;
+            overPackRunning = false;
         }
 
     }
