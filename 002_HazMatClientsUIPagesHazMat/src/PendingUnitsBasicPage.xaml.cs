@@ -268,6 +268,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
 
           uiPendingUnitID.Text = "";
           vm.pendingUnitObject = null;
+          vm.listPendingUnitObjects.Clear();
           uiPendingUnitID.Focus();
           return;
 

@@ -54,5 +54,18 @@ namespace HazMat.Tests
             Assert.Contains(await ServerRows("HZP_Storage_Unit_Rejected"), r => (string)r["HZ_Unit"] == "PU000902");
             Assert.DoesNotContain(await ServerRows("HZP_Storage_Unit_Pending"), r => (string)r["HZ_Unit"] == "PU000902");
         }
+
+        [Fact]
+        public async Task UnknownContainerScannedAfterAKnownOneLeavesNothingToAccept()
+        {
+            // PU000903 is found, ZZ124 is not; Accept (6) then has no container.
+            string screen = await Screen("2 DEMO", "3 demo123", "5", "?[22] Pending Units", "22", "?== Pending Units ==", "1 PU000903", "1 ZZ124", "1", "6", "1");
+
+            Assert.Contains("Container not known to HazMat", screen);
+            Assert.Contains("No container has been specified", screen);
+            Assert.DoesNotContain("Container has been ACCEPTED.", screen);
+            Assert.Equal(1, Scalar<int>("SELECT COUNT(*) FROM HZP_Storage_Unit_Pending WHERE HZ_Unit = ?", "PU000903"));
+            Assert.Equal(0, Scalar<int>("SELECT COUNT(*) FROM HZP_Storage_Units WHERE HZ_Unit = ?", "PU000903"));
+        }
     }
 }
