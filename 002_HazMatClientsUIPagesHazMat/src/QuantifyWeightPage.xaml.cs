@@ -22,7 +22,8 @@ namespace HazMat.Clients.UI.Pages.HazMat
             this.Padding = new Thickness((int)Device.OnPlatform(5, 10, 0), 10, (int)Device.OnPlatform(5, 10, 0), 5);
             // The constructor that takes a view model subscribes here, so the weight method can be
             // switched from elsewhere through the app-wide message
-            // "Quantify_SetSelectedWeightMethod". The page never unsubscribes.
+            // "Quantify_SetSelectedWeightMethod". Any earlier page's subscription is removed first.
+            MessagingCenter.Unsubscribe<Xamarin.Forms.Application, int>(Globals.App, "Quantify_SetSelectedWeightMethod");
             MessagingCenter.Subscribe<Xamarin.Forms.Application, int>(Globals.App, "Quantify_SetSelectedWeightMethod", SetSelectedWeightMethod);
 
         }
