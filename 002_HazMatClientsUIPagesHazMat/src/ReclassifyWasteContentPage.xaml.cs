@@ -80,7 +80,8 @@ namespace HazMat.Clients.UI.Pages.HazMat
 
                     Globals.canTriggerChildren = false;
                     Globals.canTriggerParent = false;
-                    foreach (var unit in group)
+                    var units = group.Count() == 0 ? vm.StorageUnitsGroupedCopy.Where(g => g.Key == group.Key).FirstOrDefault() : group;
+                    foreach (var unit in units)
                     {
 
                         if (unit.IsMoving != allUnits.IsToggled)
