@@ -86,7 +86,10 @@ namespace HazMat.Clients.UI.Pages.HazMat
                     group.IsMovingGroup = selected.IsToggled;
                     Globals.canTriggerChildren = false;
                     Globals.canTriggerParent = false;
-					foreach (var unit in group)
+					var units = group.Count == 0
+						? (vm.StorageUnitsGroupedCopy.Where(g => g.Key == group.Key).FirstOrDefault() ?? group)
+						: group;
+					foreach (var unit in units)
 					{
 						if (unit.IsMoving != selected.IsToggled)
 						{
