@@ -78,17 +78,18 @@ namespace HazMat.Clients.UI.Pages.HazMat
                             }
                             catch
                             {
-                                // A failed request leaves serverResponse null, so reading its
-                                // Content throws and control passes to the outer catch, which
+                                // A failed request leaves serverResponse null, so using it
+                                // throws and control passes to the outer catch, which
                                 // shows the upload error.
                                 serverResponse = null;
                             }
+                            serverResponse.EnsureSuccessStatusCode();
                             using (Stream stream = await serverResponse.Content.ReadAsStreamAsync())
                             {
                                 var reader = new StreamReader(stream);
                                 var responseString = reader.ReadToEnd();
-                                // The response body is read but not inspected; any completed
-                                // response is reported as a successful update.
+                                // The response body is read but not inspected; any response
+                                // with a success status is reported as a successful update.
                                 await DisplayAlert("", Localize.GetString("User_Zone_has_been_updated"), Localize.GetString("Ok"));
                                 break;
                             }
