@@ -98,7 +98,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
             }
             // Source and target are compared case-insensitively and with spaces trimmed, so "a1 "
             // and "A1" count as the same unit.
-            if (!vm.splitWaste.gbAutoGenStorageUnit && vm.ToStorageUnit.ToString().ToUpper().Trim() == vm.FromStorageUnit.ToString().ToUpper().Trim())
+            if (!vm.splitWaste.gbAutoGenStorageUnit && vm.ToStorageUnit?.ToString().ToUpper().Trim() == vm.FromStorageUnit?.ToString().ToUpper().Trim())
             {   
                 vm.IsBusy = false;
                 await DisplayAlert("", Localize.GetString("Source_Storage_Unit_and_Target_Storage_Unit_can_not_be_the_Same"), Localize.GetString("Ok"));
