@@ -56,7 +56,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
 			if (msg.Type == 0)
 			{
 				lblScaleWeight.Text = msg.UnitIDs + vm.SelectedScale.HZ_UOM;
-				vm.WasteQty = (Double) vm.ConvertUom(vm.SelectedScale.HZ_UOM, vm.UOM.HZ_UOM, Decimal.Parse(msg.UnitIDs));
+				vm.WasteQty = (Double) vm.ConvertUom(vm.SelectedScale.HZ_UOM, vm.UOM.HZ_UOM, Decimal.Parse(msg.UnitIDs, System.Globalization.CultureInfo.InvariantCulture));
 			}
 			else
 			{
@@ -81,6 +81,8 @@ namespace HazMat.Clients.UI.Pages.HazMat
 				var scale = (HZP_Scales)qrCode.SelectedItem;
 				// With a scale chosen, the weight/percentage switch is hidden, so the quantity
 				// comes from the scale in weight mode.
+				btnGroup.SelectedIndex = 0;
+				WeightRecordChange(null, null);
 				btnGroup.IsVisible = false;
 				bgetWeight.IsEnabled = true;
 				lblScaleWeight.IsVisible = true;
@@ -180,7 +182,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
 			}
 
 			//start with button on prompt for exact weight if set
-			if (vm.splitWaste.gbDefaultPromptExactQty)
+			if (vm.splitWaste.gbDefaultPromptExactQty || !vm.splitWaste.gbAllowPercentEstimate)
 				vm.WeightTypeIndex = 0;	//weight/vol
 			else
 				vm.WeightTypeIndex = 1; //%

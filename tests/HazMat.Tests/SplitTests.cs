@@ -41,6 +41,21 @@ namespace HazMat.Tests
         }
 
         [Fact]
+        public async Task AScaleChosenWhileEstimatingSplitsTheWeightItReads()
+        {
+            await JobScreen.AddUnitAsync("SPL00021", ("0S021", 40));
+            await JobScreen.AddUnitAsync("SPL00022");
+
+            // On the Weight tab 3 is Estimate; choosing scale SC01 (4) goes back to weight, 4 reads
+            // it (the scale's reading typed: 1 10); Done, Ok.
+            string screen = await JobScreen.Run("7", "2 SPL00021", "3 SPL00022", "t 4", "3", "4 =SC01", "4", "1 10", "1", "1");
+
+            Assert.Contains("Split Successfully", screen);
+            using (var db = DependencyService.Get<HazMatDLL.ISQLite>().GetConnection())
+                Assert.Equal(30, db.ExecuteScalar<double>("SELECT HZ_Qty FROM HZP_TrackingID WHERE HZ_Trackingid = ?", "0S021"));
+        }
+
+        [Fact]
         public async Task AQuantityInAUnitOfMeasureWithoutConversionIsRefusedAndNothingChanges()
         {
             await JobScreen.AddUnitAsync("SPL00011", ("0S011", 40));
