@@ -37,7 +37,7 @@ namespace HazMat.DataStore.Azure
                 // Deletions are applied only after a successful pull, so the list being processed
                 // is the latest one from the server.
                 if (!(await PullLatestAsync().ConfigureAwait(false))) { return false; }
-                ProcessDeletedRows();
+                await ProcessDeletedRows().ConfigureAwait(false);
             }   
             catch (Exception)
             {
@@ -52,7 +52,7 @@ namespace HazMat.DataStore.Azure
         /// deletes each specified record in the table specified
         /// in HZT_DeletedRows.  
         /// </summary>
-        private async void ProcessDeletedRows()
+        private async Task ProcessDeletedRows()
         {
             var listRecs = await Table.ToListAsync().ConfigureAwait(false);
 
