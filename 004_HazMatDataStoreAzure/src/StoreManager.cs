@@ -252,6 +252,10 @@ namespace HazMat.DataStore.Azure
 			CycleCountHeaderStore.DropTable();
 			CycleCountDetailStore.DropTable();
 			StorageUnitPendingStore.DropTable();
+			StorageUnitRejectedStore.DropTable();
+			XRef_Unit_Types_WeightStore.DropTable();
+			USEPAWasteCodesStore.DropTable();
+			USEPAWasteArrayStore.DropTable();
 			Disposal_Route_DetailStore.DropTable();
 			PrintQueueStore.DropTable();
 			CampaignsStore.DropTable();
@@ -259,16 +263,16 @@ namespace HazMat.DataStore.Azure
 		}
 
 		/// <summary>
-		/// This is true once InitializeAsync has entered its locked section, whether or not
-		/// initialization then succeeded.
+		/// This is true once InitializeAsync has entered its locked section, and is set back to
+		/// false if initialization then fails.
 		/// </summary>
 		public bool IsInitialized { get; set; }
 
 		public async Task InitializeAsync()
 		{
 			// Any exception is swallowed here, including one from creating the client,
-			// initializing the store or building the indexes. IsInitialized stays true in that
-			// case, so later calls do not retry.
+			// initializing the store or building the indexes. IsInitialized is set back to false
+			// in that case, so a later call retries.
 			try
 			{
 				// The store is declared outside the lock so that it can be passed to the awaited
@@ -379,6 +383,7 @@ namespace HazMat.DataStore.Azure
 			}
 			catch (Exception)
 			{
+				IsInitialized = false;
 			}
 		}
 
