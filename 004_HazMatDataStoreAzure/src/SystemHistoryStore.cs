@@ -28,11 +28,17 @@ namespace HazMat.DataStore.Azure
             await InitializeStore().ConfigureAwait(false);
 
             //use a delta query to pull items from the server
-            await Table.PullAsync(StorageUnit,
-                Table.CreateQuery().Where(h => h.HZ_InUnit.ToUpper().Trim() == 
-                    StorageUnit.ToUpper().Trim()),
-                new PullOptions() { MaxPageSize = Globals.MaxRows }
-            ).ConfigureAwait(false);
+            try
+            {
+                await Table.PullAsync(StorageUnit,
+                    Table.CreateQuery().Where(h => h.HZ_InUnit.ToUpper().Trim() == 
+                        StorageUnit.ToUpper().Trim()),
+                    new PullOptions() { MaxPageSize = Globals.MaxRows }
+                ).ConfigureAwait(false);
+            }
+            catch (Exception)
+            {
+            }
 
             // Reads the local table after the pull, so when the server is unreachable the result
             // is the previously synced copy, compared case- and whitespace-insensitively.
