@@ -77,7 +77,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
             {
                 // On success the scale reading comes back in UnitIDs. Decimal.Parse throws when
                 // that text is not a number.
-                decimal grossWeight = Decimal.Parse(rtn.UnitIDs);
+                decimal grossWeight = Decimal.Parse(rtn.UnitIDs, System.Globalization.CultureInfo.InvariantCulture);
                 decimal convertedWeight = grossWeight;
 
                 // Units are compared case- and space-insensitively, so "kg " and "KG" count as the

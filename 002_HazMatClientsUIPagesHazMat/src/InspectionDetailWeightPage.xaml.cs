@@ -71,7 +71,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
                 // On success UnitIDs holds the weight as text; decimal.Parse throws if it is not a
                 // number, and vm.UOM must already be set.
                 lblScaleWeight.Text = m.UnitIDs + vm.SelectedScale.HZ_UOM;
-                vm.WasteQty = (double)vm.ConvertUom(vm.SelectedScale.HZ_UOM, vm.UOM.HZ_UOM, decimal.Parse(m.UnitIDs));
+                vm.WasteQty = (double)vm.ConvertUom(vm.SelectedScale.HZ_UOM, vm.UOM.HZ_UOM, decimal.Parse(m.UnitIDs, System.Globalization.CultureInfo.InvariantCulture));
             }
             else
             {

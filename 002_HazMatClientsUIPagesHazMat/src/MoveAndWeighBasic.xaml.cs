@@ -296,7 +296,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
             {
                 // => SCALE OUTPUT WAS RETURNED    
 
-                decimal wt = decimal.Parse(msgAction.UnitIDs);
+                decimal wt = decimal.Parse(msgAction.UnitIDs, System.Globalization.CultureInfo.InvariantCulture);
                 decimal? wt_converted = wt;
 
                 // No target unit chosen means the raw scale value is taken as is.

@@ -78,7 +78,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
                 // The scale reading is converted from the scale's unit into the selected unit.
                 // decimal.Parse throws if UnitIDs is not a number, and vm.UOM must not be null at
                 // this point.
-                vm.WasteQty = (double)vm.ConvertUom(vm.SelectedScale.HZ_UOM, vm.UOM.HZ_UOM, decimal.Parse(getScaleValue.UnitIDs));
+                vm.WasteQty = (double)vm.ConvertUom(vm.SelectedScale.HZ_UOM, vm.UOM.HZ_UOM, decimal.Parse(getScaleValue.UnitIDs, System.Globalization.CultureInfo.InvariantCulture));
 
             }
             else
