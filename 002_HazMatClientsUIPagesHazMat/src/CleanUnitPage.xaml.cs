@@ -151,7 +151,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
 					group.IsMovingGroup = obj.IsToggled;
 					Globals.canTriggerChildren = false;
 					Globals.canTriggerParent = false;
-					foreach (Storage_Xref_Waste unit in group)
+					foreach (Storage_Xref_Waste unit in (group.Count == 0 ? vm.StorageUnitsGroupedCopy.Where(g => g.Key == group.Key).FirstOrDefault() : group))
 					{
 						if(unit.IsMoving != obj.IsToggled)
 							unit.IsMoving = obj.IsToggled;

@@ -445,7 +445,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
                     g.IsMovingGroup = switch_Select_All.IsToggled;
                     Globals.canTriggerChildren = false;
                     Globals.canTriggerParent = false;
-                    foreach (Storage_Xref_Waste u in g)
+                    foreach (Storage_Xref_Waste u in (g.Count == 0 ? vm.StorageUnitsGroupedCopy.Where(c => c.Key == g.Key).FirstOrDefault() : g))
                     {
                         if (u.IsMoving != switch_Select_All.IsToggled)
                             u.IsMoving = switch_Select_All.IsToggled;
