@@ -50,6 +50,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
             ValidateTheParameters();
             FocusFirst(Globals.App);
             // The page refocuses the shipment picker whenever "FOCUSMAIN" is sent from the app.
+            MessagingCenter.Unsubscribe<Application>(Globals.App, "FOCUSMAIN");
             MessagingCenter.Subscribe<Application>(Globals.App, "FOCUSMAIN", FocusFirst, null);
         }
 

@@ -29,6 +29,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
 
 			// Setting IsToggled raises Toggled, so when the switch was on this message also
 			// unpicks every unit.
+			MessagingCenter.Unsubscribe<Xamarin.Forms.Application, Int32> (Globals.App, "ToggleOff_SelectAll");
 			MessagingCenter.Subscribe<Xamarin.Forms.Application, Int32> (Globals.App, "ToggleOff_SelectAll", ToggleOff_SelectAll);
 		}
 

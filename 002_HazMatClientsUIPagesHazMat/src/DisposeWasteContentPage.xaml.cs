@@ -33,6 +33,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
 			Padding = new Thickness(Device.OnPlatform(10, 10, 0), 20, Device.OnPlatform(10, 10, 0), 5);
 			mainLayout.HeightRequest = App.ScreenHeight - Device.OnPlatform(200, 200, 0);
 
+			MessagingCenter.Unsubscribe<Application, int>(Globals.App, "Dispose_ContentPage_Deselect_SelectAll");
 			MessagingCenter.Subscribe<Application, int>(Globals.App, "Dispose_ContentPage_Deselect_SelectAll", Dispose_ContentPage_Deselect_SelectAll);
 		}
 

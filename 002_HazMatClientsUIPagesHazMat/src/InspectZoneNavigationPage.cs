@@ -23,8 +23,9 @@ namespace HazMat.Clients.UI.Pages.HazMat
         {
             Title = displayName;
             vm = new InspectZoneViewModel(Navigation, appParams);
-            // The first tab reacts to the "CHANGEPAGE" message. No unsubscribe is shown, so each
-            // new instance adds another subscription.
+            // The first tab reacts to the "CHANGEPAGE" message. An earlier instance's subscription
+            // is removed first.
+            MessagingCenter.Unsubscribe<Application,string>(App.current, "CHANGEPAGE");
             MessagingCenter.Subscribe<Application,string>(App.current, "CHANGEPAGE", (sender,args) => {this.CurrentPage = this.Children[0]; });
             
             // All three tabs receive the same view model instance.

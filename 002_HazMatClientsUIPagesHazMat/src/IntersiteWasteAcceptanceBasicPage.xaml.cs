@@ -45,6 +45,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
 
             // A message on this key from the application object moves focus back to the Unit ID
             // entry. The int argument is not used.
+            MessagingCenter.Unsubscribe<Application, int>(Globals.App, "IntersiteWasteAcceptance_SetFocus_UnitID");
             MessagingCenter.Subscribe<Application, int>(Globals.App, "IntersiteWasteAcceptance_SetFocus_UnitID", IntersiteWasteAcceptance_SetFocus_UnitID);
         }
 

@@ -58,6 +58,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
             Padding = new Thickness(Device.OnPlatform(iOS: 10, Android: 10, WinPhone: 0), 20, Device.OnPlatform(iOS: 10, Android: 10, WinPhone: 0), 5);
 
             // message setting the FOCUS on the UnitID from the HazMatUnitAddDEL page when the Container is not known to HazMat and the user decided to scan again
+            MessagingCenter.Unsubscribe<Xamarin.Forms.Application, int>(Globals.App, "MoveAndWeigh_SetFocus_UnitID");
             MessagingCenter.Subscribe<Xamarin.Forms.Application, int>(Globals.App, "MoveAndWeigh_SetFocus_UnitID", MoveAndWeigh_SetFocus_UnitID);
         }
         void MoveAndWeigh_SetFocus_UnitID(Xamarin.Forms.Application App, int index)

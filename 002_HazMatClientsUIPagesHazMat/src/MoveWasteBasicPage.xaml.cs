@@ -55,6 +55,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
             Padding = new Thickness(Device.OnPlatform(10, 10, 0), 20, Device.OnPlatform(10, 10, 0), 5); ;
             mainLayout.HeightRequest = App.ScreenHeight - Device.OnPlatform(200, 200, 0);
             // The message lets other code return focus to the unit scan field.
+            MessagingCenter.Unsubscribe<Xamarin.Forms.Application, int>(Globals.App, "Move_SetFocus_UnitToMove");
             MessagingCenter.Subscribe<Xamarin.Forms.Application, int>(Globals.App, "Move_SetFocus_UnitToMove", Move_SetFocus_UnitToMove);
 
         }

@@ -35,6 +35,7 @@ namespace HazMat.Clients.UI.Pages.HazMat
       Padding = new Thickness(Device.OnPlatform(10, 10, 0), 20, Device.OnPlatform(10, 10, 0), 5);
       // The subscription is made on the shared Globals.App sender, so a message from anywhere in
       // the app moves focus to the container ID entry. The index argument is ignored.
+      MessagingCenter.Unsubscribe<Application, Int32>(Globals.App, "PendingUnit_SetFocus_UnitID");
       MessagingCenter.Subscribe<Application, Int32>(Globals.App, "PendingUnit_SetFocus_UnitID", PendingUnit_SetFocus_UnitID);
 
 
