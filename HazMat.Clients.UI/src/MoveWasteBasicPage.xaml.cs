@@ -501,13 +501,13 @@ namespace HazMat.Clients.UI.Pages.HazMat
             Grid parent = (Grid)((StackLayout)swi.Parent).Parent;
 
             Label groupLabel = (Label)parent.Children[1];
-            GroupedStorageUnitCollection<string, Storage_Xref_Waste> itemsMatching = ((ObservableRangeCollection<GroupedStorageUnitCollection<string, Storage_Xref_Waste>>)vm.StorageUnitsGrouped).Where(g => g.Key == groupLabel.Text).FirstOrDefault() ;
+            GroupedStorageUnitCollection<string, Storage_Xref_Waste> itemsMatching = vm.StorageUnitsGrouped.Where(g => g.Key == groupLabel.Text).FirstOrDefault() ;
 
             // Falls back to StorageUnitsGroupedCopy when the group is not in the currently shown
             // list.
             if (itemsMatching == null || itemsMatching.Count() == 0)
             {
-                itemsMatching = ((ObservableRangeCollection<GroupedStorageUnitCollection<string, Storage_Xref_Waste>>)vm.StorageUnitsGroupedCopy).Where(g => g.Key == groupLabel.Text).FirstOrDefault();
+                itemsMatching = vm.StorageUnitsGroupedCopy.Where(g => g.Key == groupLabel.Text).FirstOrDefault();
             }
             foreach (Storage_Xref_Waste u in itemsMatching)
             {
@@ -542,10 +542,10 @@ namespace HazMat.Clients.UI.Pages.HazMat
             // waste code fall under the "No Last Waste" key.
             if (unit.HZ_Waste == "" || unit.HZ_Waste == null)
             {
-                GroupedStorageUnitCollection<string, Storage_Xref_Waste> lastWastes = ((ObservableRangeCollection<GroupedStorageUnitCollection<string, Storage_Xref_Waste>>)vm.StorageUnitsGrouped).Where(g => g.Key == "No Last Waste").FirstOrDefault();
+                GroupedStorageUnitCollection<string, Storage_Xref_Waste> lastWastes = vm.StorageUnitsGrouped.Where(g => g.Key == "No Last Waste").FirstOrDefault();
                 if (lastWastes == null || lastWastes.Count == 0)
                 {
-                    item = ((ObservableRangeCollection<GroupedStorageUnitCollection<string, Storage_Xref_Waste>>)vm.StorageUnitsGroupedCopy).Where(g => g.Key == "No Last Waste").FirstOrDefault();
+                    item = vm.StorageUnitsGroupedCopy.Where(g => g.Key == "No Last Waste").FirstOrDefault();
                 }
                 else
                 {
@@ -554,10 +554,10 @@ namespace HazMat.Clients.UI.Pages.HazMat
             }
             else
             {
-                GroupedStorageUnitCollection<string, Storage_Xref_Waste> unitDescriptions = ((ObservableRangeCollection<GroupedStorageUnitCollection<string, Storage_Xref_Waste>>)vm.StorageUnitsGrouped).Where(g => g.Key == unit.HZ_Description + " (" + unit.HZ_Waste + ")").FirstOrDefault();
+                GroupedStorageUnitCollection<string, Storage_Xref_Waste> unitDescriptions = vm.StorageUnitsGrouped.Where(g => g.Key == unit.HZ_Description + " (" + unit.HZ_Waste + ")").FirstOrDefault();
                 if (unitDescriptions == null || unitDescriptions.Count == 0)
                 {
-                    item = ((ObservableRangeCollection<GroupedStorageUnitCollection<string, Storage_Xref_Waste>>)vm.StorageUnitsGroupedCopy).Where(g => g.Key == unit.HZ_Description + " (" + unit.HZ_Waste + ")").FirstOrDefault();
+                    item = vm.StorageUnitsGroupedCopy.Where(g => g.Key == unit.HZ_Description + " (" + unit.HZ_Waste + ")").FirstOrDefault();
                 }
                 else
                 {
