@@ -123,16 +123,7 @@ namespace HazMat.Clients.UI
                         picker.Items.Clear();
 
                         foreach (var item in newValue)
-                        {
-                            string description = "";
-                            try
-                            {
-                                description = item.getDescription(picker.DisplayStyle);
-                            }
-                            catch { }
-
-                            picker.Items.Add(description);
-                        }
+                            picker.Items.Add(GetItemDescription(item, picker.DisplayStyle));
                     }
                     
                     // Removed items are taken out at their old index and added items are put in at
@@ -166,16 +157,7 @@ namespace HazMat.Clients.UI
             picker.Items.Clear();
 
             foreach (var item in newValue)
-            {
-                string description = "";
-                try
-                {
-                    description = item.getDescription(picker.DisplayStyle);
-                }
-                catch { }
-
-                picker.Items.Add(description);
-            }
+                picker.Items.Add(GetItemDescription(item, picker.DisplayStyle));
         }
 
         private static string GetItemDescription(dynamic item, int displayStyle)
