@@ -16,7 +16,7 @@ Public Class AddUnitsToShipment
 
         For Each su In shipmentObjects.shipmentUnits
             Try
-                ' The unit ID is trimmed and upper-cased only for the add call. Per-unit messages
+                ' The unit ID is trimmed and upper-cased for the add and GPS calls. Per-unit messages
                 ' keep the ID as scanned.
                 mRetVal.r = Await cShipments.AddStorageUnitToShipment(shipmentObjects.ShippingIDsObject.HZ_ShippingID, su.HZ_Unit.Trim().ToUpper(), cEnums.eShipBulkType.Any, shipmentObjects.gbUNCLASSUNQTYWASTE, shipmentObjects.gbAUDITING, shipmentObjects.gbAllowEmptyUnits, shipmentObjects.PARAM_TransferWasteToBulkContainerIfBulkShipment, shipmentObjects.PARAM_RestrictEmptyContainersThatAreDirtyAndRequireCleaning)
                 If Not mRetVal.r.IsValid Then
@@ -25,10 +25,11 @@ Public Class AddUnitsToShipment
                     ' shipment.
                     Continue For
                 End If
-                mRetVal.r = Await cUnit.SetGPS(su.HZ_Unit, shipmentObjects.GPS)
+                mRetVal.r = Await cUnit.SetGPS(su.HZ_Unit.Trim().ToUpper(), shipmentObjects.GPS)
                 If Not mRetVal.r.IsValid Then MSG_Actions.Add(New Msg_Action With {.Style = cUtilities.eMSG_Style.INFO_DIALOG_OKCANCEL, .ErrorTargetID = su.HZ_Unit, .Type = mRetVal.r.Type, .Message = mRetVal.r.Message, .Instruction = "PrepareScreen(HAZMATSCREEN.UserConfirmAllDetails)"})
 
             Catch ex As Exception
+                MSG_Actions.Add(New Msg_Action With {.Style = cUtilities.eMSG_Style.INFO_DIALOG_OKCANCEL, .ErrorTargetID = su.HZ_Unit, .Type = cUtilities.eMSG_Type.WARNING, .Message = ex.Message, .Instruction = "PrepareScreen(HAZMATSCREEN.UserConfirmAllDetails)"})
                 Continue For
             End Try
         Next
