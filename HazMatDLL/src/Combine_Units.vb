@@ -100,7 +100,7 @@ Public Class Combine_Units
 			Case SubRoutines.HZ5011.eHZ5011Codes.RuntimeError
 				lstMsgActions.Add(New Msg_Action With {
 						 .Style = Msg_Action.MessageStyle.Critical_StandardMsg_AcknowledgeButtonOnly,
-					 .Type = mRetVal.r.Type,
+					 .Type = Msg_Action.MessageType.ModalErrorMessage,
 					 .Message = vHZ5011.Message,
 					 .Instruction = "PrepareScreen(HAZMATSCREEN.UserConfirmAllDetails)"
 					})
@@ -109,7 +109,7 @@ Public Class Combine_Units
 			Case Else
 				lstMsgActions.Add(New Msg_Action With {
 						 .Style = Msg_Action.MessageStyle.Critical_StandardMsg_AcknowledgeButtonOnly,
-					 .Type = mRetVal.r.Type,
+					 .Type = Msg_Action.MessageType.ModalErrorMessage,
 					 .Message = vHZ5011.Message,
 					 .Instruction = "PrepareScreen(HAZMATSCREEN.UserConfirmAllDetails)"
 					})
