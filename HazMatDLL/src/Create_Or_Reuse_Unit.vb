@@ -70,7 +70,7 @@ Public Class Create_Or_Reuse_Unit
                     End If
 
                 Catch ex As Exception
-                    gslAction.Add(New HelperObjects.Msg_Action With {.Style = HelperObjects.Msg_Action.eStyle.ShowMsg_No_Continue, .Type = DialogList.Success, .Message = "Exception within [Create_Or_Reuse_Unit.CreateOrReuseUnit()]. Ex = " & ex.Message})
+                    gslAction.Add(New HelperObjects.Msg_Action With {.Style = HelperObjects.Msg_Action.eStyle.ShowMsg_No_Continue, .Type = DialogList.Error, .Message = "Exception within [Create_Or_Reuse_Unit.CreateOrReuseUnit()]. Ex = " & ex.Message})
                     Return gslAction
                 End Try
 
@@ -161,6 +161,10 @@ Public Class Create_Or_Reuse_Unit
                     ' The status is looked up by the unit id in storageUnit, not by the selected
                     ' object's HZ_Unit.
                     mRetVal.r = cUnit.Unit_WhatIsQuantifiedStatusOfWasteInUnit(newUnitObject.storageUnit, iQty)
+                    If mRetVal.r.IsError Then
+                        gslAction.Add(New HelperObjects.Msg_Action With {.Style = HelperObjects.Msg_Action.eStyle.ShowMsg_No_Continue, .Type = mRetVal.r.Type, .Message = mRetVal.r.Message})
+                        Return gslAction
+                    End If
                     UnitChkExists = If(iQty = HelperObjects.Enums.eUnitWasteQuantifiedStatus.Quantified AndAlso newUnitObject.wasteCode IsNot Nothing, True, False)
                 Else
                     UnitChkExists = If(newUnitObject.wasteCode IsNot Nothing, True, False)
