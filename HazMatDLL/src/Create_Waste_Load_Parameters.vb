@@ -339,7 +339,7 @@ Public Class Create_Waste_Load_Parameters
                 Dim decTempParamWasteQty As Nullable(Of Decimal)
                 'Need to double check that decTempWasteQty is valid
                 Try
-                    decTempParamWasteQty = Convert.ToDecimal(decParamWasteQty)
+                    decTempParamWasteQty = Convert.ToDecimal(sWasteQty)
                 Catch ex As Exception
                     decTempParamWasteQty = Nothing
                 End Try
