@@ -20,7 +20,7 @@ Public Class FENDELIOHazCommonFunctions
             iLoopCount = 2
             sLastDatabaseError = "No"
             sSQL = sSQL.Replace("'NULL'", "NULL")
-            sSQL = sSQL.Replace("''", "NULL")
+            sSQL = ReplaceEmptyStringLiteralsWithNull(sSQL)
             Do Until iLoopCount = 0
                 Try
                     iLoopCount -= 1
@@ -80,7 +80,7 @@ Public Class FENDELIOHazCommonFunctions
                 End If
                 sLastDatabaseError = "No"
                 sSQL = sSQL.Replace("'NULL'", "NULL")
-                sSQL = sSQL.Replace("''", "NULL")
+                sSQL = ReplaceEmptyStringLiteralsWithNull(sSQL)
                 Try
 
                     If sProcessingMode = "DT" Then
@@ -121,7 +121,7 @@ Public Class FENDELIOHazCommonFunctions
         Using conn As SQLite.SQLiteConnection = DependencyService.Get(Of ISQLite).GetConnection(True)
             Dim sLastDatabaseError As String = "No"
             sSQL = sSQL.Replace("'NULL'", "NULL")
-            sSQL = sSQL.Replace("''", "NULL")
+            sSQL = ReplaceEmptyStringLiteralsWithNull(sSQL)
             dRowsAffected = 0
             Try
                 dRowsAffected = conn.Execute(sSQL)
@@ -159,7 +159,7 @@ Public Class FENDELIOHazCommonFunctions
             Dim sLastDatabaseError As String = "No"
             sSQL = ModifySQLToUseNULLSyntaxWhereverEmptyStringIsFound(sSQL)
             sSQL = sSQL.Replace("'NULL'", "NULL")
-            sSQL = sSQL.Replace("''", "NULL")
+            sSQL = ReplaceEmptyStringLiteralsWithNull(sSQL)
             Do Until iLoopCount = 0
                 Try
                     iLoopCount -= 1
@@ -230,7 +230,7 @@ Public Class FENDELIOHazCommonFunctions
         'Get or set Column names here so they are synchronized
         sFind = "[" & sColumnName.Trim() & "]"
         If nColumnValue.HasValue Then
-            sSQL = sSQL.Replace(sFind, CStr(nColumnValue.Value))
+            sSQL = sSQL.Replace(sFind, nColumnValue.Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         Else
             sSQL = sSQL.Replace(sFind, "NULL")
         End If
@@ -296,8 +296,37 @@ Public Class FENDELIOHazCommonFunctions
         sSQL = sSQL.Replace("=''", " IS NULL")
         sSQL = sSQL.Replace("<> ''", " IS NOT NULL")
         sSQL = sSQL.Replace("<>''", " IS NOT NULL")
-        sSQL = sSQL.Replace("''", "NULL")
+        sSQL = ReplaceEmptyStringLiteralsWithNull(sSQL)
         Return sSQL
+    End Function
+
+    Private Shared Function ReplaceEmptyStringLiteralsWithNull(ByVal sSQL As String) As String
+        ' Replaces empty string literals with NULL, leaving quotes inside literals untouched.
+        Dim sb As New System.Text.StringBuilder()
+        Dim bInLiteral As Boolean = False
+        Dim i As Integer = 0
+        Do While i < sSQL.Length
+            Dim c As Char = sSQL(i)
+            If c = "'"c Then
+                If Not bInLiteral Then
+                    If i + 1 < sSQL.Length AndAlso sSQL(i + 1) = "'"c AndAlso (i + 2 >= sSQL.Length OrElse sSQL(i + 2) <> "'"c) Then
+                        sb.Append("NULL")
+                        i += 2
+                        Continue Do
+                    End If
+                    bInLiteral = True
+                ElseIf i + 1 < sSQL.Length AndAlso sSQL(i + 1) = "'"c Then
+                    sb.Append("''")
+                    i += 2
+                    Continue Do
+                Else
+                    bInLiteral = False
+                End If
+            End If
+            sb.Append(c)
+            i += 1
+        Loop
+        Return sb.ToString()
     End Function
 
 
@@ -356,8 +385,8 @@ Public Class FENDELIOHazCommonFunctions
             sClientMessageText = "No further information available"
             Return New cRetval(eRetval.Valid)
         End Try
-        sClientMessageText = System.Enum.GetName(GetType(cEnums.eAction_Box), iMessageType)
-        If String.IsNullOrEmpty(sClientMessageText) OrElse String.IsNullOrWhiteSpace(sClientMessageText) Then
+        sClientMessageType = System.Enum.GetName(GetType(cEnums.eAction_Box), iMessageType)
+        If String.IsNullOrEmpty(sClientMessageType) OrElse String.IsNullOrWhiteSpace(sClientMessageType) Then
             FENDELIOWebCommonFunctions.WriteToLog("No associated Enum description for cEnums.eAction_Box [" & iMessageType.ToString() & "]", 1)
             sClientMessageType = "Unknown message type"
             sClientMessageText = "No further information available"
