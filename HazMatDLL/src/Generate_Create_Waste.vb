@@ -257,7 +257,7 @@ Public Class Generate_Create_Waste
         SampleNo = ""
 
         Dim sDept As String = ""
-        If String.IsNullOrEmpty("") = False Then
+        If String.IsNullOrEmpty(gsWasteZone) = False Then
             mRetVal.r = cZone.GetStringField(gsSite, gsWasteZone, cZone.eHZT_Zone.HZ_Dept, sDept)
             If mRetVal.r.IsValid() = False Then
                 Return mRetVal.r.PrefixWith("Failed to resolve the Department for the Site and Zone.")
@@ -301,7 +301,7 @@ Public Class Generate_Create_Waste
             ' the Zone did not have it's own Sample Numbering rules, or
             ' no Zone was specified (passed in) & the Site has sample no. rules defined based on Department
             If ExecuteQuery(Of HZP_SampleNo_Format)("SELECT HZ_Prefix, HZ_Daily, HZ_Weekly, HZ_Monthly " &
-                                                        "FROM HZT_SampleNo_Format " &
+                                                        "FROM HZP_SampleNo_Format " &
                                                         "WHERE HZ_Site = '" & SqlText(gsSite) & "' " &
                                                         "AND HZ_Zone IS NULL " &
                                                         "AND HZ_Dept = '" & SqlText(sDept) & "'", dataFilterList, "U") = False Then
@@ -320,7 +320,7 @@ Public Class Generate_Create_Waste
 
             ' the Site has sample no. rules defined
             If ExecuteQuery(Of HZP_SampleNo_Format)("SELECT HZ_Prefix, HZ_Daily, HZ_Weekly, HZ_Monthly " &
-                                                        "FROM HZT_SampleNo_Format " &
+                                                        "FROM HZP_SampleNo_Format " &
                                                         "WHERE HZ_Site = '" & SqlText(gsSite) & "' " &
                                                         "AND HZ_Zone IS NULL " &
                                                         "AND HZ_Dept IS NULL", dataFilterList, "U") = False Then
@@ -920,7 +920,7 @@ Public Class Generate_Create_Waste
                         ' the next unit.
                         Dim bMoveSUsuccessful As Boolean = Await HazMatDLL.SQLs.Update.StorageUnit_Move(ResponseMessage.PARAM_UnitIDs(i - 1).UnitID, gsSite, gsMoveToZone, "", "")
                         If bMoveSUsuccessful = False Then
-                            sMsg = mRetVal.r.PrefixWith("Waste Created Successfully but there was an error moving the Storage Unit.").Message
+                            sMsg = "Waste Created Successfully but there was an error moving the Storage Unit."
                             Dim iMsgStyle As Integer = 3
                             Dim iMsgType As Integer = 3
                             iExitCode = 2
