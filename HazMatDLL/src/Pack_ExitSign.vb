@@ -100,7 +100,7 @@ Public Class Pack_ExitSign
         For Each itemN As ItemNuclide In exitSign.itemNuclides
             mRetVal.r = Await cTrackingID_Extension.InsertOrUpdateAsync(exitSign.trackingId, exitSign.gsEXTENSIONTYPE, exitSign.trackingID_Extension.HZ_Manufacturer,
                   exitSign.trackingID_Extension.HZ_DateManufactured, exitSign.trackingID_Extension.HZ_SerialNo, exitSign.trackingID_Extension.HZ_ModelNo, exitSign.trackingID_Extension.HZ_LicenceNo,
-                  exitSign.trackingIdObject.HZ_OriginalQty, exitSign.trackingID_Extension.HZ_Type, itemN.HZ_Nuclide.HZ_Nuclide)
+                  itemN.HZ_InitialActivity, exitSign.trackingID_Extension.HZ_Type, itemN.HZ_Nuclide.HZ_Nuclide)
 
             If Not mRetVal.r.IsValid Then
                 instructions.Add(New Msg_Action With {.Style = cEnums.ePopupType.Error, .Type = mRetVal.r.Type, .Message = "Update of Extension Info failed.  Please do this " & exitSign.gsEXTENSIONTYPETEXT & " again." & mRetVal.r.Message, .Instruction = "PrepareScreen(HAZMATSCREEN.UserConfirmAllDetails)"})
