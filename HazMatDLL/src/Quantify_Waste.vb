@@ -71,21 +71,24 @@ Public Class Quantify_Waste
             msgs.Add(New Msg_Action() With {.Style = Style.Continue, .Type = mRetVal.r.Type, .Message = mRetVal.r.Message})
             Return msgs
         End If
-        ' From here on, failures only show a message box and do not return. The quantity change
+        ' From here on, failures show a message box and add a message, but do not return. The quantity change
         ' already stands.
         mRetVal.r = Await cAuditing.cSystemHistory.RecordStorageUnitQuantified(quantifyObject.Unit, sudRow.HZ_Site, CDec(quantifyObject.QtyToTransact), quantifyObject.UOM.HZ_UOM, "")
         If mRetVal.r.IsValid = False Then
+            msgs.Add(New Msg_Action() With {.Style = Style.Continue, .Type = mRetVal.r.Type, .Message = My.Resources.ResourcesNew.INFO_System_History_Entry_Failed_Transaction_Unaffected & ":" & mRetVal.r.Message})
             FENDELIOHazCommonFunctions.FENDELIOMsg_Box(My.Resources.ResourcesNew.INFO_System_History_Entry_Failed_Transaction_Unaffected & ":" & mRetVal.r.Message, cEnums.MsgBoxStyle.Exclamation, "")	' advise of failure but DO NOT exit.
         End If
 
         mRetVal.r = Await cUnit.SetDateTimeLastSeen(quantifyObject.Unit)
         If mRetVal.r.IsValid = False Then
+            msgs.Add(New Msg_Action() With {.Style = Style.Continue, .Type = mRetVal.r.Type, .Message = My.Resources.ResourcesNew.INFO_Update_of_Last_Seen_Date_Failed_Transaction_Unaffected & ":" & mRetVal.r.Message})
             FENDELIOHazCommonFunctions.FENDELIOMsg_Box(My.Resources.ResourcesNew.INFO_Update_of_Last_Seen_Date_Failed_Transaction_Unaffected & ":" & mRetVal.r.Message, cEnums.MsgBoxStyle.Exclamation, "")	' advise of failure but DO NOT exit.
         End If
 
         ' If msgs is still empty, no step added a message and success is reported.
         mRetVal.r = Await SubRoutines.HZ5024.SetAgeForUnit(quantifyObject.Unit, sudRow.HZ_Site, sudRow.HZ_Zone, Nothing, Nothing, False, quantifyObject.ComplianceDate)        ' NULL mean the values are retrieved in the SUB routine
         If mRetVal.r.IsValid = False Then
+            msgs.Add(New Msg_Action() With {.Style = Style.Continue, .Type = mRetVal.r.Type, .Message = My.Resources.ResourcesNew.INFO_Update_of_Compliance_Date_Failed_Transaction_Unaffected & ":" & mRetVal.r.Message})
             FENDELIOHazCommonFunctions.FENDELIOMsg_Box(My.Resources.ResourcesNew.INFO_Update_of_Compliance_Date_Failed_Transaction_Unaffected & ":" & mRetVal.r.Message, cEnums.MsgBoxStyle.Exclamation, "")	' advise of failure but DO NOT exit.
         End If
 
