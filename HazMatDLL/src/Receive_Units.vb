@@ -271,7 +271,7 @@ Public Class Receive_Units
 
                             msgActions.Add(New HazMat.DataObjects.HelperObjects.Msg_Action With
                             {.Style = cEnums.eStyle.MsgBox,
-                            .Type = retVal.Type,
+                            .Type = cEnums.eMessageTypes.ErrorMsg,
                             .Message = "Cannot receive this unit back into the system because it was shipped less than 1 day ago."})
 
                         Else
@@ -327,7 +327,7 @@ Public Class Receive_Units
 
                             msgActions.Add(New HazMat.DataObjects.HelperObjects.Msg_Action With
                                                            {.Style = cEnums.eStyle.MsgBox,
-                                                            .Type = retVal.Type,
+                                                            .Type = cEnums.eMessageTypes.ErrorMsg,
                                                             .Message = "Cannot receive back this unit.  Error ReceivingBack"})
                             Return msgActions
 
