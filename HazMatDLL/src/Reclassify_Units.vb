@@ -194,7 +194,12 @@ Public Class Reclassify_Units
                 End If
             End If
         Catch Ex As Exception
-
+            ret = New Msg_Action With {.Style = M.Msg_Style.NonModal,
+                                            .ErrorTargetID = Unit.HZ_Unit,
+                                            .Type = M.Msg_Type.colWarning,
+                                            .Message = Ex.Message,
+                                                .Instruction = "PrepareScreen(HAZMATSCREEN.UserConfirmAllDetails)"}
+            Return ret
         End Try
 
         ret = New Msg_Action With {.Style = M.Msg_Style.NonModal,
