@@ -43,6 +43,7 @@ Public Class RemoveUnitsFromShipment
                     Continue For
                 End If
             Catch ex As Exception
+                msgs.Add(New Msg_Action() With {.Style = eAction_Box.Style_OK, .ErrorTargetID = storageItem.HZ_Unit, .Type = eAction_Box.TypeError, .Message = String.Format("Unable to Remove Unit {0} From Shipment. Ex = {1}", storageItem.HZ_Unit, ex.Message), .Instruction = "PrepareScreen(HAZMATSCREEN.UserConfirmAllDetails)"})
 
             End Try
         Next
