@@ -160,6 +160,10 @@ Public Module ReturnCodes
                 Return ("The waste is not compatible with waste already in the Container")
             Case 10
                 Return ("Invalid 'Create Container Flag'")
+            Case 11
+                Return ("The specified Container has been shipped")
+            Case 12
+                Return ("The specified Container is not for internal use")
             Case 13
                 Return ("The number of Container IDs specified does not match the no of Containers to be created.")
             Case 14
