@@ -128,7 +128,12 @@ Public Module Query
 #Region "  -- User --"
 
     Public Function User_SelectField(ByVal Field As String, ByVal User As String) As String
-        Return String.Format("select {0} from hzt_users where HZ_User = '{1}'", Field, User)
+        Return String.Format("select {0} from hzt_users where HZ_User = '{1}'", Field, SqlText(User))
+    End Function
+
+    Private Function SqlText(ByVal Value As String) As String
+        If Value Is Nothing Then Return Nothing
+        Return Value.Replace("'", "''")
     End Function
 
 #End Region
@@ -164,7 +169,7 @@ Public Module Query
 #Region " --StorageUnits--"
 
     Public Function StorageUnit_CheckExists(ByVal sSite As String, ByVal sStorageUnit As String, Optional Target As eStorageUnits = eStorageUnits.HZP_Storage_Units) As String
-        Return "SELECT * FROM " & Target.ToString & " WHERE HZ_Site = '" & sSite & "' AND HZ_Unit = '" & sStorageUnit & "' "
+        Return "SELECT * FROM " & Target.ToString & " WHERE HZ_Site = '" & SqlText(sSite) & "' AND HZ_Unit = '" & SqlText(sStorageUnit) & "' "
     End Function
 
     Public Function StorageUnit_Count(ByVal sStorageUnit As String, Optional Target As eStorageUnits = eStorageUnits.HZP_Storage_Units) As String
@@ -529,7 +534,7 @@ Public Module Query
         If ComponentWasteType = cEnums.eComponentWaste.ExcludeComponents Then
             sSQL = sSQL & " AND (HZ_OriginalPhantom IS NULL OR HZ_OriginalPhantom = '')"
         ElseIf ComponentWasteType = cEnums.eComponentWaste.ExcludePhantoms Then
-            sSQL = sSQL & " AND HZ_TrackingID NOT IN (SELECT HZ_OriginalPhantom FROM {0} WHERE HZ_Unit = '{1}') "
+            sSQL = sSQL & " AND HZ_TrackingID NOT IN (SELECT HZ_OriginalPhantom FROM {0} WHERE HZ_Unit = '{1}' AND HZ_OriginalPhantom IS NOT NULL) "
         End If
 
         Return String.Format(sSQL, Target.ToString, sStorageUnit)
