@@ -103,8 +103,11 @@ Done:
         Dim storeManager As IStoreManager = DependencyService.Get(Of IStoreManager)()
         StorageUnitResults = Await storeManager.StorageUnitStore.GetStorageUnitsByUnit(False, Unit, False)
         For x = 0 To StorageUnitResults.Count - 1
-            StorageUnitResults(x).HZ_DateTimeOldest = DateTime
-            Dim Result = Await storeManager.StorageUnitStore.UpdateAsync(StorageUnitResults(x))
+            Dim Stored As Date? = StorageUnitResults(x).HZ_DateTimeOldest
+            If Stored Is Nothing OrElse Stored.Value = Date.MinValue OrElse DateTime < Stored.Value Then
+                StorageUnitResults(x).HZ_DateTimeOldest = DateTime
+                Dim Result = Await storeManager.StorageUnitStore.UpdateAsync(StorageUnitResults(x))
+            End If
         Next
 Done:
         Return True
