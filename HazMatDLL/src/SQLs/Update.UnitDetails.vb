@@ -38,9 +38,11 @@ Partial Public Module Update
         Dim manager = DependencyService.Get(Of IStoreManager)()
         Dim StorageUnitsSnapshot = New List(Of HZP_Storage_Units)()
         StorageUnitsSnapshot = Await manager.StorageUnitStore.GetStorageUnitsByUnit(False, Unit, False) 'This may seem unececary but with the system original developmet of the HZP_FENDELIO.db3 the original dev used a view that combined the like data betwwen the online and offline db.  I have to make an effor to reference the CachedView avaiable via IMECdb's Elements 
-        For i As Integer = 0 To StorageUnitsSnapshot.Count - 2
-            StorageUnitsSnapshot(i).HZ_DateTimeOldest = StorageUnitsDataSet(i).HZ_DateTimeActive
-            Await manager.StorageUnitStore.UpdateAsync(StorageUnitsSnapshot(i))
+        For i As Integer = 0 To StorageUnitsSnapshot.Count - 1
+            If StorageUnitsSnapshot(i).HZ_DateTimeOldest Is Nothing OrElse StorageUnitsSnapshot(i).HZ_DateTimeActive < StorageUnitsSnapshot(i).HZ_DateTimeOldest Then
+                StorageUnitsSnapshot(i).HZ_DateTimeOldest = StorageUnitsSnapshot(i).HZ_DateTimeActive
+                Await manager.StorageUnitStore.UpdateAsync(StorageUnitsSnapshot(i))
+            End If
         Next
         Return True
     End Function
