@@ -90,14 +90,14 @@ Partial Public Module Update
                             sSite, sZone)
         Dim dataStore As IStoreManager = DependencyService.Get(Of IStoreManager)()
         Dim SelectSQL = New List(Of HZP_Storage_Units)
-        SelectSQL = CType((Await dataStore.StorageUnitStore.GetStorageUnitsByZone(False, sZone)), List(Of HZP_Storage_Units))
+        SelectSQL = CType((Await dataStore.StorageUnitStore.GetStorageUnitsByZone(False, sZone)), List(Of HZP_Storage_Units)).Where(Function(u) u.HZ_Site = sSite).ToList()
 
         For Each SelectRow In SelectSQL
             SelectRow.HZ_Dispositionid = sDispositionID
             SelectRow.HZ_DRCode = DRCode
             SelectRow.HZ_DateTimeDisposed = DateTime.UtcNow
-            ' HZ_Zone already equals sZone for units fetched by that zone.
-            SelectRow.HZ_Zone = sZone      ' change their zone back to the disposal zone.
+            ' Without a disposal zone the units keep sZone, the zone they were fetched by.
+            SelectRow.HZ_Zone = If(DisposalZoneToMoveUnitTo = "", sZone, DisposalZoneToMoveUnitTo)      ' change their zone back to the disposal zone.
             Await dataStore.StorageUnitStore.UpdateAsync(SelectRow)
         Next
 
@@ -117,7 +117,7 @@ Partial Public Module Update
 
         SQL = String.Format("SELECT * FROM  HZP_TrackingID WHERE HZ_Unit IN ( SELECT HZ_Unit FROM HZP_Storage_Units WHERE HZ_Site = '{0}' AND HZ_Zone = '{1}' )",
                 sSite, sZone)
-        SelectSQL = CType((Await dataStore.StorageUnitStore.GetStorageUnitsByZone(False, sZone)), List(Of HZP_Storage_Units))
+        SelectSQL = CType((Await dataStore.StorageUnitStore.GetStorageUnitsByZone(False, sZone)), List(Of HZP_Storage_Units)).Where(Function(u) u.HZ_Site = sSite).ToList()
 
         TrackedItemList = CType(Await dataStore.TrackingidStore.GetTrackingidsForStorageUnits(SelectSQL, True), List(Of HZP_TrackingID))
 
@@ -140,7 +140,7 @@ Partial Public Module Update
                 sSite, BatchNo)
         Dim dataStore As IStoreManager = DependencyService.Get(Of IStoreManager)()
         Dim SelectSQL = New List(Of HZP_Storage_Units)
-        SelectSQL = CType((Await dataStore.StorageUnitStore.GetStorageUnitsByBatch(False, BatchNo)), List(Of HZP_Storage_Units))
+        SelectSQL = CType((Await dataStore.StorageUnitStore.GetStorageUnitsByBatch(False, BatchNo)), List(Of HZP_Storage_Units)).Where(Function(u) u.HZ_Site = sSite).ToList()
 
         For Each SelectRow In SelectSQL
             SelectRow.HZ_Dispositionid = DispositionID
