@@ -24,8 +24,11 @@ Public Class HZ5005
 
             ' Record a History Event 
             mRetVal.r = Await cAuditing.cSystemHistory.RecordStorageUnitCleaned(sIP_Site, sIP_StorageUnit, SystemHistoryComment)
-            ' The history result is not checked, so a failed record still returns Valid.
-            mRetVal.r.IsValid()
+            ' The history result is checked, so a failed record returns Error.
+            If Not mRetVal.r.IsValid Then
+                iStatusCode = 999 : sStatusMessage = "HZ5005: " & mRetVal.r.Message
+                Return New cRetval(eRetval.Error, sStatusMessage)
+            End If
 
         Catch ex As System.Exception
             ' Exception messages carry no "HZ5005: " prefix.
