@@ -43,7 +43,7 @@ Public Class HZ5006
             If String.IsNullOrWhiteSpace(oStorageUnit.HZ_LastWaste) Then
                 Dim response As HZ5010.ResponseMessage
                 response = Await cUnit.GetTopHazardWasteCode(PARAM_TypeOfClassification, oStorageUnit.HZ_Unit, oRecord, PARAM_UnitIsSourceOrTarget, Nothing)
-                If response.iStatusCode <> 0 Then Return mRetVal.r.PrefixWith("Native Label Printing (5006)")
+                If response.iStatusCode <> 0 Then Return New cRetval(eRetval.Invalid, response.sStatusMessage).PrefixWith("Native Label Printing (5006)")
                 oStorageUnit.HZ_LastWaste = response.sMostHazardousWasteCode
                 oStorageUnit.HZ_TopHazard = response.sMostHazardousUNNumber
 
@@ -444,7 +444,7 @@ Public Class HZ5006
 
                 ' Tare is shown in the unit's own tare UOM. The total is in sUOM after
                 ' AddTareWeightToWasteQty.
-                sWasteTare = Math.Round(oStorageUnit.HZ_Tare.Value, 2) & " " & oStorageUnit.HZ_TareUOM
+                If oStorageUnit.HZ_Tare.HasValue Then sWasteTare = Math.Round(oStorageUnit.HZ_Tare.Value, 2) & " " & oStorageUnit.HZ_TareUOM
 
                 ' The RQ test uses the unrounded waste quantity in sUOM, without tare, and needs
                 ' strictly more than RQ. With RQ 100, 100.5 adds "(RQ) " and 100 does not. The
