@@ -120,6 +120,7 @@ Public Class HZ5009
                     Case HZ5011.eHZ5011Codes.StorageUnit_NotEmpty
 
                     Case Else
+                        RetVal.ReturnCode = eHZ5009.RuntimeError
                         bResultIsFailure = True
                 End Select
 
