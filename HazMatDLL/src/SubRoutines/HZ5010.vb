@@ -1280,13 +1280,13 @@ Public Class HZ5010
             Dim intJ2 As Integer
             For intJ2 = 1 To m_ResponseMessage.PARAM_UnitIDs.Count
 
-                ' A pre-assigned tracking ID is used for the item created in every unit of the
-                ' list, not only the first.
-                If sParamPreAssignedTrackingIDApp.Trim <> "" Then
+                ' A pre-assigned tracking ID is used only for the item created in the first unit
+                ' of the list.
+                If intJ2 = 1 AndAlso sParamPreAssignedTrackingIDApp.Trim <> "" Then
                     sParamPreAssignedTrackingID = sParamPreAssignedTrackingIDApp
                 Else
-                    ' With no pre-assigned ID, a new tracking ID is generated for each unit, and
-                    ' the previous ID is passed back in.
+                    ' Otherwise a new tracking ID is generated for the unit, and the previous ID
+                    ' is passed back in.
                     Dim nextid = Await cClientNextIDs.NextTrackingID(sParamPreAssignedTrackingID)
                     rv1 = nextid.retval
                     sParamPreAssignedTrackingID = nextid.NextID
