@@ -129,10 +129,10 @@ Namespace SubRoutines
                             End If
                         Else
                             ' No rows means there is no hazardous waste to report, so the stored
-                            ' top hazard is set to null.
+                            ' top hazard is set to null, except in a what-if run.
                             sMostHazardousWasteCode = Nothing
                             sMostHazardousUNNumber = Nothing
-                            Dim bUpdated As Boolean = Await SQLs.Update.StorageUnit_SetTopHazardNull(sStorageUnit)
+                            Dim bUpdated As Boolean = Not String.IsNullOrEmpty(WhatIfWaste) OrElse Await SQLs.Update.StorageUnit_SetTopHazardNull(sStorageUnit)
                             If bUpdated = False Then
                                 ' something's wrong, we couldn't update it for some reason
                                 objResponseToCaller.iStatusCode = ReturnCodes.CODES.RuntimeError
@@ -177,7 +177,7 @@ Namespace SubRoutines
                     If sWasteCode = "" Then
                         'nop
                     Else
-                        Dim bUpdated As Boolean = Await SQLs.Update.StorageUnit_SetLastWaste(sStorageUnit, sWasteCode)
+                        Dim bUpdated As Boolean = Not String.IsNullOrEmpty(WhatIfWaste) OrElse Await SQLs.Update.StorageUnit_SetLastWaste(sStorageUnit, sWasteCode)
                         If bUpdated = False Then
                             ' something's wrong, we couldn't update it for some reason
                             objResponseToCaller.iStatusCode = ReturnCodes.CODES.RuntimeError
