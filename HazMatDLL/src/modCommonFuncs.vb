@@ -387,17 +387,16 @@ Public Module modCommonFuncs
          bIsTheShippingUOM = True
       ElseIf (sSecondaryUOM.ToUpper() = sUOM.ToUpper()) Then
          bIsTheSecondaryUOM = True
-
-         '   The UOM is the Secondary UOM, the UOM Conversion Factor is the Qty used in converting the 2ndary UOM -> Shipping UOM
-         Try
-            ' The factor is set only for a secondary match; otherwise the caller's value is left
-            ' as passed. A value that cannot be converted gives 0.
-            dSecondaryUOMtoShippingUOMConvFactor = Convert.ToDecimal(dt(0).HZ_ConvFactor)
-         Catch ex As Exception
-            dSecondaryUOMtoShippingUOMConvFactor = 0D
-         End Try
-
       End If
+
+      '   The UOM Conversion Factor is the Qty used in converting the 2ndary UOM -> Shipping UOM
+      Try
+         ' The factor is read whichever UOM matched, as a UOM converted into the secondary UOM
+         ' needs it too. A value that cannot be converted gives 0.
+         dSecondaryUOMtoShippingUOMConvFactor = Convert.ToDecimal(dt(0).HZ_ConvFactor)
+      Catch ex As Exception
+         dSecondaryUOMtoShippingUOMConvFactor = 0D
+      End Try
 
       dt = Nothing
 

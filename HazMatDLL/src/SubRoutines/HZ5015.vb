@@ -161,7 +161,7 @@ Namespace SubRoutines
                 ' 2 and a secondary factor of 0.5, it gives 10 * 2 * 0.5 = 10.
                 If bolIfInputAndSecondaryUOMsAreNotSameThenFactorShouldBeUsed = False Then
 
-                    If bolUOM_SecondaryUOMRowExists = True Then
+                    If bolUOM_SecondaryUOMRowExists = True And decSecondaryUOM_ConversionFactor <> 0 Then
                         decOP_QtyInShippingUOM = decIP_Qty * decSecondaryUOM_ConversionFactor
                     Else
                         If bolIfInputAndToUOMsAreNotSameThenFactorShouldBeUsed = True Then
