@@ -18,8 +18,6 @@ Public Class HZ5024
         FullDetails = 3
     End Enum
 
-    Private Shared r As cRetval
-
     ''' <summary>
     ''' Activates the container if its zone is active, sets compliance dates for non-standard zones
     ''' or bulk types, then sets DateTimeOldest by the waste's ageing rule. Returns Valid early once
@@ -32,6 +30,7 @@ Public Class HZ5024
         Dim SUT As HZP_Storage_Unit_Types = Nothing
 
         Dim TypeOfZone As HZ5010.ResponseMessage
+        Dim r As cRetval
 
         Dim ContainerResult As Tuple(Of cRetval, HZP_Storage_Units) = Await cUnit.GetContainerObject(Unit)
         If ContainerResult.Item1.IsValid = False Then
