@@ -83,6 +83,10 @@ Public Class ZoneInspection
             '   RECORD THE ZONE AS COMPLETED
             '-----------------------------------------------------------------------------------------------------------------
             r = Await CreateInspectionHeaderRecord_ForWeekOfYearAndSiteZone(Records(0).HZ_Year, CInt(Records(0).HZ_WeekOfYear), Records(0).HZ_Site, Records(0).HZ_Zone, Records(0).HZ_InspectedBy)
+            If Not r.IsValid Then
+                ret.Add(New Msg_Action() With {.Style = eMsgStyle.WarningMsg, .Type = r.Type, .Message = r.Message, .Instruction = "PrepareScreen(HAZMATSCREEN.UserConfirmAllDetails)"})
+                Return ret
+            End If
 
 
         End If
@@ -96,9 +100,17 @@ Public Class ZoneInspection
             ' The header must exist before it is marked finished, because the lookup below does
             ' not check for a missing row; this call only creates it when absent.
             r = Await CreateInspectionHeaderRecord_ForWeekOfYearAndSiteZone(Records(0).HZ_Year, CInt(Records(0).HZ_WeekOfYear), Records(0).HZ_Site, Records(0).HZ_Zone, Records(0).HZ_InspectedBy)
+            If Not r.IsValid Then
+                ret.Add(New Msg_Action() With {.Style = eMsgStyle.WarningMsg, .Type = r.Type, .Message = r.Message, .Instruction = "PrepareScreen(HAZMATSCREEN.UserConfirmAllDetails)"})
+                Return ret
+            End If
 
 
             r = Await SetInspectionHeaderCompleteForWeekOfYearAndZone(Records(0).HZ_Year, CInt(Records(0).HZ_WeekOfYear), Records(0).HZ_Site, Records(0).HZ_Zone, Records(0).HZ_InspectedBy)
+            If Not r.IsValid Then
+                ret.Add(New Msg_Action() With {.Style = eMsgStyle.WarningMsg, .Type = r.Type, .Message = r.Message, .Instruction = "PrepareScreen(HAZMATSCREEN.UserConfirmAllDetails)"})
+                Return ret
+            End If
         End If
 
 
