@@ -265,6 +265,9 @@ Public Class cClientNextIDs
                 NextIdsResult.retval = New cRetval(eRetval.Valid)
                 Return NextIdsResult
             Next
+            ' Every stored range for this type was used up and removed.
+            NextIdsResult.retval = New cRetval(eRetval.Invalid, String.Format(My.Resources.ResourcesNew.ERROR_System_ID_Issue_ID_Type_and_Client_not_set_up, IDType.ToString(), sDevice, ""))
+            Return NextIdsResult
 
         Catch ex As Exception
             NextIdsResult.retval = New cRetval(eRetval.Error, My.Resources.ResourcesNew.INFO_Exception_Within & " 'cClientNextIDs.NextID()'. Ex = " & ex.Message)
