@@ -30,7 +30,7 @@ Public MustInherit Class cFieldList(Of enumFields)
                 ' formatted with the SQLite strftime function, then aliased back to the field
                 ' name.
                 If Field.ToString.ToUpper.Contains("DATE") Then
-                    s &= "strftime('%m-%d-%YT%H:%M:%S:000',datetime(" & TableName & "." & Field.ToString & ", 'unixepoch')) as " & Field.ToString & " , "
+                    s &= "strftime('%Y-%m-%dT%H:%M:%S:000',datetime(" & TableName & "." & Field.ToString & ", 'unixepoch')) as " & Field.ToString & " , "
                 Else
                     s &= TableName & "." & Field.ToString & " , "
                 End If
