@@ -284,7 +284,7 @@ Public Class cShipments
         Dim HazardousResult As cRetval = cUnit.IsHazardous(Unit, WasteClass)
 
         If HazardousResult.IsError Then
-            Return r
+            Return HazardousResult
         End If
 
         ' A hazardous shipment accepts both kinds of unit. Any HZ_Hazardous other than "Y" is
