@@ -226,7 +226,7 @@ Public Class cSysParams
             Dim IorE_Text As String = (If(IOrE = cEnums.eIntExt.Internal, "Internal ", "External ")).ToString()
             Return New cRetval(eRetval.Invalid, String.Format(My.Resources.ResourcesNew.ERROR_Default_Label_Format_not_set_in_System_Parameters, IorE_Text))
         Else
-            Return New cRetval(eRetval.Error, My.Resources.ResourcesNew.ERROR_System_Parameter_Label_Format_Error_Checking_Format_Exists)
+            Return New cRetval(eRetval.Valid)
         End If
     End Function
 
