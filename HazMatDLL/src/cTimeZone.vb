@@ -12,6 +12,8 @@ Public Class cTimeZone
             ' "GETDATE" or "GETDATE()", trimmed and in any case, becomes the current UTC time.
             If DateToConvert.Trim().ToUpper() = "GETDATE" Or DateToConvert.Trim().ToUpper() = "GETDATE()" Then
                 tmpDateToConvert = DateTime.UtcNow
+            Else
+                tmpDateToConvert = DateTime.Parse(DateToConvert).ToUniversalTime()
             End If
             ' MMM gives the current culture's abbreviated month name; HH is 24-hour.
             Return tmpDateToConvert.ToString("yyyy-MMM-dd HH:mm:ss")
