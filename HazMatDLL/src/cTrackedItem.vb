@@ -214,7 +214,7 @@ Public Class cTrackedItem
                                 & "JOIN HZP_Waste_Master wm ON wm.HZ_Waste = ti.HZ_Waste " _
                                 & "JOIN HZT_UOM uom ON UPPER(uom.HZ_UOM) = UPPER(wm.HZ_UOM) AND UPPER(uom.HZ_ToUOM) = '{1}' " _
                                 & "WHERE UPPER(ti.HZ_TrackingID) = '{2}'",
-                                 WeightInUOMToConvertBackFrom.ToString.Trim, UOMToConvertBackFrom.ToUpper.Trim.Replace("'", "''"), TrackingID.ToUpper.Trim.Replace("'", "''"))
+                                 WeightInUOMToConvertBackFrom.ToString(System.Globalization.CultureInfo.InvariantCulture).Trim, UOMToConvertBackFrom.ToUpper.Trim.Replace("'", "''"), TrackingID.ToUpper.Trim.Replace("'", "''"))
 
         If Not IMECdb.ExecuteScalar(Of String)(sSQL, value, "U") Then
             sMessage = String.Format("Error converting the weight/volume for the Waste Item ({0}) back into the Waste Item's [Waste Master UOM].", TrackingID.ToUpper.Trim)
