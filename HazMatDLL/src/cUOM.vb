@@ -40,7 +40,7 @@ Public Class cUOM
 		End Try
 		'Conversion to or from PercentUOM is not possible
 		If FromUOM.Trim = PercentUOM.Trim _
-			OrElse ToUOM.Trim = PercentUOM _
+			OrElse ToUOM.Trim = PercentUOM.Trim _
 			Then
 			' With Option Compare Text these comparisons ignore case. A percentage is not a
 			' measured amount, so no factor is looked up for it.
@@ -92,14 +92,14 @@ Public Class cUOM
 			Dim msg As String = String.Format(My.Resources.ResourcesNew.ERROR_Could_Not_Convert_UOM_Conversion_Factor_Not_Defined, FromUOM, ToUOM, "")
 			Return New cRetval(eRetval.Invalid, msg, msg)
 
-		ElseIf CDec(NewConvFact) = 0 Then
+		ElseIf System.Convert.ToDecimal(NewConvFact, System.Globalization.CultureInfo.InvariantCulture) = 0 Then
 			'Conversion not possible (convfact cannot be 0)
 			Dim msg As String = String.Format(My.Resources.ResourcesNew.ERROR_Could_Not_Convert_UOM_Conversion_Factor_Zero, FromUOM, ToUOM, "")
 			Return New cRetval(eRetval.Invalid, msg, msg)
 
 		End If
 
-		ConversionFactor = CDec(NewConvFact)
+		ConversionFactor = System.Convert.ToDecimal(NewConvFact, System.Globalization.CultureInfo.InvariantCulture)
 		Return New cRetval(eRetval.Valid)
 
 	End Function
@@ -257,7 +257,7 @@ Public Class cUOM
 
 			'Just sum up all the qtys.
 			Dim dblQty As Decimal = 0
-			Dim strUOM As String = Nothing
+			Dim strUOM As String = ""
 
 			' This check comes after the zero test, so an empty list with UseUOMofFirstRecord
 			' still returns Valid.
