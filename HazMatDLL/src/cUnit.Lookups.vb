@@ -224,8 +224,9 @@ Partial Public Class cUnit
             Case cEnums.eFillStatus.Empty
 
                 mRetVal.r = IsEmpty(Unit)
-                ' Only an IsInvalid result stops here. Any other result lets the remaining checks
+                ' Error and Invalid results stop here. A Valid result lets the remaining checks
                 ' run.
+                If mRetVal.r.IsError Then Return mRetVal.r
                 If mRetVal.r.IsInvalid Then Return mRetVal.r.PrefixWith(My.Resources.ResourcesNew.INFO_Invalid_Storage_Unit)
 
             Case cEnums.eFillStatus.NotEmpty
@@ -340,7 +341,7 @@ Partial Public Class cUnit
         ' Any nonzero status from the most-hazardous lookup stops resolution with the default
         ' status 4.
         If hz5010Result.iStatusCode <> 0 Then
-            ResponseMessage.sStatusMessage = String.Format(My.Resources.ResourcesNew.INFO_Storage_Unit, Unit) & mRetVal.r.Message
+            ResponseMessage.sStatusMessage = String.Format(My.Resources.ResourcesNew.INFO_Storage_Unit, Unit) & hz5010Result.sStatusMessage
             Return ResponseMessage
         End If
 
