@@ -74,7 +74,7 @@ Partial Public Class cUnit
                 Return New cRetval(eRetval.Valid)
             End If
             MinComplianceDate = CDate(Complianceval)
-            MinComplianceDate = cTimeZone.ConvertToUTC(MinComplianceDate)
+            MinComplianceDate = DateTime.SpecifyKind(MinComplianceDate, DateTimeKind.Utc)
             ' Only the unit to set is changed. The unit compared to keeps its own date even when
             ' it is newer.
             Units = DirectCast(Await storeManager.StorageUnitStore.GetStorageUnitsByUnit(False, UnitIDOfUnitToSet, False), List(Of HZP_Storage_Units))
