@@ -251,6 +251,9 @@ Public Class cZone
         Dim sNonHazOnly As String = zone.HZ_NonHazOnly
         Dim sWasteIsHazardous As String = Nothing
         r = cWasteMaster.GetStringField(sWasteCode, cWasteMaster.eWasteMasterField.HZ_IsHazardous, sWasteIsHazardous)
+        If Not r.IsValid Then
+            Return r
+        End If
         ' Any flag other than Y, Nothing included, counts as non-hazardous, and Option Compare
         ' Text makes these comparisons ignore case. A zone with both HazOnly and NonHazOnly set to
         ' Y rejects every waste.
