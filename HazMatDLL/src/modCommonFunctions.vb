@@ -1337,7 +1337,7 @@ Module modCommonFunctions
         ' already shipped shipments are left alone.
         If ShippingRow.HZ_DateTimePrinted.HasValue AndAlso Not ShippingRow.HZ_DateTimeShipped.HasValue Then
 
-            If Await Update.Shipping_SetShippingDocumentationToBeInvalid(sShippingID) Then
+            If Not Await Update.Shipping_SetShippingDocumentationToBeInvalid(sShippingID) Then
                 Return False
             End If
 

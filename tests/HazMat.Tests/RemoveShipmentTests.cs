@@ -51,6 +51,8 @@ namespace HazMat.Tests
             Assert.True(await Stores.TrackingidStore.SyncAsync());
             Assert.Null((string)(await ServerRows("HZP_Storage_Units")).Single(r => (string)r["HZ_Unit"] == "DR000106")["HZ_Shippingid"]);
             Assert.Null((string)(await ServerRows("HZP_TrackingID")).Single(r => (string)r["HZ_Trackingid"] == "00106")["HZ_Shippingid"]);
+            // SH000003's documents were printed, so they no longer match the shipment.
+            Assert.Equal("Y", (await Stores.ShippingIDsStore.GetShipingIDByString("SH000003")).Single().HZ_DocumentationInvalid);
         }
 
         [Fact]
