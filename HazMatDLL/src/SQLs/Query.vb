@@ -128,12 +128,7 @@ Public Module Query
 #Region "  -- User --"
 
     Public Function User_SelectField(ByVal Field As String, ByVal User As String) As String
-        Return String.Format("select {0} from hzt_users where HZ_User = '{1}'", Field, SqlText(User))
-    End Function
-
-    Private Function SqlText(ByVal Value As String) As String
-        If Value Is Nothing Then Return Nothing
-        Return Value.Replace("'", "''")
+        Return String.Format("select {0} from hzt_users where HZ_User = '{1}'", Field, Replace(User, "'", "''"))
     End Function
 
 #End Region
@@ -169,7 +164,7 @@ Public Module Query
 #Region " --StorageUnits--"
 
     Public Function StorageUnit_CheckExists(ByVal sSite As String, ByVal sStorageUnit As String, Optional Target As eStorageUnits = eStorageUnits.HZP_Storage_Units) As String
-        Return "SELECT * FROM " & Target.ToString & " WHERE HZ_Site = '" & SqlText(sSite) & "' AND HZ_Unit = '" & SqlText(sStorageUnit) & "' "
+        Return "SELECT * FROM " & Target.ToString & " WHERE HZ_Site = '" & Replace(sSite, "'", "''") & "' AND HZ_Unit = '" & Replace(sStorageUnit, "'", "''") & "' "
     End Function
 
     Public Function StorageUnit_Count(ByVal sStorageUnit As String, Optional Target As eStorageUnits = eStorageUnits.HZP_Storage_Units) As String
