@@ -258,7 +258,7 @@ namespace HazMat.Clients.Portable
             {
                 try
                 {
-                    HZP_SELRIZA_Inspection_Results_Header header = await StoreManager.Inspection_Results_HeaderStore.GetZoneRecord(Zone.HZ_Zone, WeekOfYear ?? 0);
+                    HZP_SELRIZA_Inspection_Results_Header header = await StoreManager.Inspection_Results_HeaderStore.GetZoneRecord(Zone.HZ_Zone, WeekOfYear ?? 0, Year);
                     if (header != null && header.HZ_FinishedDate == null)
                     {
                         await StoreManager.Inspection_Results_HeaderStore.RemoveAsync(header);

@@ -7,6 +7,6 @@ namespace HazMat.DataStore.Abstractions
 {
     public interface IHZP_SELRIZA_Inspection_Results_HeaderStore : IBaseStore<HZP_SELRIZA_Inspection_Results_Header>
     {
-        Task<HZP_SELRIZA_Inspection_Results_Header> GetZoneRecord(string zone, int weekOfYear);
+        Task<HZP_SELRIZA_Inspection_Results_Header> GetZoneRecord(string zone, int weekOfYear, string year);
     }
 }

@@ -138,9 +138,9 @@ Public Class ZoneInspection
 
             Dim storeManager As IStoreManager = DependencyService.Get(Of IStoreManager)()
 
-            ' An existing row is matched by unit and week only. Saving the same unit twice in a
+            ' An existing row is matched by unit, week and year. Saving the same unit twice in a
             ' week updates that row instead of adding a second one.
-            Dim record As HZP_SELRIZA_Inspection_Results = Await storeManager.Inspection_ResultsStore.GetUnitRecord(result.HZ_Unit, CInt(result.HZ_WeekOfYear))
+            Dim record As HZP_SELRIZA_Inspection_Results = Await storeManager.Inspection_ResultsStore.GetUnitRecord(result.HZ_Unit, CInt(result.HZ_WeekOfYear), result.HZ_Year)
 
             If record Is Nothing Then
 
@@ -169,7 +169,7 @@ Public Class ZoneInspection
 
     ''' <summary>
     ''' Does nothing when the zone already has a header for the week, so the first caller's start
-    ''' user and start date are kept. Only zone and week are used for the lookup; site and zone are
+    ''' user and start date are kept. Zone, week and year are used for the lookup; site and zone are
     ''' stored upper-cased on a new row.
     ''' </summary>
     Private Async Function CreateInspectionHeaderRecord_ForWeekOfYearAndSiteZone(ByVal Year As String, ByVal WeekOfYear As Integer, ByVal Site As String, ByVal Zone As String, UserID As String) As Task(Of cRetval)
@@ -178,7 +178,7 @@ Public Class ZoneInspection
             Dim storeManager As IStoreManager = DependencyService.Get(Of IStoreManager)()
 
 
-            Dim record As HZP_SELRIZA_Inspection_Results_Header = Await storeManager.Inspection_Results_HeaderStore.GetZoneRecord(Zone, WeekOfYear)
+            Dim record As HZP_SELRIZA_Inspection_Results_Header = Await storeManager.Inspection_Results_HeaderStore.GetZoneRecord(Zone, WeekOfYear, Year)
 
             If record Is Nothing Then
 
@@ -220,7 +220,7 @@ Public Class ZoneInspection
             Dim storeManager As IStoreManager = DependencyService.Get(Of IStoreManager)()
 
 
-            Dim tempZone As HZP_SELRIZA_Inspection_Results_Header = Await storeManager.Inspection_Results_HeaderStore.GetZoneRecord(Zone, WeekOfYear)
+            Dim tempZone As HZP_SELRIZA_Inspection_Results_Header = Await storeManager.Inspection_Results_HeaderStore.GetZoneRecord(Zone, WeekOfYear, Year)
 
             ' Times are stored in UTC, not device local time.
             tempZone.HZ_FinishedDate = DateTime.UtcNow

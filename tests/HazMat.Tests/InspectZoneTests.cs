@@ -1,5 +1,8 @@
+using System;
+using System.Globalization;
 using System.Linq;
 using System.Threading.Tasks;
+using HazMat.DataObjects;
 using Newtonsoft.Json.Linq;
 using Xamarin.Forms;
 using Xunit;
@@ -24,6 +27,13 @@ namespace HazMat.Tests
         [Fact]
         public async Task NonConformingUnitIsRecordedWithItsWeightAndTheZoneCompleted()
         {
+            // The same week of last year already has its finished header, which must stay as it is.
+            await StartAsync();
+            var lastYear = new HZP_SELRIZA_Inspection_Results_Header { HZ_Site = "SITE1", HZ_Zone = "INSP1", HZ_Year = (DateTime.Now.Year - 1).ToString(),
+                HZ_WeekOfYear = (short)CultureInfo.CurrentCulture.Calendar.GetWeekOfYear(DateTime.Now, CalendarWeekRule.FirstFourDayWeek, DayOfWeek.Monday),
+                HZ_StartedUser = "LASTYEAR", HZ_FinishedUser = "LASTYEAR", HZ_FinishedDate = DateTime.UtcNow.AddYears(-1) };
+            await Stores.Inspection_Results_HeaderStore.InsertAsync(lastYear);
+
             // 21 opens Inspect Zone: 6 picks the zone, 7 takes the unit and opens its inspection
             // (2 the comment, 4 and 6 the answers; tab 2's entry 7 the weight; toolbar 1 saves);
             // toolbar 1 completes the zone, 1 says yes, 1 acknowledges.
@@ -41,7 +51,8 @@ namespace HazMat.Tests
             Assert.Contains(results, r => (string)r["HZ_Unit"] == "DR000711" && (string)r["HZ_Zone"] == "INSP1" && (string)r["HZ_Conforming_YN"] == "N"
                 && (string)r["HZ_Result1"] == "P" && (string)r["HZ_Result2"] == "F" && (string)r["HZ_Comment"] == "Drum dented");
             JArray headers = await CycleCountTests.ServerRowsOnce("HZP_SELRIZA_Inspection_Results_Header", r => (string)r["HZ_Zone"] == "INSP1" && r["HZ_FinishedDate"].Type != JTokenType.Null);
-            Assert.Contains(headers, r => (string)r["HZ_Zone"] == "INSP1" && (string)r["HZ_FinishedUser"] == "DEMO");
+            Assert.Contains(headers, r => (string)r["HZ_Zone"] == "INSP1" && (string)r["HZ_FinishedUser"] == "DEMO" && (string)r["HZ_Year"] == DateTime.Now.Year.ToString());
+            Assert.Equal("LASTYEAR", Local<string>("SELECT HZ_FinishedUser FROM HZP_SELRIZA_Inspection_Results_Header WHERE id = ?", lastYear.id));
             Assert.Contains(await ServerRows("HZP_TrackingID"), r => (string)r["HZ_Trackingid"] == "00711" && (double)r["HZ_Qty"] == 25);
         }
 
