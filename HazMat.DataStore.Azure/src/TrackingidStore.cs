@@ -41,11 +41,8 @@ namespace HazMat.DataStore.Azure
                         .Contains(u.HZ_Unit.ToUpper().Trim())),
                         new PullOptions { MaxPageSize = Globals.MaxRows }).ConfigureAwait(false);
 
-                    // The re-read after the pull also keeps only rows without an original received
-                    // date, so a refreshed result can be narrower than a local hit would have
-                    // been.
                     tracking = await Table.Where(t => storageUnits.Select(s => s.HZ_Unit).ToList()
-                        .Contains(t.HZ_Unit.ToUpper().Trim()) && t.HZ_OriginalDateReceived == null)
+                        .Contains(t.HZ_Unit.ToUpper().Trim()))
                         .OrderBy(h => h.HZ_Unit).ToListAsync().ConfigureAwait(false);
                 }
 
