@@ -41,14 +41,15 @@ namespace HazMat.Clients.Portable
             {
                 HazMatDLL.Receive_Units dll = new HazMatDLL.Receive_Units();
 
-                // The DLL's message/action list is returned as it is. On an exception the list is
-                // empty and the exception text is kept in msg.
+                // The DLL's message/action list is returned as it is. On an exception the list
+                // holds a single error message with the exception text.
                 return await dll.Receive_Back(receiveUnit, Globals.user, true);
 
             }
             catch (Exception ex)
             {
-                msg = "Exception witihn [NewUnitViewModel.PerformNewUnitOperation()]. Ex = " + ex.Message;
+                msg = "Exception witihn [ReceiveViewModel.PerformReceiveOperation()]. Ex = " + ex.Message;
+                MyMsg_Action.Add(new Msg_Action { Style = (int)AlertStyle.Error, Type = (int)MessageType.Client, Message = msg });
                 return MyMsg_Action;
             }
         }
@@ -207,14 +208,16 @@ namespace HazMat.Clients.Portable
         public string Quantity
         {
             // Quantity is exposed as text for binding. The setter compares the text form, so "05"
-            // against 5 still parses and raises a change. The value must be integer text, because
-            // Int32.Parse throws on anything else, including null.
+            // against 5 still parses and raises a change. Text that is not an integer, such as a
+            // cleared field, gives 0.
             get { return receiveUnit.iQuantity.ToString(); }
             set
             {
                 if (receiveUnit.iQuantity.ToString() != value)
                 {
-                    receiveUnit.iQuantity = Int32.Parse(value);
+                    int quantity;
+                    Int32.TryParse(value, out quantity);
+                    receiveUnit.iQuantity = quantity;
                     OnPropertyChanged();
                 }
             }

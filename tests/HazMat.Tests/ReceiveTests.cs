@@ -103,6 +103,7 @@ namespace HazMat.Tests
 
             vm = await Page("BUSINESSCARD", "RECYC1", "ZONE", "ACCUM1", "AUTOSTORAGEUNIT", "YES");
             vm.Reason = vm.Reasons.Single(r => r.HZ_ReasonCode == "DAMAGED");
+            vm.Quantity = "";
             vm.Quantity = "3";
 
             Assert.Equal(0, Assert.Single(await vm.PerformReceiveOperation()).Type);
