@@ -460,6 +460,23 @@ Public Class Dispose_Units
                     Return retList
                 End If
             End If
+        Else
+            '' By Tracked Item(s): each tracked item, and its Unit, is assigned the Disposition ID.
+            For Each ItemToDispose As Storage_Xref_Waste In disposalUnitsObject.containersToDispose
+                retval = Await Me.SetDispositionIDforTrackedItem(ItemToDispose.HZ_Trackingid.ToString().Trim(), _
+                                                      ItemToDispose.HZ_Unit.ToString().Trim(), _
+                                                      NewDispositionID, _
+                                                      zone.HZ_DRCode)
+                If Not retval.IsValid Then
+                    retList.Add(New Msg_Action With {
+                        .Style = CType(MsgStyle.Error, System.Nullable(Of Integer)),
+                        .Type = CType(MsgType.None, System.Nullable(Of Integer)),
+                        .Message = retval.Message,
+                        .Instruction = ""
+                        })
+                    Return retList
+                End If
+            Next ItemToDispose
         End If
 
         '' ==========================================================================================================================
@@ -700,8 +717,8 @@ Public Class Dispose_Units
                                                           ByVal DispositionID As String, _
                                                           ByVal DRCode As String) As Task(Of cRetval)
         Dim sError As String = ""
-        ' Only the one tracked item gets the Disposition ID. Its Unit is then assigned with an
-        ' empty disposal Zone.
+        ' Only the one tracked item gets the Disposition ID. Its Unit is then assigned too, with no
+        ' disposal Zone, so it stays in its own Zone.
         If Await Update.TrackedItem_SetDispositionID_ByTrackingID(TrackedItemID, DispositionID, _
                                                             DRCode) = False Then
             sError = String.Format("Error assigning the Tracked Item ({0}) to the Disposition.", TrackedItemID)

@@ -16,6 +16,10 @@ Public Class Over_Pack
         Dim v As Object = Nothing
         ' v is passed to every later zone, move and parent call in both loops.
         mRetVal.r = cUnit.GetStringField(PackUnitsObject.IntoUnit, cUnit.eHZT_Storage_Units.HZ_Zone, v, SQLs.eStorageUnits.HZP_Storage_Units)
+        If Not mRetVal.r.IsValid Then
+            msg_list.Add(New Msg_Action With {.Style = 5, .Type = mRetVal.r.Type, .Message = mRetVal.r.Message, .Instruction = "PrepareScreen(HAZMATSCREEN.UserConfirmAllDetails)"})
+            Return msg_list
+        End If
         ' Added units are handled before removed ones, so a failure here leaves every removal
         ' unapplied.
         For Each u As DataObjects.Storage_Xref_Waste In PackUnitsObject.packedUnitsAdded

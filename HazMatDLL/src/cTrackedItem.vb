@@ -257,7 +257,7 @@ Public Class cTrackedItem
 
         Dim bResult As Boolean = Await HazMatDLL.SQLs.Insert.TrackingID_CreateEntryInTrackingIDTable(sTrackingID, sOriginalQty, sQty, sOriginalQty, sOriginalUOM, "", "", "", "", "", "", 0,
                                                                                                       sZone, sSite, sWaste, sUnit, "", 0, 0, 0, 0, 0, DateTime.Now.Year.ToString,
-                                                                                                      "", "", "", sOriginalPhantom, sDRCode, 0, "", "", "", "", "", "", "", True, ContainerCode)
+                                                                                                      "", "", "", sOriginalPhantom, sDRCode, 0, "", "", "", "", "", "", "", True, ContainerCode, StateCode)
         ' A failed insert returns Invalid with no message and no history record.
         If Not bResult Then Return (New cRetval(eRetval.Invalid))
 
@@ -282,9 +282,8 @@ Public Class cTrackedItem
         ' Every row returned for this ID is updated. If no row matches, nothing is written and the
         ' result is still Valid.
         For index = 0 To listTrackingIds.Count - 1 Step 1
-            ' A missing date falls back to local time, while SetDateTimeCompliance falls back to
-            ' UTC.
-            listTrackingIds(index).HZ_OriginalDate = If(newDatetime.HasValue, newDatetime, Date.Now)
+            ' A missing date falls back to UTC, as in SetDateTimeCompliance.
+            listTrackingIds(index).HZ_OriginalDate = If(newDatetime.HasValue, newDatetime, Date.UtcNow)
             Await StoreManager.TrackingidStore.UpdateAsync(listTrackingIds(index))
         Next
         Return New cRetval(eRetval.Valid)

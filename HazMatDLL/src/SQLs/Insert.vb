@@ -158,7 +158,7 @@ Namespace SQLs
             If Not Comment.ToUpper.Contains("MOBILE") Then Comment = "(Mobile App) " & Comment
 
             ' The unit's first active row supplies both the zone and the site recorded in the
-            ' history entry.
+            ' history entry; with no active row both are recorded as Nothing.
             Dim CurrentZone = Await DependencyService.Get(Of IStoreManager).StorageUnitStore.GetStorageUnitsByUnit(False, sUnit, False)
             Dim UnitsActive As List(Of HZP_Storage_Units) = CurrentZone
             Dim FromZone As String
@@ -177,7 +177,7 @@ Namespace SQLs
 
             ' The activity code is stored as the string "3".
             Dim zoneMove As New HZP_System_History With {.HZ_ActivityCode = CStr(3),
-                                                                            .HZ_SourceObject = UnitsActive(0).HZ_Zone?.ToUpper,
+                                                                            .HZ_SourceObject = FromZone?.ToUpper,
                                                                             .HZ_TargetObject = If(sToZone Is Nothing, Nothing, sToZone.ToUpper),
                                                                             .HZ_InUnit = If(sUnit Is Nothing, Nothing, sUnit.ToUpper),
                                                                             .HZ_Site = If(site Is Nothing, Nothing, site.ToUpper),
@@ -587,7 +587,8 @@ Namespace SQLs
                                                                   Optional ByVal ReceiptComment As String = "", _
                                                                   Optional ByVal PreviousSite As String = "", _
                                                                   Optional ByVal SetDateReceived As Boolean = True, _
-                                                                  Optional ByVal ContainerCodeOfTrackedItem As String = "") As Task(Of Boolean)
+                                                                  Optional ByVal ContainerCodeOfTrackedItem As String = "", _
+                                                                  Optional ByVal StateCode As String = "") As Task(Of Boolean)
 
             ' Empty or Nothing strings are stored as Nothing. Most identifiers are upper-cased,
             ' but the business unit, WIMS job ticket numbers, receipt comment and year are stored
@@ -631,7 +632,8 @@ Namespace SQLs
                                                                       .HZ_DisposalRouteid = If(String.IsNullOrEmpty(DisposalRouteID), Nothing, DisposalRouteID.ToUpper),
                                                                       .HZ_ReceiptComment = If(String.IsNullOrEmpty(ReceiptComment), Nothing, ReceiptComment),
                                                                       .HZ_PreviousSite = If(String.IsNullOrEmpty(PreviousSite), Nothing, PreviousSite.ToUpper),
-                                                                      .HZ_ContainerCode = If(String.IsNullOrEmpty(ContainerCodeOfTrackedItem), Nothing, ContainerCodeOfTrackedItem.ToUpper)
+                                                                      .HZ_ContainerCode = If(String.IsNullOrEmpty(ContainerCodeOfTrackedItem), Nothing, ContainerCodeOfTrackedItem.ToUpper),
+                                                                      .HZ_StateCode = If(String.IsNullOrEmpty(StateCode), Nothing, StateCode.ToUpper)
                                                                   }
 
             ' A single-line If applies to every statement after Then, so both received dates are

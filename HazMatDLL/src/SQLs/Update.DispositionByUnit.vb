@@ -32,7 +32,7 @@ Partial Public Module Update
 
     ''' <summary>
     ''' Applies the disposition to each unit returned for sStorage. When DisposalZoneToMoveUnitTo is
-    ''' omitted, HZ_Zone is overwritten with an empty string rather than left as it was.
+    ''' omitted, HZ_Zone is left as it was.
     ''' </summary>
     Public Async Function StorageUnit_SetDispositionID_ByStorageUnit(sSite As String, sStorage As String, sDispositionID As String, DRCode As String, Optional DisposalZoneToMoveUnitTo As String = "") As Task(Of Boolean)
         Dim str As String = $"SELECT * FROM HZP_Storage_Units WHERE HZ_Site = '{sSite}' AND HZ_Unit = '{sStorage}'"
@@ -47,7 +47,7 @@ Partial Public Module Update
             storageUnit.HZ_DRCode = DRCode
             ' Disposal times are stored in UTC.
             storageUnit.HZ_DateTimeDisposed = DateTime.UtcNow
-            storageUnit.HZ_Zone = DisposalZoneToMoveUnitTo
+            If DisposalZoneToMoveUnitTo <> "" Then storageUnit.HZ_Zone = DisposalZoneToMoveUnitTo
             Await storeManager.StorageUnitStore.UpdateAsync(storageUnit)
         Next
         Return True

@@ -123,9 +123,9 @@ Done:
         Dim storeManager As IStoreManager = DependencyService.Get(Of IStoreManager)()
         NewLocationList = Await storeManager.TrackingidStore.GetTrackingidsForStorageUnit(Unit, True)
         For x = 0 To NewLocationList.Count - 1
-            ' Date.Now is read again for each item, so items stamped in one call can differ
-            ' slightly and hold local time.
-            NewLocationList(x).HZ_OriginalDate = Date.Now
+            ' Date.UtcNow is read again for each item, so items stamped in one call can differ
+            ' slightly.
+            NewLocationList(x).HZ_OriginalDate = Date.UtcNow
             Dim Result = Await storeManager.TrackingidStore.UpdateAsync(NewLocationList(x))
         Next
         Return True

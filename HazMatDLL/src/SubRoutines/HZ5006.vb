@@ -466,7 +466,8 @@ Public Class HZ5006
             sTrackedLabelFormatText = sTrackedLabelFormatText.Replace("[QTYUOM]", "Qty: " & oTrackedItem.HZ_Qty.Value.ToString.Trim & " " & oTrackedItem.HZ_UOM)
         End If
 
-        Dim sDOT_Description() As String = sDOT.Split("")
+        ' Each line of the description fills one DOT line token.
+        Dim sDOT_Description() As String = sDOT.Split({vbCrLf, vbCr, vbLf}, StringSplitOptions.None)
         Dim sDOT_1 As String = ""       '15 Jun 2017
         Dim sDOT_2 As String = ""
         Dim sDOT_3 As String = ""
