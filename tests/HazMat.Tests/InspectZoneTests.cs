@@ -29,6 +29,7 @@ namespace HazMat.Tests
         {
             // The same week of last year already has its finished header, which must stay as it is.
             await StartAsync();
+            HazMat.Clients.Portable.ViewModelBase.Init();
             var lastYear = new HZP_SELRIZA_Inspection_Results_Header { HZ_Site = "SITE1", HZ_Zone = "INSP1", HZ_Year = (DateTime.Now.Year - 1).ToString(),
                 HZ_WeekOfYear = (short)CultureInfo.CurrentCulture.Calendar.GetWeekOfYear(DateTime.Now, CalendarWeekRule.FirstFourDayWeek, DayOfWeek.Monday),
                 HZ_StartedUser = "LASTYEAR", HZ_FinishedUser = "LASTYEAR", HZ_FinishedDate = DateTime.UtcNow.AddYears(-1) };

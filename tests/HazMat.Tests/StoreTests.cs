@@ -42,13 +42,9 @@ namespace HazMat.Tests
         public async Task UnitsPulledForTheirTrackedItemsKeepTheReceivedOnes()
         {
             await TestSetup.StartAsync();
-            using (var client = new HttpClient())
-            {
-                client.DefaultRequestHeaders.Add("InstallationCode", "DEMO01");
-                var row = new JObject { ["id"] = Guid.NewGuid().ToString().ToUpper(), ["HZ_InstallationCode"] = "DEMO01", ["HZ_Trackingid"] = "09901", ["HZ_Unit"] = "DR009901",
-                    ["HZ_Qty"] = 5, ["HZ_OriginalDateReceived"] = "2025-02-01T10:00:00" };
-                (await client.PostAsync(TestSetup.ServerUrl + "tables/HZP_TrackingID", new StringContent(row.ToString(), System.Text.Encoding.UTF8, "application/json"))).EnsureSuccessStatusCode();
-            }
+            HazMat.Clients.Portable.ViewModelBase.Init();
+            await JobScreen.PostAsync("HZP_TrackingID", new JObject { ["id"] = Guid.NewGuid().ToString().ToUpper(), ["HZ_InstallationCode"] = "DEMO01", ["HZ_Trackingid"] = "09901",
+                ["HZ_Unit"] = "DR009901", ["HZ_Qty"] = 5, ["HZ_OriginalDateReceived"] = "2025-02-01T10:00:00" });
             var units = new System.Collections.Generic.List<HZP_Storage_Units> { new HZP_Storage_Units { HZ_Unit = "DR009901" } };
 
             Assert.Equal("09901", Assert.Single(await Stores.TrackingidStore.GetTrackingidsForStorageUnits(units, true)).HZ_Trackingid);
